@@ -234,7 +234,7 @@ namespace SEholeTxt
                 // that existed before the run is never written to.
                 if (SkipFile.Contains(new_file))
                 {
-                    Console.WriteLine("\nOmitting the migration of threads to the file {0} as it existed even before starting migration!", new_file);
+                    Console.WriteLine("\nOmitting the migration of holes to the file {0} as it existed even before starting migration!", new_file);
                     continue;
                 }
                 else if (OpenSEExcelTemplate(ref SE_Excel, ref new_file, out SeXlsxInch).CompareTo("") != 0)
@@ -267,10 +267,9 @@ namespace SEholeTxt
             {
                 if (xlApp == null)
                 {
-                    // Excel is created from its COM class id. If creation fails, the error is only
+                    // Excel is created from its application class. If creation fails, the error is only
                     // printed and xlApp stays null.
-                    xlApp = (Application)Activator.CreateInstance(
-                       Marshal.GetTypeFromCLSID(new Guid("00024500-0000-0000-C000-000000000046")));
+                    xlApp = (Application)Activator.CreateInstance(typeof(Application));
                 }
             }
             catch (SystemException ex)
@@ -509,9 +508,9 @@ namespace SEholeTxt
         public static void showProgress(int current_Readrow, int first_readRow, int lastRow)
         {
             // Rounds the share of rows done to the nearest percent. With first_readRow 4, lastRow
-            // 104 and current_Readrow 54, this gives 50 * (100.0 / 100) + 0.5 = 50.5, which
+            // 104 and current_Readrow 54, this gives 51 * (100.0 / 101) + 0.5 = 50.99, which
             // truncates to 50%. The "\r" below rewrites the same console line on each call.
-            int progress = (int)(((current_Readrow - first_readRow) * (100.0 / (lastRow - first_readRow))) + 0.5);
+            int progress = (int)(((current_Readrow - first_readRow + 1) * (100.0 / (lastRow - first_readRow + 1))) + 0.5);
             System.Console.Write(string.Format("\r{0}% Migration Completed...", progress));
         }
     }
