@@ -121,9 +121,10 @@ namespace AlleVia.Licensing
                     if (value && keepAliveTimer == null)
                     {
                         // Due time zero sends the first ping at once; the callback checks for null
-                        // because the timer may have been disposed after the tick was queued.
+                        // because the timer may have been disposed after the tick was queued, and
+                        // skips the ping while there is no proxy.
                         keepAliveTimer = new Timer(
-                            (state) => { lock (locker) { if (keepAliveTimer != null) Run(new Function<bool>((state as ClientBase).ServerContract.IsAlive)); } }, 
+                            (state) => { lock (locker) { if (keepAliveTimer != null && ServerContract != null) Run(new Function<bool>((state as ClientBase).ServerContract.IsAlive)); } }, 
                             this, 
                             TimeSpan.Zero, 
                             KEEP_ALIVE_TIMER_PERIOD);

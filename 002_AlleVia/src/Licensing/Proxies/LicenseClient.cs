@@ -1,11 +1,11 @@
 using System;
 using System.ServiceModel;
 
-using AlleVia.Licensing.Contracts;
 
 
 namespace AlleVia.Licensing.Proxies
 {
+  using AlleVia.Licensing.Contracts;
   /// <summary>
   /// Client for the license server at a fixed local named-pipe address; obtain instances only
   /// through Create.
