@@ -12,7 +12,7 @@ namespace SolidEdge.Framework.Interop
     [global::System.Runtime.InteropServices.GuidAttribute("DED89DB0-45B6-11CE-B307-0800363A1E02")]
     [global::System.Runtime.InteropServices.InterfaceTypeAttribute(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)]
     [global::System.Runtime.InteropServices.TypeIdentifierAttribute()]
-    public interface Application
+    public partial interface Application
     {
 
         /// <summary>

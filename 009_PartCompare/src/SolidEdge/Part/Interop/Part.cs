@@ -14,6 +14,12 @@ namespace SolidEdge.Part.Interop
     [ComImport, InterfaceType(ComInterfaceType.InterfaceIsIDispatch), Guid("DD8522E0-2375-11D0-AC05-080036FD1802"), TypeIdentifier]
     public interface SheetMetalDocument
     {
+        /// <summary>
+        /// The full name of the document including its path and extension.
+        /// </summary>
+        [DispId(9)]
+        string FullName { [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall), DispId(9)][return: MarshalAs(UnmanagedType.BStr)] get; }
+
         [DispId(48)]
         SolidEdge.Framework.Interop.Windows Windows { [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall), DispId(48)][return: MarshalAs(UnmanagedType.Interface)] get; }
 

@@ -90,6 +90,12 @@ namespace SolidEdge.Part.Interop
         
         [DispId(7), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         void Delete();
+
+        /// <summary>
+        /// The name of the Coordinate System.
+        /// </summary>
+        [DispId(5046)]
+        string DisplayName { [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall), DispId(5046)] [return: MarshalAs(UnmanagedType.BStr)] get; }
     }
 
     [ComImport]

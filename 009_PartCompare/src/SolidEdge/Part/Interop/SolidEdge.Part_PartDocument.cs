@@ -15,6 +15,18 @@ namespace SolidEdge.Part.Interop
 	[TypeIdentifier]
 	public interface PartDocument
 	{
+		/// <summary>
+		/// The full name of the document including its path and extension.
+		/// </summary>
+		[DispId(9)]
+		string FullName
+		{
+			[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+			[DispId(9)]
+			[return: MarshalAs(UnmanagedType.BStr)]
+			get;
+		}
+
 		[DispId(48)]
 		global::SolidEdge.Framework.Interop.Windows Windows
 		{

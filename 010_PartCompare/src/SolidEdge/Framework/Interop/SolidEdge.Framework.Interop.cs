@@ -463,7 +463,7 @@ namespace SolidEdge.Framework.Interop {
     [System.Runtime.InteropServices.GuidAttribute("290D47B0-F718-11CD-8B57-080036181E02")]
     [System.Runtime.InteropServices.InterfaceTypeAttribute(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)]
     [System.Runtime.InteropServices.TypeIdentifierAttribute()]
-    public interface Documents : System.Collections.IEnumerable {
+    public partial interface Documents : System.Collections.IEnumerable {
         
         /// <summary>
         /// Returns the document object at the specified index.
@@ -692,7 +692,7 @@ namespace SolidEdge.Framework.Interop {
     [System.Runtime.InteropServices.GuidAttribute("9214A28E-88FA-46E5-96D8-FA25882D6C6F")]
     [System.Runtime.InteropServices.InterfaceTypeAttribute(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)]
     [System.Runtime.InteropServices.TypeIdentifierAttribute()]
-    public interface SolidEdgeTCE {
+    public partial interface SolidEdgeTCE {
         
         /// <summary>
         /// Is in Team Center Enterprise mode.
