@@ -73,6 +73,103 @@ Module Module1
     Public args As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
     Public argCount As Integer
 
+    ''' <summary>
+    ''' Runs one conversion: reads the switches, opens the input document in Solid Edge, exports it
+    ''' (each working sheet of a draft) and writes the workflow properties that the INI next to the
+    ''' program names. Returns 0 on success, 1 for a missing input file, 2 for an export type that
+    ''' does not fit the document, 3 when Solid Edge or the document can't be opened, 4 when the
+    ''' export fails.
+    ''' </summary>
+    Function Main() As Integer
+        args = My.Application.CommandLineArgs
+        argCount = args.Count
+        strAppPath = My.Application.Info.DirectoryPath
+        StoredCommandLineArguments = New ArrayList
+        arrayPropUserNames = New ArrayList
+        arrayPropUserValues = New ArrayList
+        arrayinputPropertySwitches = New ArrayList
+        arrayPropertyNames = New ArrayList
+        ListOfDatePropertyNames = New ArrayList
+        ReplacementStrings = New Hashtable
+        For i As Integer = 0 To argCount - 1
+            ParseCommandlineInput(args.Item(i))
+        Next
+
+        strTmpFolder = GetTmpFolder()
+        strLogFilename = strTmpFolder + "\SEEC_WorkFlow_PDF_Generation.log"
+        CreateLogFile(strLogFilename)
+
+        Dim intExitCode As Integer = 0
+        Dim strDocType As String = Mid(strInputFilename, InStrRev(strInputFilename, ".") + 1)
+        If strInputFilename = "" OrElse Not FSO.FileExists(strInputFilename) Then
+            Console.WriteLine("Error:  Input file " + strInputFilename + " does not exist")
+            LogFiletxtStream.WriteLine("Input file " + strInputFilename + " does not exist")
+            intExitCode = 1
+        ElseIf Not IsExportAsValid(strExportAs, strDocType) Then
+            Console.WriteLine("Error:  Export type " + strExportAs + " is not valid for a " + strDocType + " document")
+            LogFiletxtStream.WriteLine("Export type " + strExportAs + " is not valid for a " + strDocType + " document")
+            intExitCode = 2
+        Else
+            Select Case DetermineTypeOfTranslation(strExportAs)
+                Case "3DTranslator" : bln3DTranslator = True
+                Case "2DTranslator" : bln2DTranslator = True
+                Case "ImageTranslator" : blnImageTranslator = True
+            End Select
+            getSolidEdgeVersion()
+            If Not ConnectToSolidEdge() Then
+                intExitCode = 3
+            Else
+                Dim objDoc As Object = Nothing
+                Try
+                    objDoc = objSEApp.Documents.Open(strInputFilename)
+                Catch ex As Exception
+                    Console.WriteLine("Error:  Could not open " + strInputFilename)
+                    LogFiletxtStream.WriteLine("Could not open " + strInputFilename + " " + ex.Message)
+                    intExitCode = 3
+                End Try
+                If objDoc IsNot Nothing Then
+                    Dim blnExported As Boolean
+                    If UCase(strDocType) <> "DFT" Then
+                        objDoc.SaveAs(strOutputFilename)
+                        blnExported = True
+                    ElseIf blnImageTranslator AndAlso UCase(strExportAs) <> "PDF" Then
+                        dblWidth = Val(strWidth) : dblHeight = Val(strHeight) : intColorDepth = Val(strColorDepth)
+                        blnExported = MakeEachWorkingSheetActiveAndSaveAsImageIt(objDoc)
+                    Else
+                        blnExported = MakeEachWorkingSheetActiveAndConvertIt(objDoc)
+                    End If
+                    If Not blnExported Then
+                        Console.WriteLine("Error:  Export of " + strInputFilename + " as " + strExportAs + " failed")
+                        LogFiletxtStream.WriteLine("Export of " + strInputFilename + " as " + strExportAs + " failed")
+                        intExitCode = 4
+                    End If
+
+                    Dim strIniFile As String = strAppPath + "\Define_SolidEdge_Properties_ForWorkflow_ToSync.ini"
+                    If FSO.FileExists(strIniFile) Then
+                        readIN_CheckforDateConversionAndMapEntries(strIniFile)
+                        readINI(strIniFile)
+                        ' Each INI line "switch=property" names the property that the value of that
+                        ' switch on the command line is written to.
+                        For Each strLine As String In arrayPropUserNames
+                            If parseSEPropertyInformation(Mid(strLine, 1, InStr(strLine, "="))) <> "NOT_FOUND" Then
+                                arrayPropertyNames.Add(Mid(strLine, InStr(strLine, "=") + 1))
+                            End If
+                        Next
+                        If strInputStatus <> "" AndAlso strInputSEStatuspropertyName <> "" Then
+                            arrayPropertyNames.Add(strInputSEStatuspropertyName)
+                            arrayPropUserValues.Add(strInputStatus)
+                        End If
+                        AddCustomProperty(objDoc, arrayPropertyNames, arrayPropUserValues)
+                    End If
+                    objDoc.Close(True)
+                End If
+                objSEApp.Quit()
+            End If
+        End If
+        LogFiletxtStream.Close()
+        Return intExitCode
+    End Function
+
     Public Function ConnectToSolidEdge() As Boolean
         'Mod 20210301 Work around bug in Solid Edge when setting email addresses
         If RegValue(RegistryHive.CurrentUser, "Software\Unigraphics Solutions\Solid Edge\Version " + strMajorVersion + "\SolidEdge_TcE", "EdgeManagerMode") = "1" Then
@@ -92,9 +189,8 @@ Module Module1
 
         'Connect to Solid Edge
         Try
-            ' SEType must already hold the application's COM type. Each call starts a new
-            ' instance.
-            objSEApp = CType(Activator.CreateInstance(SEType), SolidEdge.Framework.Interop.Application)
+            ' Each call starts a new instance.
+            objSEApp = CType(CreateObject("SolidEdge.Application"), SolidEdge.Framework.Interop.Application)
             ' Alerts are turned off so that no modal dialog can stop an unattended run.
             objSEApp.DisplayAlerts = False
 
@@ -310,8 +406,7 @@ Module Module1
         Try
             Dim objSEInstalledVersion As SolidEdge.SEInstall.Interop.SEInstallData
             objSEInstalledVersion = _
-                CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                 New Guid("42E042A6-18A0-11D5-BBB2-00C04F79BEA5"))),  _
+                CType(CreateObject("SolidEdge.InstallData"),  _
                  SolidEdge.SEInstall.Interop.SEInstallData)
 
             strSEVersion = objSEInstalledVersion.GetVersion
@@ -325,7 +420,7 @@ Module Module1
             Console.WriteLine("Solid Edge Version : " + strSEVersion)
             LogFiletxtStream.WriteLine("Solid Edge Version : " + strSEVersion)
 
-            If Not objSEInstalledVersion Is Nothing Then
+            If Not objSEInstalledVersion Is Nothing AndAlso Marshal.IsComObject(objSEInstalledVersion) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objSEInstalledVersion)
             End If
         Catch ex As Exception
@@ -341,8 +436,7 @@ Module Module1
     Public Function GetTmpFolder() As String
         Try
             If FSO Is Nothing Then
-                FSO = CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                                  New Guid("0D43FE01-F093-11CF-8940-00A0C9054228"))), Scripting.Interop.FileSystemObject)
+                FSO = CType(CreateObject("Scripting.FileSystemObject"), Scripting.Interop.FileSystemObject)
             End If
             Return (FSO.GetSpecialFolder(Scripting.Interop.SpecialFolderConst.TemporaryFolder).Path)
 
@@ -422,17 +516,16 @@ Module Module1
 
                     Try
                         If FSO Is Nothing Then
-                            FSO = CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                                              New Guid("0D43FE01-F093-11CF-8940-00A0C9054228"))), Scripting.Interop.FileSystemObject)
+                            FSO = CType(CreateObject("Scripting.FileSystemObject"), Scripting.Interop.FileSystemObject)
                         End If
                         ' An existing file with the target name is deleted first, so each run
                         ' replaces the earlier output.
                         If FSO.FileExists(strExportedName) Then FSO.DeleteFile(strExportedName, True)
                     Catch ex As Exception
-                        If Not objsheet Is Nothing Then
+                        If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
                         End If
-                        If Not objsheets Is Nothing Then
+                        If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
                         End If
                         ' The first failure on any sheet stops the loop. Sheets already written
@@ -443,10 +536,10 @@ Module Module1
                     Try
                         objdoc.SaveAs(strExportedName)
                     Catch ex As Exception
-                        If Not objsheet Is Nothing Then
+                        If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
                         End If
-                        If Not objsheets Is Nothing Then
+                        If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
                         End If
                         Return (False)
@@ -454,19 +547,19 @@ Module Module1
                 End If
             Next
 
-            If Not objsheet Is Nothing Then
+            If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
             End If
-            If Not objsheets Is Nothing Then
+            If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
             End If
             Return (True)
 
         Catch ex As Exception
-            If Not objsheet Is Nothing Then
+            If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
             End If
-            If Not objsheets Is Nothing Then
+            If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
             End If
             Return (False)
@@ -492,10 +585,10 @@ Module Module1
                 If objsections.Item(i).Type = 0 Then
                     intNumberWorkingSheets = objsections.Item(i).Sheets.Count
                     If intNumberWorkingSheets > 0 Then
-                        If Not objsections Is Nothing Then
+                        If Not objsections Is Nothing AndAlso Marshal.IsComObject(objsections) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsections)
                         End If
-                        If Not objdoc Is Nothing Then
+                        If Not objdoc Is Nothing AndAlso Marshal.IsComObject(objdoc) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objdoc)
                         End If
                         Return (intNumberWorkingSheets)
@@ -504,10 +597,10 @@ Module Module1
             Next
 
         Catch ex As Exception
-            If Not objsections Is Nothing Then
+            If Not objsections Is Nothing AndAlso Marshal.IsComObject(objsections) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsections)
             End If
-            If Not objdoc Is Nothing Then
+            If Not objdoc Is Nothing AndAlso Marshal.IsComObject(objdoc) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objdoc)
             End If
             Return (0)
@@ -586,11 +679,11 @@ ExitLoop:
                 ' wrappers alone does not save them.
                 objPropertySets.Save()
             End If
-            If Not objProperties Is Nothing Then
+            If Not objProperties Is Nothing AndAlso Marshal.IsComObject(objProperties) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objProperties)
                 objProperties = Nothing
             End If
-            If Not objPropertySets Is Nothing Then
+            If Not objPropertySets Is Nothing AndAlso Marshal.IsComObject(objPropertySets) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objPropertySets)
                 objPropertySets = Nothing
             End If
@@ -719,8 +812,7 @@ ExitLoop:
         Dim blnDisplayMapArgumentExist As Boolean = False
         Dim strSpecLine As String = String.Empty
         If FSO Is Nothing Then
-            FSO = CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                              New Guid("0D43FE01-F093-11CF-8940-00A0C9054228"))),  _
+            FSO = CType(CreateObject("Scripting.FileSystemObject"),  _
                             Scripting.Interop.FileSystemObject)
         End If
 
@@ -742,7 +834,7 @@ ExitLoop:
                 strTmp = String.Empty                    '' Clear it out
             Loop
             InfoFile.Close()
-            Marshal.ReleaseComObject(InfoFile)
+            If Marshal.IsComObject(InfoFile) Then Marshal.ReleaseComObject(InfoFile)
 
             Dim astrLines() As String = Nothing
             If Not blnDateConversionArgumentExist Then
@@ -847,8 +939,7 @@ ExitLoop:
         Dim intResult As Integer
         Dim i, intValue As Integer
         If FSO Is Nothing Then
-            FSO = CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                              New Guid("0D43FE01-F093-11CF-8940-00A0C9054228"))),  _
+            FSO = CType(CreateObject("Scripting.FileSystemObject"),  _
                             Scripting.Interop.FileSystemObject)
         End If
 
@@ -870,7 +961,7 @@ ExitLoop:
                             If Not arrayPropUserNames.Contains(strTmp) Then
                                 arrayPropUserNames.Add(strTmp)
                             End If
-                            If Not arrayinputPropertySwitches.Contains(arrayinputPropertySwitches) Then
+                            If Not arrayinputPropertySwitches.Contains(Mid(strTmp, 1, intResult)) Then
                                 arrayinputPropertySwitches.Add(Mid(strTmp, 1, intResult))
                             End If
 
@@ -934,7 +1025,7 @@ ExitLoop:
                 strTmp = String.Empty                    '' Clear it out
             Loop
             InfoFile.Close()
-            Marshal.ReleaseComObject(InfoFile)
+            If Marshal.IsComObject(InfoFile) Then Marshal.ReleaseComObject(InfoFile)
             Return ("success")
         Catch ex As Exception
             Return ("error")
@@ -1020,15 +1111,14 @@ ExitLoop:
 
                     Try
                         If FSO Is Nothing Then
-                            FSO = CType(Activator.CreateInstance(System.Runtime.InteropServices.Marshal.GetTypeFromCLSID( _
-                                              New Guid("0D43FE01-F093-11CF-8940-00A0C9054228"))), Scripting.Interop.FileSystemObject)
+                            FSO = CType(CreateObject("Scripting.FileSystemObject"), Scripting.Interop.FileSystemObject)
                         End If
                         If FSO.FileExists(strExportedName) Then FSO.DeleteFile(strExportedName, True)
                     Catch ex As Exception
-                        If Not objsheet Is Nothing Then
+                        If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
                         End If
-                        If Not objsheets Is Nothing Then
+                        If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
                         End If
                         Return (False)
@@ -1044,10 +1134,10 @@ ExitLoop:
                         ' values.
                         objSEApp.ActiveWindow.SaveAsImage(Filename:=strExportedName, Width:=dblWidth, Height:=dblHeight, Resolution:=lngResolution, ColorDepth:=intColorDepth)
                     Catch ex As Exception
-                        If Not objsheet Is Nothing Then
+                        If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
                         End If
-                        If Not objsheets Is Nothing Then
+                        If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                             System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
                         End If
                         Return (False)
@@ -1055,19 +1145,19 @@ ExitLoop:
                 End If
             Next
 
-            If Not objsheet Is Nothing Then
+            If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
             End If
-            If Not objsheets Is Nothing Then
+            If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
             End If
             Return (True)
 
         Catch ex As Exception
-            If Not objsheet Is Nothing Then
+            If Not objsheet Is Nothing AndAlso Marshal.IsComObject(objsheet) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheet)
             End If
-            If Not objsheets Is Nothing Then
+            If Not objsheets Is Nothing AndAlso Marshal.IsComObject(objsheets) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objsheets)
             End If
             Return (False)

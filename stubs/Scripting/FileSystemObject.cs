@@ -18,6 +18,7 @@ namespace Scripting.Interop
         public string Path { get; }
     }
 
+    [System.Runtime.InteropServices.ProgId("Scripting.FileSystemObject")]
     public class FileSystemObject
     {
         public bool FileExists(string FileSpec) => File.Exists(FileSpec);
