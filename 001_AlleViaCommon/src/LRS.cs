@@ -9,10 +9,10 @@ using System.Reflection;
 using System.Resources;
 using System.IO;
 using System.Windows.Forms;
+using TraceEventType = System.Diagnostics.TraceEventType;
 using AlleVia.Common;
 using AlleVia.Common.LangResImpl;
 using AlleVia.Common.Actions;
-using AlleVia.Common.LrsSystem;
 using Action = AlleVia.Common.Actions.Action;
 
 namespace AlleVia.Common
@@ -158,6 +158,7 @@ namespace AlleVia.Common
 			// Drops the first enum value, which pairs with the empty symbol at index 0. Languages
 			// then holds only real languages.
 			langList.RemoveAt(0);
+			langList.RemoveAll(l => (int)l >= LangSymbols.Length);
 			_languages = langList.AsReadOnly();
 		}
 
@@ -266,7 +267,8 @@ namespace AlleVia.Common
 		#region Language and Symbols
 		public static string LangToSymbol(Language lang)
 		{
-			return LangSymbols[(int)lang];
+			// A value without a symbol (MulLang) gives its name.
+			return (int)lang >= 0 && (int)lang < LangSymbols.Length ? LangSymbols[(int)lang] : lang.ToString();
 
 		}
 		public static Language LangFromSymbol(string symbol)
@@ -408,7 +410,7 @@ namespace AlleVia.Common
 			if (key == null)
 				return null;
 
-			return (from language in Enum<Language>.GetValues()
+			return (from language in Languages
 					where language != Language.Empty
 					select language)
 					.ToDictionary(language => language,
@@ -691,7 +693,7 @@ namespace AlleVia.Common
 		public IDictionary<Language, string> GetEnumTranslations<TEnum>(string ns, TEnum value)
 		{
 			string enumName = typeof(TEnum).Name;
-			return (from language in Enum<Language>.GetValues()
+			return (from language in Languages
 					where language != Language.Empty
 					select language)
 					.ToDictionary(language => language,

@@ -1,6 +1,5 @@
 using System.IO;
 using System.Text;
-using AlleVia.Common.Controls.Dialogs;
 using System.Collections.Generic;
 using System.Xml;
 namespace AlleVia.Common.LangResImpl

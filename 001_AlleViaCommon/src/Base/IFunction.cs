@@ -1,0 +1,10 @@
+namespace AlleVia.Common.Base
+{
+    /// <summary>
+    /// A runnable function.
+    /// </summary>
+    public interface IFunction<TResult>
+    {
+        TResult Execute();
+    }
+}
