@@ -1,6 +1,6 @@
 using System.Diagnostics;
 using System.Xml.Linq;
-using LangTrace;
+using static AlleVia.Common.LangTrace;
 
 namespace AlleVia.Common.Tracing.Serialization
 {
