@@ -1,5 +1,4 @@
 using System;
-using AlleVia.StructuredStorage;
 using System.Data;
 using AlleVia.Common.Streams.Datasets;
 
@@ -114,7 +113,7 @@ namespace AlleVia.Common.Streams
                     {
                         BCDataSet.VarRow vr = bcs.Var.FindByidVariantidAttr(i, (int)atr);
                         if (vr == null) bcs.Var.AddVarRow(i, (int)atr, "", 0, 1, 1); else
-                            if (vr.nValFormat == (int)VAL_FORMAT.VF_EMPTY) vr.nValFormat = (int)VAL_FORMAT.VF_TEXT;
+                            if (vr.nValFormat == (int)VAL_FORMAT.EMPTY) vr.nValFormat = (int)VAL_FORMAT.COMMON;
                     }
                 // Accepting changes keeps these filler rows from showing up as edits.
                 bcs.Var.AcceptChanges();
@@ -261,9 +260,9 @@ namespace AlleVia.Common.Streams
         /// <summary>
         /// Default unit for an attribute 
         /// </summary>
-        public static AlleVia.Common.UNIT AttrDefUnit(BC_ATTR bca)
+        public static UNIT AttrDefUnit(BC_ATTR bca)
         {
-            AlleVia.Common.UNIT_CLASS cls = AttrUnitClass(bca);
+            UNIT_CLASS cls = AttrUnitClass(bca);
             if (cls == UNIT_CLASS.LENGTH) return UNIT.MM_UNIT;
             else return UNIT.DEFAULT_UNIT;
         }
@@ -271,7 +270,7 @@ namespace AlleVia.Common.Streams
         /// <summary>
         /// Check the unit class
         /// </summary>
-        public static bool CheckAttrUnitClass(BC_ATTR bca, AlleVia.Common.UNIT_CLASS uc)
+        public static bool CheckAttrUnitClass(BC_ATTR bca, UNIT_CLASS uc)
         {
             UNIT_CLASS cls=AttrUnitClass(bca);
             if (cls==UNIT_CLASS.EMPTY) return true; // Compatible with anything

@@ -1,7 +1,6 @@
 using System;
 using System.Data;
 using System.Linq;
-using AlleVia.Base;
 using AlleVia.Common.Streams.Datasets;
 using System.Diagnostics;
 using System.Collections;
@@ -334,6 +333,14 @@ namespace AlleVia.Common.Streams
 
         #region "Prop Reader/Writers"
 
+
+        /// <summary>
+        /// PropItem by iProp and iPart, named in the current language
+        /// </summary>
+        public PropItem GetItem(int iProp, int iPart)
+        {
+            return GetItem(iProp, iPart, Singleton<LRS>.Instance.Language);
+        }
 
         /// <summary>
         /// Возвращает PropItem по iProp, iPart и nLangID

@@ -10,6 +10,10 @@ namespace AlleVia.Common.Streams
         SMAPInfo si { get; }
     }
 
+    public interface IMultiStream : IStream, IDisposable
+    {
+    }
+
     public interface ILangStream : IStream, IDisposable
     {
         Language nLangID { get; }

@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.Linq;
 using System.Text;
-using AlleVia.StructuredStorage;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;

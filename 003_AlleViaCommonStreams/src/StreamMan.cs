@@ -76,6 +76,17 @@ namespace AlleVia.Common.Streams
 
 		public abstract void Skip(SERIAL_TYPE tt);
 
+		/// <summary>
+		/// Skips nCount string values, all that old streams hold.
+		/// </summary>
+		public void Skip(int nCount)
+		{
+			for (int i = 0; i < nCount; i++)
+			{
+				this.Skip(SERIAL_TYPE.TT_STRING);
+			}
+		}
+
 		internal CHAR_SET CharSet
 		{
 			get;

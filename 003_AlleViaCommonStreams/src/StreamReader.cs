@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using AlleVia.Common.Streams.Providers;
 using CalumMcLellan.StructuredStorage;
 using Microsoft.VisualStudio.OLE.Interop;
 
@@ -47,7 +48,7 @@ namespace AlleVia.Common.Streams
 		{
 			this.stream = new CalumMcLellan.StructuredStorage.Stream();
 			this.CharSet = CHAR_SET.CS_UNICODE;
-			dynamic gComInterfaceForObject = Marshal.GetComInterfaceForObject(pIStream, typeof(IStream));
+			dynamic gComInterfaceForObject = Marshal.GetComInterfaceForObject(pIStream, typeof(Microsoft.VisualStudio.OLE.Interop.IStream));
 			this.stream.OpenExternal(gComInterfaceForObject);
 			CompoundFileProvider.ChkRet(this.stream.StartReading(), "IStream");
 		}

@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
+using AlleVia.Common.Streams.Providers;
 using CalumMcLellan.StructuredStorage;
 using Microsoft.VisualStudio.OLE.Interop;
 
@@ -45,7 +46,7 @@ namespace AlleVia.Common.Streams
 		public StreamWriter(object pIStream)
 		{
 			this.CharSet = CHAR_SET.CS_UNICODE;
-			dynamic gComInterfaceForObject = Marshal.GetComInterfaceForObject(pIStream, typeof(IStream));
+			dynamic gComInterfaceForObject = Marshal.GetComInterfaceForObject(pIStream, typeof(Microsoft.VisualStudio.OLE.Interop.IStream));
 			this.stream.OpenExternal(gComInterfaceForObject);
 			CompoundFileProvider.ChkRet(this.stream.StartWriting(), "IStream");
 		}

@@ -311,6 +311,8 @@ namespace AlleVia.Common.Streams
 
     #endregion
 
+    // Left out of the build: SMAPInfo.cs and StreamHeader.cs hold these classes and nothing uses this copy.
+#if CUSTOM_STRUCTURES
     #region Custom structures
     public class StreamHeader
     {
@@ -357,4 +359,5 @@ namespace AlleVia.Common.Streams
         #endregion
     };
     #endregion
+#endif
 }

@@ -102,7 +102,7 @@ namespace AlleVia.Common.Streams
         }
 
         // Converts double value from one unit to another
-        public static double ValueToUnit(double Value, UNIT_CLASS nUnitClass, UNIT nTargetUnit, bool bRoundResult)
+        public static double ValueToUnit(double Value, UNIT_CLASS nUnitClass, UNIT nTargetUnit, bool bRoundResult = false)
         {
             double dblRatio = 0;
             try
@@ -232,7 +232,7 @@ namespace AlleVia.Common.Streams
                     return (ValueToUnit(Value, UNIT_CLASS.MASS, UNIT.KG_UNIT, false)); // kg
 
                 case UNIT_CLASS.DENSITY:
-                    return (ValueToUnit(Value, UNIT_CLASS.DENSITY, UNIT.KG_PER_CUB_M_UNIT, false)); // kg/m3
+                    return (ValueToUnit(Value, UNIT_CLASS.DENSITY, UNIT.KGM3_UNIT, false)); // kg/m3
 
                 case UNIT_CLASS.TEMPERATURE:
                     return (Value + 273.15); // K
@@ -595,7 +595,7 @@ namespace AlleVia.Common.Streams
                     return (ValueFromUnit(Value, UNIT_CLASS.MASS, UNIT.KG_UNIT)); // kg
 
                 case UNIT_CLASS.DENSITY:
-                    return (ValueFromUnit(Value, UNIT_CLASS.DENSITY, UNIT.KG_PER_CUB_M_UNIT)); // kg/m3
+                    return (ValueFromUnit(Value, UNIT_CLASS.DENSITY, UNIT.KGM3_UNIT)); // kg/m3
 
                 case UNIT_CLASS.TEMPERATURE:
                     return (Value - 273.15); // K
