@@ -421,9 +421,9 @@ namespace AlleVia.Common.Streams
                 MyProp.nValSum = nValSum(iProp);
                 for (int i = 1; i <= MyProp.nValSum - 1; i++)
                 {
-                    MyProp.setVal(numVal(iPart, iProp, i), i);
-                    MyProp.setVal(strVal(iPart, iProp, i), i);
-                    MyProp.setValFormat(nValFormat(iPart, iProp, i), i);
+                    MyProp.setVal(numVal(iProp, iPart, i), i);
+                    MyProp.setVal(strVal(iProp, iPart, i), i);
+                    MyProp.setValFormat(nValFormat(iProp, iPart, i), i);
                 }
             }
             return MyProp;
@@ -1056,7 +1056,7 @@ namespace AlleVia.Common.Streams
             try
             {
                 if (iVal == 0)
-                    return strVal(iPart, iProp);
+                    return strVal(iProp, iPart);
                 return this.pds.Val.FindByiPropiPartiVal(iProp, iPart, iVal).strVal;
             }
             catch (Exception ex)
@@ -1094,7 +1094,7 @@ namespace AlleVia.Common.Streams
             try
             {
                 if (iVal == 0)
-                    return numVal(iPart, iProp);
+                    return numVal(iProp, iPart);
                 return this.pds.Val.FindByiPropiPartiVal(iProp, iPart, iVal).numVal;
             }
             catch (Exception ex)
@@ -1146,7 +1146,7 @@ namespace AlleVia.Common.Streams
             try
             {
                 if (iVal == 0)
-                    return nValFormat(iPart, iProp);
+                    return nValFormat(iProp, iPart);
                 return (VAL_FORMAT)(short)this.pds.Val.FindByiPropiPartiVal(iProp, iPart, iVal).nValFormat;
             }
             catch (Exception ex)

@@ -31,14 +31,24 @@ namespace AlleVia.Common.Streams
 		{
 			get
 			{
-				// Reading a property creates an empty row when none exists, so even a getter adds
-				// a row for this part and language.
+				// An empty row when none exists; it is added only when a value is set (rowSet),
+				// so reading adds nothing.
 				System.Data.DataRow dr = si.ids.PartLangInfo.FindByiPartiLangID(iPart, (int)nLangID);
 				if (dr == null)
 				{
-					dr = si.ids.PartLangInfo.AddPartLangInfoRow(iPart, (int)nLangID, "", "", "");
+					dr = si.ids.PartLangInfo.NewRow();
+					dr.ItemArray = new object[] { iPart, (int)nLangID, "", "", "" };
 				}
 				return (Datasets.InfoDataSet.PartLangInfoRow)dr;
+			}
+		}
+		Datasets.InfoDataSet.PartLangInfoRow rowSet
+		{
+			get
+			{
+				Datasets.InfoDataSet.PartLangInfoRow r = row;
+				if (r.RowState == System.Data.DataRowState.Detached) si.ids.PartLangInfo.Rows.Add(r);
+				return r;
 			}
 		}
 		#endregion
@@ -125,13 +135,13 @@ namespace AlleVia.Common.Streams
 			{
 				return row.strPartName;
 			}
-			set { row.strPartName = value; }
+			set { rowSet.strPartName = value; }
 		}
 		// eliminate those beastly strings
 		public string strPartFileName
 		{
 			get { return RepairPath(row.strPartFileName); }
-			set { row.strPartFileName = value; }
+			set { rowSet.strPartFileName = value; }
 		}
 		public string strPartFolder
 		{
@@ -139,7 +149,7 @@ namespace AlleVia.Common.Streams
 			{
 				return RepairPath(row.strPartFolder);
 			}
-			set { row.strPartFolder = value; }
+			set { rowSet.strPartFolder = value; }
 		}
 		/// <summary>
 		/// Row 0 holds the replacement first, then the strings it replaces: "_" takes the place of
@@ -181,14 +191,14 @@ namespace AlleVia.Common.Streams
 			{
 				if (ret_Folder.Length == 0)
 				{
-					ret_Folder = ReplaceAll(SMAPInfo.GetLastCat(si.ms.LH(nLangID).strCatPath), CAT_REPL_FINDS);
+					ret_Folder = ReplaceAll(SMAPInfo.GetLastCat(si.stream.LH(nLangID).strCatPath), CAT_REPL_FINDS);
 				}
 				// With the suffix, "bolt.par" and part version 2.1 become "bolt_v2.1.par"; without
 				// it only the file name is kept, so any folder inside the stored name is dropped.
 				ret_File = AddVersionSuffix
 				  ? string.Format("{0}_v{1}{2}",
 				  Path.GetFileNameWithoutExtension(strPartFileName),
-				  si.ms.SH.strPartVersion,
+				  si.stream.SH.strPartVersion,
 				  Path.GetExtension(strPartFileName))
 				  : Path.GetFileName(strPartFileName);
 			}

@@ -259,12 +259,11 @@ namespace AlleVia.Common.Streams {
 			if (iPart >= nPartCount) {
 				return new PipingItem[0];
 			}
-			// Sized CS count times attribute count plus one, but only the six default attributes
-			// are filled, indexed by the stored attribute count.
+			// Sized CS count times attribute count plus one; every stored attribute of every CS.
 			PropItem[] x = new PropItem[((nCSCount) * (nAttrCount)) + 1];
 			for (int iiCS = 0; iiCS <= nCSCount - 1; iiCS++) {
-				for (int iiAttr = 0; iiAttr <= 5; iiAttr++) {
-					x[iiCS * nAttrCount + iiAttr] = GetItem(iiCS, DefaultAttrName(iiAttr), iPart);
+				for (int iiAttr = 0; iiAttr <= nAttrCount - 1; iiAttr++) {
+					x[iiCS * nAttrCount + iiAttr] = GetItem(iiCS, pps.Attr[iiAttr].strAttr, iPart);
 				}
 			}
 			return x;

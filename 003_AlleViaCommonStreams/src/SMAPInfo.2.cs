@@ -763,8 +763,22 @@ namespace AlleVia.Common.Streams
 			{
 				DataRow r = si.ids.PartInfo.FindByiPart(this.iPart);
 				if (r == null)
-					r = si.ids.PartInfo.AddPartInfoRow(this.m_iPart, 0, Guids.EMPTY_GUID);
+				{
+					// not added before a value is set (rowSet), so reading adds nothing
+					r = si.ids.PartInfo.NewRow();
+					r.ItemArray = new object[] { this.m_iPart, 0, Guids.EMPTY_GUID };
+				}
 				return (InfoDataSet.PartInfoRow)r;
+			}
+		}
+
+		private InfoDataSet.PartInfoRow rowSet
+		{
+			get
+			{
+				InfoDataSet.PartInfoRow r = row;
+				if (r.RowState == DataRowState.Detached) si.ids.PartInfo.Rows.Add(r);
+				return r;
 			}
 		}
 
@@ -806,7 +820,7 @@ namespace AlleVia.Common.Streams
 		public int nPriority
 		{
 			get { return row.nPriority; }
-			set { row.nPriority = value; }
+			set { rowSet.nPriority = value; }
 		}
 
 		/// <summary>
@@ -815,7 +829,7 @@ namespace AlleVia.Common.Streams
 		public string guidPart
 		{
 			get { return row.guidPart; }
-			set { row.guidPart = value; }
+			set { rowSet.guidPart = value; }
 		}
 
 		/// <summary>
@@ -907,8 +921,22 @@ namespace AlleVia.Common.Streams
 			{
 				DataRow r = si.ids.LangInfo.FindByiLangID((int)this.m_nLangID);
 				if (r == null)
-					r = si.ids.LangInfo.AddLangInfoRow((int)this.m_nLangID, "", "");
+				{
+					// not added before a value is set (rowSet), so reading adds nothing
+					r = si.ids.LangInfo.NewRow();
+					r.ItemArray = new object[] { (int)this.m_nLangID, "", "" };
+				}
 				return (InfoDataSet.LangInfoRow)r;
+			}
+		}
+
+		private InfoDataSet.LangInfoRow rowSet
+		{
+			get
+			{
+				InfoDataSet.LangInfoRow r = row;
+				if (r.RowState == DataRowState.Detached) si.ids.LangInfo.Rows.Add(r);
+				return r;
 			}
 		}
 		/// <summary>
@@ -958,7 +986,7 @@ namespace AlleVia.Common.Streams
 			{
 				if (value == null)
 					value = "";
-				row.strCatPath = value;
+				rowSet.strCatPath = value;
 				// Invalidates the split cache; changes made directly to the row bypass this flag
 				// and leave getCatLevels stale.
 				bCatsUpToDate = false;
@@ -1002,7 +1030,7 @@ namespace AlleVia.Common.Streams
 				else
 					return row.strCatSpec;
 			}
-			set { row.strCatSpec = value; }
+			set { rowSet.strCatSpec = value; }
 		}
 
 

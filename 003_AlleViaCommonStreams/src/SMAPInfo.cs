@@ -586,7 +586,7 @@ namespace AlleVia.Common.Streams
             sm.Access(ref m_StreamVersion);
             byte b = (byte)this.nStreamType;
             sm.Access(ref b);
-            nStreamType = (STREAM_TYPE)b;
+            b_nStreamType = b;
             if (this.nStreamType == STREAM_TYPE.EMPTY)
             {
                 throw new StreamCorruptedException("streamtype=EMPTY");

@@ -162,7 +162,7 @@ namespace AlleVia.Common.Streams
 			"GB", "GOST", "BS", "CSN", "ISO",
 			"EN", "NF", "IS", "OENORM", "SN",
 			"PN", "STN", "UNE", "MSZ", "CSA",
-			"KS" };
+			"KS", "CNS", "AS" };
 		/// <summary>
 		/// The enum value indexes NORM_NAMES directly; a value beyond the array raises an exception
 		/// that is caught here, and the enum name is returned.

@@ -79,7 +79,7 @@ namespace AlleVia.Common.Streams
             else // Smaller than 1
             {
                 if (dbl * 10 == 0) return 1;
-                while (dbl <= 0)
+                while (dbl < 0.1)
                 {
                     dbl *= 10; intOut--;
                 }
@@ -402,7 +402,7 @@ namespace AlleVia.Common.Streams
                                     nUnit = UNIT.DEFAULT_UNIT;
                                     nDetectedFormat = VAL_FORMAT.NUMSTR; // number strings are usually composed this way
                                 }
-                                else
+                                else if (nDetectedFormat != VAL_FORMAT.NUMSTR)
                                 {
                                     objNewValue = Value;
                                     nDetectedUnit = UNIT.DEFAULT_UNIT;
@@ -763,15 +763,13 @@ namespace AlleVia.Common.Streams
 
         public static string UnitClassToString(UNIT_CLASS nUnitClass) // translated
         {
-            // The LRS key carries the "uc" prefix. The fallback is the bare enum name, which has
-            // no prefix, so without a translation Substring drops the enum name's first two
-            // characters. A fallback shorter than two characters throws.
-            return Singleton<LRS>.Instance[UC + nUnitClass.ToString(), nUnitClass.ToString()].Substring(UC.Length);           
+            // The LRS key and its fallback carry the "uc" prefix, which is cut off.
+            return Singleton<LRS>.Instance[UC + nUnitClass.ToString(), UC + nUnitClass.ToString()].Substring(UC.Length);           
         }
 
         public static string UnitClassToString(UNIT_CLASS nUnitClass, Language nLangID) // translated
         {
-            return Singleton<LRS>.Instance[UC + nUnitClass.ToString(), nUnitClass.ToString(), nLangID].Substring(UC.Length);
+            return Singleton<LRS>.Instance[UC + nUnitClass.ToString(), UC + nUnitClass.ToString(), nLangID].Substring(UC.Length);
         }
 
 
@@ -1347,13 +1345,13 @@ namespace AlleVia.Common.Streams
         /// </summary>
         private static Dictionary<string, VAR_TYPE> TypeMap = new Dictionary<string, VAR_TYPE>()
         {
-            { Singleton<LRS>.Instance[DT + VAR_TYPE.BOOL.ToString(), "#" + DT + VAR_TYPE.BOOL.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.BOOL },
+            { Singleton<LRS>.Instance[DT + VAR_TYPE.BOOL.ToString(), DT + "#" + VAR_TYPE.BOOL.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.BOOL },
             { VAR_TYPE.BOOL.ToString().ToUpper(), VAR_TYPE.BOOL },
-            { Singleton<LRS>.Instance[DT + VAR_TYPE.DAT.ToString(), "#" + DT + VAR_TYPE.DAT.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.DAT },
+            { Singleton<LRS>.Instance[DT + VAR_TYPE.DAT.ToString(), DT + "#" + VAR_TYPE.DAT.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.DAT },
             { VAR_TYPE.DAT.ToString().ToUpper(), VAR_TYPE.DAT },
-            { Singleton<LRS>.Instance[DT + VAR_TYPE.DBL.ToString(), "#" + DT + VAR_TYPE.DBL.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.DBL },
+            { Singleton<LRS>.Instance[DT + VAR_TYPE.DBL.ToString(), DT + "#" + VAR_TYPE.DBL.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.DBL },
             { VAR_TYPE.DBL.ToString().ToUpper(), VAR_TYPE.DBL },
-            { Singleton<LRS>.Instance[DT + VAR_TYPE.STR.ToString(), "#" + DT + VAR_TYPE.STR.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.STR },
+            { Singleton<LRS>.Instance[DT + VAR_TYPE.STR.ToString(), DT + "#" + VAR_TYPE.STR.ToString()].Substring(DT.Length).ToUpper(), VAR_TYPE.STR },
             { VAR_TYPE.STR.ToString().ToUpper(), VAR_TYPE.STR }
         };
     }
