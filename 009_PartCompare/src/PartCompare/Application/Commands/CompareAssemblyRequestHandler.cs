@@ -127,7 +127,7 @@ namespace PartCompare.Application.Commands
 
             // The workplace part holds the temporary boolean bodies. The result document collects
             // the labelled bodies and is the only one that is kept.
-            using (var workplace = new DocumentFactory(solidEdgeApp, DocumentType.PartDocument).CreateDocument(visible: false)) using (var resultdoc = request.Factory.CreateDocument(visible: false))
+            using (var workplace = new DocumentFactory(solidEdgeApp, DocumentType.PartDocument).CreateDocument(pinned: false)) using (var resultdoc = request.Factory.CreateDocument(pinned: false))
             {
                 // Ordered mode is set on both documents because the copy and boolean features
                 // below are added as ordered features.
@@ -189,7 +189,7 @@ namespace PartCompare.Application.Commands
 
                         // Progress is reported before the work for each key, so the last report
                         // shows Count - 1 of Count.
-                        request.ProgressNotifier?.Report(new CommandProgress(pairedDocPlaneDictionary.Count, counter++, AppConstants.CompareWorkingWithReference));
+                        request.ProgressNotifier?.Report(new CommandProgress(pairedDocPlaneDictionary.Count, counter++, string.Format(AppConstants.CompareWorkingWithReference, PathHelper.GetFilename(request.Settings.ReferenceModel), PathHelper.GetFilename(request.Settings.WorkingModel))));
 
                         //Interrupt compare if the Task has been canceled
                         if (cancellationToken.IsCancellationRequested)
@@ -520,19 +520,19 @@ namespace PartCompare.Application.Commands
                 var refCoordSys = resultdoc.AddCSByMatrix(inputdoc.Matrix);
 
                 resultdoc.Constructions.CopyConstructions.Add(inputdoc.FullName,
-                                                              major: Type.Missing,
-                                                              minor: Type.Missing,
-                                                              revision: Type.Missing,
-                                                              propertyMask: Type.Missing,
-                                                              createLinkedBody: Type.Missing,
-                                                              SourceCoordinateSystem: refCoordSys,
-                                                              TargetCoordinateSystem: Type.Missing,
-                                                              isMirrored: Type.Missing,
-                                                              MirrorPlaneReferenceType: Type.Missing,
-                                                              GeometricVersion: Type.Missing,
-                                                              IDPropagationIndex: Type.Missing,
-                                                              IDPropagationStatus: Type.Missing,
-                                                              createDesignBodyForFacesOutsideVolume: Type.Missing);
+                                                              XScale: Type.Missing,
+                                                              YScale: Type.Missing,
+                                                              ZScale: Type.Missing,
+                                                              MirrorPlane: Type.Missing,
+                                                              FamilyOfPartsMember: Type.Missing,
+                                                              CoordinateSystem: refCoordSys,
+                                                              IncludeDesignBody: Type.Missing,
+                                                              IncludeConstructionSolidBodies: Type.Missing,
+                                                              IncludeConstructionSurfaceBodies: Type.Missing,
+                                                              IncludeConstructionCurveBodies: Type.Missing,
+                                                              NumberOfIncludeBodies: Type.Missing,
+                                                              IncludeBodies: Type.Missing,
+                                                              CopyColors: Type.Missing);
 
                 // Walks the constructions created by this copy, from the newest down to the count
                 // before the copy.
@@ -613,20 +613,20 @@ namespace PartCompare.Application.Commands
             // bodies, kept sorted so the lowest index comes first.
             var bodyBefore = this.GetIndexes(constructions);
 
-            var copyShape = constructions.CopyConstructions.Add(AssemblyFileName: docFullName,
-                                                                major: Type.Missing,
-                                                                minor: Type.Missing,
-                                                                revision: Type.Missing,
-                                                                propertyMask: Type.Missing,
-                                                                createLinkedBody: Type.Missing,
-                                                                SourceCoordinateSystem: coordinates,
-                                                                TargetCoordinateSystem: Type.Missing,
-                                                                isMirrored: Type.Missing,
-                                                                MirrorPlaneReferenceType: Type.Missing,
-                                                                GeometricVersion: Type.Missing,
-                                                                IDPropagationIndex: Type.Missing,
-                                                                IDPropagationStatus: Type.Missing,
-                                                                createDesignBodyForFacesOutsideVolume: Type.Missing);
+            var copyShape = constructions.CopyConstructions.Add(FileName: docFullName,
+                                                                XScale: Type.Missing,
+                                                                YScale: Type.Missing,
+                                                                ZScale: Type.Missing,
+                                                                MirrorPlane: Type.Missing,
+                                                                FamilyOfPartsMember: Type.Missing,
+                                                                CoordinateSystem: coordinates,
+                                                                IncludeDesignBody: Type.Missing,
+                                                                IncludeConstructionSolidBodies: Type.Missing,
+                                                                IncludeConstructionSurfaceBodies: Type.Missing,
+                                                                IncludeConstructionCurveBodies: Type.Missing,
+                                                                NumberOfIncludeBodies: Type.Missing,
+                                                                IncludeBodies: Type.Missing,
+                                                                CopyColors: Type.Missing);
 
             object status = string.Empty;//Warning. Local variable might not be initialized before accessing.
             // Returns null on a failed copy. The caller then fails on Item1.
@@ -707,13 +707,13 @@ namespace PartCompare.Application.Commands
 
             //Perform the subtract
             return subtracts.Add(
-              targetBodiesCount: 1,
-              originalBodies: ref targetBodies,
-              toolBodiesCount: 1,
-              toolBodies: ref toolBodies,
-              SESubtractDirection: ref directions,
-              targetDesignResultBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
-              targetConstructionResultBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption
+              nNumTargets: 1,
+              TargetArray: ref targetBodies,
+              nNumTools: 1,
+              ToolsArray: ref toolBodies,
+              DirectionArray: ref directions,
+              TargetDesignBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
+              TargetConstructionBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption
               );
         }
 
@@ -734,12 +734,12 @@ namespace PartCompare.Application.Commands
 
             //Perform the intersect
             return intersects.Add(
-              targetBodiesCount: 1,
-              originalBodies: ref targetBodies,
-              toolBodiesCount: 1,
-              toolBodies: ref toolBodies,
-              targetDesignResultBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
-              targetConstructionResultBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption
+              nNumTargets: 1,
+              TargetArray: ref targetBodies,
+              nNumTools: 1,
+              ToolsArray: ref toolBodies,
+              TargetDesignBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
+              TargetConstructionBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption
               );
         }
 
@@ -768,12 +768,12 @@ namespace PartCompare.Application.Commands
 
                 //Perform the union
                 coalescedBody = unions.Add(
-                  targetBodiesCount: 1,
-                  originalBodies: ref targetBodies,
-                  toolBodiesCount: tools.Count(),
-                  toolBodies: ref toolBodies,
-                  targetDesignResultBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
-                  targetConstructionResultBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption);
+                  nNumTargets: 1,
+                  TargetArray: ref targetBodies,
+                  nNumTools: tools.Count(),
+                  ToolsArray: ref toolBodies,
+                  TargetDesignBodyOption: SETargetDesignBodyOption.igCreateMultipleDesignBodiesOnNonManifoldOption,
+                  TargetConstructionBodyOption: SETargetConstructionBodyOption.igCreateMultipleConstructionBodiesOnNonManifoldOption);
 
                 object status = string.Empty;//Warning. Local variable might not be initialized before accessing.
                 if (coalescedBody.GetStatusEx(out status) != FeatureStatusConstants.igFeatureOK)

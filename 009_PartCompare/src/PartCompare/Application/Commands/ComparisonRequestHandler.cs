@@ -102,7 +102,7 @@ namespace PartCompare.Application.Commands
             if (BridgeCQRS.CanHandle<DocumentProperties>(comparePropertiesRequest) && !cancellationToken.IsCancellationRequested)
             {
                 // get properties for the reference model
-                progressReporter?.Report(new CommandProgress(AppConstants.MaxComparisonSteps, AppConstants.ComparisonStep5, string.Format(AppConstants.CompareWorkingWithReference, PathHelper.GetFilename(comparePropertiesRequest.DocumentPath))));
+                progressReporter?.Report(new CommandProgress(AppConstants.MaxComparisonSteps, AppConstants.ComparisonStep5, string.Format(AppConstants.CompareWorkingWithReference, PathHelper.GetFilename(request.Settings.ReferenceModel), PathHelper.GetFilename(request.Settings.WorkingModel))));
                 comparisonResult.ReferenceModelProperties = await BridgeCQRS.Send<DocumentProperties>(comparePropertiesRequest, cancellationToken);
             }
 
@@ -118,7 +118,7 @@ namespace PartCompare.Application.Commands
 
             if (BridgeCQRS.CanHandle<DocumentProperties>(comparePropertiesRequest) && !cancellationToken.IsCancellationRequested)
             {
-                progressReporter?.Report(new CommandProgress(AppConstants.MaxComparisonSteps, AppConstants.ComparisonStep6, string.Format(AppConstants.CompareWorkingWithReference, PathHelper.GetFilename(comparePropertiesRequest.DocumentPath))));
+                progressReporter?.Report(new CommandProgress(AppConstants.MaxComparisonSteps, AppConstants.ComparisonStep6, string.Format(AppConstants.CompareWorkingWithReference, PathHelper.GetFilename(request.Settings.ReferenceModel), PathHelper.GetFilename(request.Settings.WorkingModel))));
                 comparisonResult.WorkingModelProperties = await BridgeCQRS.Send<DocumentProperties>(comparePropertiesRequest, cancellationToken);
             }
 

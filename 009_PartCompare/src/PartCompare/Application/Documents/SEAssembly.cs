@@ -25,6 +25,8 @@ namespace PartCompare.Application.Documents
         /// </summary>
         private AssemblyDocument _document { get => (AssemblyDocument)Document; }
 
+        public SEAssembly(SolidEdgeDocument document) : base(document) { }
+
         #region ISEDocument implementation
 
         /// <summary>
@@ -155,8 +157,8 @@ namespace PartCompare.Application.Documents
         /// <param name="tmpAsmPath"></param>
         public static void CopyAssembliesParts(string srcAsmPath, string tmpAsmPath)
         {
-            var srcAsm = DocumentManager.LoadSolidEdgeDocument(srcAsmPath, readOnly: true,
-                createIfMissing: false, visible: false) as AssemblyDocument;
+            var srcAsm = DocumentManager.LoadSolidEdgeDocument(srcAsmPath, pinned: false,
+                hidden: true, bReadOnly: true) as AssemblyDocument;
 
             try
             {
@@ -361,7 +363,7 @@ namespace PartCompare.Application.Documents
 
                 if (!_map.ContainsKey(FullName))
                 {
-                    _core = docFactory.CreateDocument(visible: false);
+                    _core = docFactory.CreateDocument(pinned: false);
 
                     // An assembly without occurrences or bodies gets an empty core, but its path
                     // is still recorded so that Commit can later add it as the single occurrence.
@@ -378,7 +380,7 @@ namespace PartCompare.Application.Documents
                 }
                 else
                 {
-                    _core = docFactory.LoadDocument(_map[FullName], readOnly: false);
+                    _core = docFactory.LoadDocument(_map[FullName], pinned: false);
                 }
                 
             }

@@ -19,10 +19,10 @@ namespace PartCompare.Application.Infrastructure
 
         public RegistrySettingsStorage(string rootSEPath, string settingsPath)
         {
-            using (var seRootKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(rootSEPath, true))
+            using (var seRootKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(rootSEPath))
             {
-                // Opens the settings subkey for writing and creates it if missing; the root key
-                // itself must already exist, otherwise this throws.
+                // Opens the settings subkey for writing and creates it if missing, as the root
+                // key is.
                 _settingsKey = seRootKey.OpenSubKey(settingsPath, true) ??
                           seRootKey.CreateSubKey(settingsPath, true);
                 seRootKey.Flush();

@@ -53,7 +53,7 @@ namespace PartCompare.Application.Reports
 
             _reportDocument = await Task.Factory.StartNew(() =>
             {
-                return DocumentManager.LoadSolidEdgeDocument(newPath, recomputeOnOpen: false, makeVisible: true, readOnly: false);
+                return DocumentManager.LoadSolidEdgeDocument(newPath, pinned: false, hidden: false, bReadOnly: false);
             });
         }
 

@@ -136,10 +136,9 @@ namespace PartCompare.Application.Reports
             }
             finally
             {
-                // This also runs after a failure, when the document may already be gone, so an
-                // exception thrown here can replace the original one.
-                _reportDoc.Activate();
-                _reportDoc.Application.ShowMe();
+                // This also runs after a failure, when no document may have been opened.
+                _reportDoc?.Activate();
+                _reportDoc?.Application.ShowMe();
             }
         }
 
@@ -283,6 +282,19 @@ namespace PartCompare.Application.Reports
             }
             cell.Range.Paste();
             cell.Range.InlineShapes[1].Width = maxWidth;
+        }
+
+        /// <summary>
+        /// A section is the template's bookmark of that name; a required one must be there.
+        /// </summary>
+        private Bookmark GetSection(string sectionName, bool required)
+        {
+            var section = _reportDoc.Bookmarks.OfType<Bookmark>().SingleOrDefault(x => x.Name == sectionName);
+            if (section == null && required)
+            {
+                throw new InvalidOperationException($"The report template has no '{sectionName}' section.");
+            }
+            return section;
         }
 
         private void ClearSection(string sectionName)

@@ -1,0 +1,13 @@
+namespace PartCompare
+{
+    /// <summary>
+    /// Log levels, lowest first.
+    /// </summary>
+    public enum ErrorLevels
+    {
+        Debug,
+        Info,
+        Warning,
+        Error
+    }
+}
