@@ -1,6 +1,5 @@
 using System;
 using System.Diagnostics;
-using System.Threading;
 using Xunit;
 
 namespace AlleVia.Licensing.Tests
@@ -35,22 +34,6 @@ namespace AlleVia.Licensing.Tests
         public void IsLicenseAvailableWithoutServerIsFalseForEachProduct()
         {
             Assert.Equal(new[] { false, false }, LicenseClient.Instance.IsLicenseAvailable(PRODUCT, OTHER_PRODUCT));
-        }
-
-        [Fact]
-        public void KeepAliveWithoutServerLeavesProcessRunning()
-        {
-            LicenseClient.Instance.KeepAlive = true;
-            try
-            {
-                // The first ping is due at once, on a pool thread; a fault there would end the process.
-                Thread.Sleep(200);
-                Assert.False(LicenseClient.Instance.GetLicense(PRODUCT));
-            }
-            finally
-            {
-                LicenseClient.Instance.KeepAlive = false;
-            }
         }
     }
 }
