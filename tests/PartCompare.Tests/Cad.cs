@@ -6,6 +6,10 @@ using PartCompare.Domain.Entities;
 using PartCompare.Domain.Enumerations;
 using PartCompare.Domain.ValueObjects;
 using SolidEdge.Part.Interop;
+using Xunit;
+
+// DocumentManager keeps one application for the process, so the tests run one after another.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace PartCompare.Tests
 {
@@ -16,6 +20,7 @@ namespace PartCompare.Tests
         {
             Folder = Path.Combine(Path.GetTempPath(), "PartCompareTests", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Folder);
+            SolidEdge.StandIn.Application.TemplateFolder = Path.Combine(Folder, "Template");
             App = new SolidEdge.StandIn.Application();
             DocumentManager.Initialise(App);
         }
@@ -44,6 +49,16 @@ namespace PartCompare.Tests
         {
             var doc = App.Documents.Open(part);
             ((SolidEdge.StandIn.Models)((PartDocument)doc).Models).AddBlock("Added", block.Take(3).ToArray(), block.Skip(3).ToArray());
+            doc.Save();
+            doc.Close(false);
+        }
+
+        /// <summary>Sets a property of a saved document.</summary>
+        public void SetProperty(string document, string set, string name, object value)
+        {
+            var doc = App.Documents.Open(document);
+            var properties = (SolidEdge.Framework.Interop.Properties)((SolidEdge.Framework.Interop.PropertySets)doc.Properties).Item(set);
+            ((SolidEdge.Framework.Interop.Property)properties.Item(name)).Value = value;
             doc.Save();
             doc.Close(false);
         }
@@ -78,7 +93,11 @@ namespace PartCompare.Tests
                 DocumentType = type,
                 ReferenceModelCoordinateSystemName = "Base",
                 WorkingModelCoordinateSystemName = "Base",
-                ReportOptions = new ReportOptions()
+                ReportOptions = new ReportOptions
+                {
+                    LinearUnits = SolidEdge.Constant.Interop.UnitOfMeasureLengthReadoutConstants.seLengthMillimeter,
+                    MassUnits = SolidEdge.Constant.Interop.UnitOfMeasureMassReadoutConstants.seMassKilogram
+                }
             };
         }
 
