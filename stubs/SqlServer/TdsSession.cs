@@ -40,6 +40,9 @@ namespace SqlServerStandIn
         private int _packetSize = 4096;
         private byte _packetId;
         private SqlEngine _engine;
+        private string _loginDatabase;
+        private string _loginAttach;
+        private int _loginPacketSize;
 
         // reading position in the current request
         private byte[] _in;
@@ -67,6 +70,7 @@ namespace SqlServerStandIn
                     {
                         case 0x12: PreLogin(); break;
                         case 0x10: if (!Login()) { return; } break;
+                        case 0x11: if (!SspiMessage()) { return; } break;
                         case 0x01: SqlBatch(); break;
                         case 0x03: Rpc(); break;
                         case 0x0E: TransactionManager(); break;
@@ -114,31 +118,80 @@ namespace SqlServerStandIn
 
         private bool Login()
         {
-            int packetSize = BitConverter.ToInt32(_in, 8);
-            string user = LoginString(40);
-            string database = LoginString(68);
-            string attachFile = LoginString(82);
-            bool integrated = (_in[25] & 0x80) != 0;
+            _loginPacketSize = BitConverter.ToInt32(_in, 8);
+            _loginDatabase = LoginString(68);
+            _loginAttach = LoginString(82);
+            if ((_in[25] & 0x80) == 0)
+            {
+                return FinishLogin(LoginString(40));
+            }
+
+            // Integrated Security: the SSPI token goes back and forth before the login completes
+            int length = BitConverter.ToUInt16(_in, 80);
+            if (length == 0xFFFF)
+            {
+                length = BitConverter.ToInt32(_in, 90);
+            }
+            var token = new byte[length];
+            Array.Copy(_in, BitConverter.ToUInt16(_in, 78), token, 0, length);
+            byte[] challenge;
             try
             {
-                if (integrated || string.IsNullOrEmpty(user))
-                {
-                    throw new SqlError(18452, "Login failed. The login is from an untrusted domain and cannot be used with Integrated authentication.", 14);
-                }
-                _engine = new SqlEngine(this, _catalog);
-                _engine.Login(database, attachFile);
+                challenge = Sspi.Challenge(token);
             }
             catch (SqlError e)
             {
-                if (e.Number != 18452)
-                {
-                    WriteError(e.Number, e.Class, e.Message);
-                    e = new SqlError(18456, "Login failed for user '" + user + "'.", 14);
-                }
+                return LoginFailed(e, "");
+            }
+            _out.WriteByte(0xED);
+            WriteUInt16(challenge.Length);
+            _out.Write(challenge);
+            Send();
+            return true;
+        }
+
+        private bool SspiMessage()
+        {
+            string user;
+            try
+            {
+                user = Sspi.User(_in);
+            }
+            catch (SqlError e)
+            {
+                return LoginFailed(e, "");
+            }
+            return FinishLogin(user);
+        }
+
+        private bool LoginFailed(SqlError e, string user)
+        {
+            if (e.Number != 18452 && e.Number != 18456)
+            {
                 WriteError(e.Number, e.Class, e.Message);
-                WriteDone(0xFD, 0x02, 0);
-                Send();
-                return false;
+                e = new SqlError(18456, "Login failed for user '" + user + "'.", 14);
+            }
+            WriteError(e.Number, e.Class, e.Message);
+            WriteDone(0xFD, 0x02, 0);
+            Send();
+            return false;
+        }
+
+        private bool FinishLogin(string user)
+        {
+            int packetSize = _loginPacketSize;
+            try
+            {
+                if (string.IsNullOrEmpty(user))
+                {
+                    throw new SqlError(18456, "Login failed for user ''.", 14);
+                }
+                _engine = new SqlEngine(this, _catalog);
+                _engine.Login(_loginDatabase, _loginAttach);
+            }
+            catch (SqlError e)
+            {
+                return LoginFailed(e, user);
             }
 
             WriteEnvChange(1, _engine.DatabaseName, "master");
