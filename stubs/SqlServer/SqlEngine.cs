@@ -106,6 +106,7 @@ namespace SqlServerStandIn
             conn.CreateFunction("db_id", () => _db.Id, false);
             conn.CreateFunction("db_name", () => _db.Name, false);
             conn.CreateFunction<string, string>("tsql_objname", TSql.ObjectName);
+            conn.CreateFunction<string, string, long?>("charindex", (find, within) => find == null || within == null ? (long?)null : within.IndexOf(find, StringComparison.OrdinalIgnoreCase) + 1);
             _conn = conn;
             _db = db;
             Run("PRAGMA foreign_keys=OFF;"
@@ -114,6 +115,10 @@ namespace SqlServerStandIn
                 + "CREATE TEMP VIEW sys_tables AS SELECT name, rootpage AS object_id, 'U' AS type, 'USER_TABLE' AS type_desc FROM main.sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite_%';"
                 + "CREATE TEMP VIEW sys_objects AS SELECT name, rootpage AS object_id, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type FROM main.sqlite_master WHERE type IN ('table', 'view') AND name NOT LIKE 'sqlite_%';"
                 + "CREATE TEMP VIEW sys_indexes AS SELECT t.rootpage AS object_id, i.name AS name, 'NONCLUSTERED' AS type_desc FROM main.sqlite_master i JOIN main.sqlite_master t ON t.type = 'table' AND t.name = i.tbl_name WHERE i.type = 'index';"
+                + "CREATE TEMP VIEW sys_columns AS SELECT m.rootpage AS object_id, p.name AS name, p.cid + 1 AS column_id FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table' AND m.name NOT LIKE 'sqlite_%';"
+                + "CREATE TEMP VIEW information_schema_columns AS SELECT db_name() AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME, p.cid + 1 AS ORDINAL_POSITION, "
+                + "lower(CASE WHEN instr(p.type, '(') > 0 THEN substr(p.type, 1, instr(p.type, '(') - 1) ELSE p.type END) AS DATA_TYPE, CASE p.\"notnull\" WHEN 0 THEN 'YES' ELSE 'NO' END AS IS_NULLABLE "
+                + "FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table' AND m.name NOT LIKE 'sqlite_%';"
                 + "CREATE TEMP VIEW information_schema_tables AS SELECT db_name() AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name AS TABLE_NAME, CASE type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM main.sqlite_master WHERE type IN ('table', 'view') AND name NOT LIKE 'sqlite_%';");
         }
 

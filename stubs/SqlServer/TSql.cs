@@ -324,6 +324,17 @@ namespace SqlServerStandIn
                         case "RIGHT": t.Add(new Tok(TK.Word, "tsql_right")); break;
                         case "ISNULL": t.Add(new Tok(TK.Word, "ifnull")); break;
                         case "DATALENGTH": t.Add(new Tok(TK.Word, "length")); break;
+                        case "CONVERT":
+                            int end = Close(src, i + 1);
+                            int typeEnd = TopLevelComma(src, i + 2, end);
+                            int styleAt = TopLevelComma(src, typeEnd + 1, end);
+                            t.AddRange(Lex("CAST("));
+                            t.AddRange(Translate(src.GetRange(typeEnd + 1, styleAt - typeEnd - 1), ctx, parameters));
+                            t.Add(new Tok(TK.Word, "AS"));
+                            t.AddRange(Translate(src.GetRange(i + 2, typeEnd - i - 2), ctx, parameters));
+                            t.Add(new Tok(TK.Op, ")"));
+                            i = end;
+                            break;
                         case "COUNT_BIG": t.Add(new Tok(TK.Word, "count")); break;
                         case "OBJECT_ID":
                             int close = Close(src, i + 1);
@@ -356,6 +367,18 @@ namespace SqlServerStandIn
                 t = UpdateFrom(t);
             }
             return t;
+        }
+
+        private static int TopLevelComma(List<Tok> t, int from, int end)
+        {
+            int depth = 0;
+            for (int i = from; i < end; i++)
+            {
+                if (t[i].IsOp("(")) { depth++; }
+                else if (t[i].IsOp(")")) { depth--; }
+                else if (depth == 0 && t[i].IsOp(",")) { return i; }
+            }
+            return end;
         }
 
         private static IEnumerable<Tok> SysView(string view, string database, SqlEngine ctx)
