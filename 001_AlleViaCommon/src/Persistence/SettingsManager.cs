@@ -387,7 +387,7 @@ namespace AlleVia.Common.Persistence
                 SettingsPropertyValue prop1 = new SettingsPropertyValue(prop);
                 if (serializeAs == SettingsSerializeAs.ProviderSpecific) prop1.SerializedValue = value;
                 else prop1.PropertyValue = value;
-                prop1.IsDirty = true;
+                prop1.IsDirty = serializeAs != SettingsSerializeAs.ProviderSpecific;
                 PropertyValues.Add(prop1);
 
             }
@@ -413,7 +413,9 @@ namespace AlleVia.Common.Persistence
             SettingsPropertyValue prop1 = new SettingsPropertyValue(prop);
             if (serializeAs == SettingsSerializeAs.ProviderSpecific) prop1.SerializedValue = value;
             else prop1.PropertyValue = value;
-            prop1.IsDirty = true;
+            // Mono serializes a dirty value again from PropertyValue, which would drop a
+            // ProviderSpecific node; the provider writes every value, dirty or not.
+            prop1.IsDirty = serializeAs != SettingsSerializeAs.ProviderSpecific;
 
             return prop1;
         }
