@@ -11,18 +11,29 @@ using Microsoft.Data.Sqlite;
 
 namespace SqlServerStandIn
 {
+    /// <summary>Where a result column comes from (for identity flags and browse-mode key information).</summary>
+    internal sealed class Origin
+    {
+        public bool Base;
+        public bool Identity;
+        public bool Key;
+        public string Table;
+        public string Column;
+    }
+
     internal sealed class SqlEngine : IDisposable
     {
         private static long s_transactions;
 
         private readonly TdsSession _tds;
         private readonly Catalog _catalog;
-        private readonly Dictionary<string, bool[]> _baseColumns = new Dictionary<string, bool[]>();
+        private readonly Dictionary<string, Origin[]> _origins = new Dictionary<string, Origin[]>();
         private SqliteConnection _conn;
         private Catalog.Database _db;
         private Catalog.Database _loginDb;
         private long _transaction;
         private bool _fmtOnly;
+        private bool _browse;
         private string _bulkTable;
         private byte _doneToken = 0xFD;
 
@@ -76,6 +87,7 @@ namespace SqlServerStandIn
                 _transaction = 0;
             }
             _fmtOnly = false;
+            _browse = false;
             if (_db != _loginDb && _catalog.Find(_loginDb.Name) != null)
             {
                 Use(_loginDb);
@@ -244,6 +256,10 @@ namespace SqlServerStandIn
                     if (s.Count > 2 && s[1].Is("FMTONLY"))
                     {
                         _fmtOnly = s[2].Is("ON");
+                    }
+                    else if (s.Count > 2 && s[1].Is("NO_BROWSETABLE"))
+                    {
+                        _browse = s[2].Is("ON");
                     }
                     break;
                 case "IF":
@@ -572,28 +588,36 @@ namespace SqlServerStandIn
                 }
 
                 bool hasRow = !_fmtOnly && reader.Read();
-                bool[] isBase = null;
-                DataTable schema = null;
-                if (_fmtOnly || !_baseColumns.TryGetValue(cmd.CommandText, out isBase))
+                if (!_origins.TryGetValue(cmd.CommandText, out Origin[] origins))
                 {
-                    schema = reader.GetSchemaTable();
-                    isBase = schema.Rows.Cast<DataRow>().Select(r => !(r["IsAutoIncrement"] is DBNull)).ToArray();
-                    _baseColumns[cmd.CommandText] = isBase;
+                    origins = reader.GetSchemaTable().Rows.Cast<DataRow>().Select(r => new Origin
+                    {
+                        Base = !(r["IsAutoIncrement"] is DBNull),
+                        Identity = r["IsAutoIncrement"] is bool b && b,
+                        Key = r["IsKey"] is bool k && k,
+                        Table = r["BaseTableName"] as string,
+                        Column = r["BaseColumnName"] as string,
+                    }).ToArray();
+                    _origins[cmd.CommandText] = origins;
                 }
                 var columns = new List<Column>();
                 for (int i = 0; i < reader.FieldCount; i++)
                 {
                     string declared = reader.GetDataTypeName(i);
                     string name = reader.GetName(i);
-                    bool plain = isBase[i] || !new[] { "INTEGER", "REAL", "TEXT", "BLOB" }.Contains(declared, StringComparer.OrdinalIgnoreCase);
+                    bool plain = origins[i].Base || !new[] { "INTEGER", "REAL", "TEXT", "BLOB" }.Contains(declared, StringComparer.OrdinalIgnoreCase);
                     ColKind kind = plain ? FromDeclared(declared) : hasRow ? FromValue(reader.GetValue(i)) : FromDeclared(declared == "BLOB" ? "TEXT" : declared);
-                    if (!isBase[i] && !System.Text.RegularExpressions.Regex.IsMatch(name, "^[A-Za-z_][A-Za-z0-9_ ]*$"))
+                    if (!origins[i].Base && !System.Text.RegularExpressions.Regex.IsMatch(name, "^[A-Za-z_][A-Za-z0-9_ ]*$"))
                     {
                         name = ""; // an expression without a name, as SQL Server sends it
                     }
-                    columns.Add(new Column { Name = name, Kind = kind, Identity = schema != null && isBase[i] && (bool)schema.Rows[i]["IsAutoIncrement"] });
+                    columns.Add(new Column { Name = name, Kind = kind, Identity = origins[i].Identity });
                 }
                 _tds.WriteColumns(columns);
+                if (_browse)
+                {
+                    _tds.WriteBrowseInfo(columns, origins);
+                }
                 long rows = 0;
                 if (hasRow)
                 {

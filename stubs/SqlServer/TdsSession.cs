@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Net.Sockets;
 using System.Text;
 
@@ -406,7 +407,7 @@ namespace SqlServerStandIn
             foreach (Column c in columns)
             {
                 WriteInt32(0);
-                WriteUInt16(c.Identity ? 0x11 : 0x05); // nullable, read/write or identity
+                WriteUInt16(c.Identity ? 0x11 : 0x09); // nullable; identity (read-only) or updatable (unknown)
                 switch (c.Kind)
                 {
                     case ColKind.Int: _out.WriteByte(0x26); _out.WriteByte(4); break;
@@ -423,6 +424,40 @@ namespace SqlServerStandIn
                 }
                 WriteBVarChar(c.Name ?? "");
             }
+        }
+
+        /// <summary>TABNAME and COLINFO (browse mode, CommandBehavior.KeyInfo): base tables, base columns and keys.</summary>
+        public void WriteBrowseInfo(IList<Column> columns, Origin[] origins)
+        {
+            var tables = origins.Where(o => o.Table != null).Select(o => o.Table).Distinct(StringComparer.OrdinalIgnoreCase).ToList();
+            var names = new MemoryStream();
+            foreach (string table in tables)
+            {
+                names.WriteByte(1);
+                names.Write(BitConverter.GetBytes((short)table.Length));
+                names.Write(Encoding.Unicode.GetBytes(table));
+            }
+            _out.WriteByte(0xA4);
+            WriteUInt16((int)names.Length);
+            names.WriteTo(_out);
+
+            var info = new MemoryStream();
+            for (int i = 0; i < columns.Count; i++)
+            {
+                Origin o = origins[i];
+                bool different = o.Column != null && o.Column != columns[i].Name;
+                info.WriteByte((byte)(i + 1));
+                info.WriteByte((byte)(o.Table == null ? 0 : tables.FindIndex(t => t.Equals(o.Table, StringComparison.OrdinalIgnoreCase)) + 1));
+                info.WriteByte((byte)((o.Table == null ? 0x04 : 0) | (o.Key ? 0x08 : 0) | (different ? 0x20 : 0)));
+                if (different)
+                {
+                    info.WriteByte((byte)o.Column.Length);
+                    info.Write(Encoding.Unicode.GetBytes(o.Column));
+                }
+            }
+            _out.WriteByte(0xA5);
+            WriteUInt16((int)info.Length);
+            info.WriteTo(_out);
         }
 
         /// <summary>One ROW token; values are what SQLite gives (long, double, string, byte[], null).</summary>
