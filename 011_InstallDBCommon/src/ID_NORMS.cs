@@ -3,9 +3,9 @@ using System;
 namespace InstallDBCommon
 {
   /// <summary>
-  /// Obsolete with error set to true, so any use of this enum fails to compile.
+  /// Obsolete as a warning: the loader still reads the norm arguments by these names.
   /// </summary>
-  [Obsolete("Could be useful in the futur (small code)->Used to migrate code of view.xml->of part. Should not be never used.",true)]
+  [Obsolete("Could be useful in the futur (small code)->Used to migrate code of view.xml->of part. Should not be never used.")]
   public enum ID_NORMS
   {
     ANSI = 1,
