@@ -29,19 +29,19 @@ Namespace Base
 
     ''' <summary>The attributes of a document row (not its properties).</summary>
     Public Enum DOCATTRIB
-        ID_Doc = 0
-        ID_KATEG = 1
-        FILEPATH = 2
-        DOCPATH = 3
-        SourceFilepath = 4
-        LinkFN = 5
-        GUID = 6
-        VERS = 7
-        DOCC_REVISION = 8
-        DOCC_STATUS = 9
-        DOCC_PARTNAME = 10
-        DOCC_PRIORITY = 11
+        FILEPATH = 0
+        DOCC_PARTNAME = 1
+        ID_Doc = 2
+        SourceFilepath = 3
+        DOCC_REVISION = 4
+        VERS = 5
+        DOCC_STATUS = 6
+        DOCC_PRIORITY = 7
+        ID_KATEG = 8
+        GUID = 9
+        DOCPATH = 11
         DOCC_FORMAT = 12
+        LinkFN = 13
         DOCC_FILEPATH = FILEPATH
         DOCC_VER = VERS
     End Enum

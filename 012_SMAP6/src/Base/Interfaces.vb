@@ -25,6 +25,7 @@ Namespace Base
     End Interface
 
     Public Interface I_DocArray
+        Inherits IEnumerable
         Sub Add(ByVal value As I_Document)
         Sub Clear()
         Function getNew() As I_Document
@@ -35,10 +36,10 @@ Namespace Base
         Function Contains(ByVal ID As Integer) As Boolean
         Function Contains(ByVal FilePath As String) As Boolean
         ReadOnly Property Count() As Integer
-        Function GetEnumerator() As IEnumerator
     End Interface
 
     Public Interface I_DocEnumerable
+        Inherits IEnumerable
         ReadOnly Property Item(ByVal id As Integer) As I_Document
         ReadOnly Property Item(ByVal Filepath As String) As I_Document
     End Interface
@@ -103,6 +104,7 @@ Namespace Base
 
     ''' <summary>A property definition.</summary>
     Public Interface I_Property
+        Inherits I_PropertyLang
         Function getNew() As I_Property
         Property GUIDProp As String
         Property ID As Integer
@@ -202,6 +204,7 @@ Namespace Base
     End Interface
 
     Public Interface I_ReportableUpdate
+        Inherits I_Reportable
         Sub Upload(DT As DataTable)
     End Interface
 
@@ -216,7 +219,6 @@ Namespace Base
     End Interface
 
     Public Interface I_DynamicReport
-        Sub UpdateDS()
         Property Datasource() As I_ReportableUpdate
         Sub UpdateSource()
     End Interface

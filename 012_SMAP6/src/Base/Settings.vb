@@ -168,7 +168,10 @@ Namespace Base
                 Return LOAD_SETTINGS_RESULT.SMAPFolderError
             End If
             SMAPFolder = folder
-            If Not FileServer.FileExists(IniFilePath) Then Return LOAD_SETTINGS_RESULT.ERR_LOADING
+            If Not FileServer.FileExists(IniFilePath) Then
+                ReadIni(Nothing)
+                Return LOAD_SETTINGS_RESULT.ERR_LOADING
+            End If
             Try
                 ReadIni(IniFilePath)
             Catch ex As Exception
@@ -263,75 +266,79 @@ Namespace Base
             Return l
         End Function
 
+        ''' <summary>The values a settings file that lacks them gives (the initial ones).</summary>
+        Private Shared ReadOnly DEFAULTS As List(Of KeyValuePair(Of String, String)) = ToPairs()
+
+        ''' <summary>Sets every value from the file; a value the file lacks (or no file) gives its default.</summary>
         Private Shared Sub ReadIni(path As String)
             Dim d As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-            For Each line As String In IO.File.ReadAllLines(path, System.Text.Encoding.UTF8)
-                Dim i As Integer = line.IndexOf("="c)
-                If i > 0 Then d(line.Substring(0, i).Trim) = line.Substring(i + 1)
+            For Each kv As KeyValuePair(Of String, String) In DEFAULTS
+                d(kv.Key) = kv.Value
             Next
-            Dim s = Function(k As String, def As String) If(d.ContainsKey(k), d(k), def)
-            Dim n = Function(k As String, def As Integer) If(d.ContainsKey(k) AndAlso IsNumeric(d(k)), CInt(d(k)), def)
-            Dim b = Function(k As String, def As Boolean) If(d.ContainsKey(k), d(k).Equals("True", StringComparison.OrdinalIgnoreCase), def)
-            VerzionSAC = n("VerzionSAC", 0)
-            StandardFolder = s("StandardFolder", StandardFolder)
-            WorkingFolder = s("WorkingFolder", WorkingFolder)
-            WorkingFolderManage = s("WorkingFolderManage", WorkingFolderManage)
-            GenFolder = s("GenFolder", GenFolder)
-            GenFolderManage = s("GenFolderManage", GenFolderManage)
-            HTMLFolder = s("HTMLFolder", HTMLFolder)
-            DBServer = s("DBServer", DBServer)
-            DBName = s("DBName", DBName)
-            DBServerUser = s("DBServerUser", DBServerUser)
-            DBServerPwd = s("DBServerPwd", DBServerPwd)
-            OldDBName = s("OldDBName", OldDBName)
-            IsLocalDBServer = b("IsLocalDBServer", IsLocalDBServer)
-            DBType = s("DBType", DBType)
-            UGSAppDBName = s("UGSAppDBName", UGSAppDBName)
-            GUIDServer = s("GUIDServer", GUIDServer)
-            GUIDDBName = s("GUIDDBName", GUIDDBName)
-            GUIDUserName = s("GUIDUserName", GUIDUserName)
-            GUIDDBType = CType(n("GUIDDBType", GUIDDBType), GUID_DB)
-            GUIDAuthorityMode = CType(n("GUIDAuthorityMode", GUIDAuthorityMode), GUID_AUTHORITY)
-            Firm = s("Firm", Firm)
-            TargetPlatform = CType(n("TargetPlatform", TargetPlatform), eTargetPlatform)
-            WritePartNameIn = CType(n("WritePartNameIn", WritePartNameIn), eWritePartNameIn)
-            WritePartNameInStandard = n("WritePartNameInStandard", WritePartNameInStandard)
-            WritePartNameInCustom = s("WritePartNameInCustom", WritePartNameInCustom)
-            DisplayPartNameFrom = CType(n("DisplayPartNameFrom", DisplayPartNameFrom), eDisplayPartNameFrom)
-            DisplayPartNameFromStandard = n("DisplayPartNameFromStandard", DisplayPartNameFromStandard)
-            DisplayPartNameFromCustom = s("DisplayPartNameFromCustom", DisplayPartNameFromCustom)
-            UseBeforePlace = b("UseBeforePlace", UseBeforePlace)
-            OverwritePartsMode = CType(n("OverwritePartsMode", OverwritePartsMode), eOverwritePartsMode)
-            PlaceToDraftMode = CType(n("PlaceToDraftMode", PlaceToDraftMode), ePlaceToDraftMode)
-            UseHTML = b("UseHTML", UseHTML)
-            CopyToWorkingFolder = b("CopyToWorkingFolder", CopyToWorkingFolder)
-            AccessCopyToWorkingFolder = b("AccessCopyToWorkingFolder", AccessCopyToWorkingFolder)
-            ReadOnlyAfterGenerate = b("ReadOnlyAfterGenerate", ReadOnlyAfterGenerate)
-            AddVersion = b("AddVersion", AddVersion)
-            SeparatorPrefix = s("SeparatorPrefix", SeparatorPrefix)
-            SeparatorSuffix = s("SeparatorSuffix", SeparatorSuffix)
-            PFA = b("PFA", PFA)
-            AllowUserChangeDisplayResult = b("AllowUserChangeDisplayResult", AllowUserChangeDisplayResult)
-            AllowUserChangeProperties = b("AllowUserChangeProperties", AllowUserChangeProperties)
-            ItemTypeTC = s("ItemTypeTC", ItemTypeTC)
-            ItemIDPatternTC = s("ItemIDPatternTC", ItemIDPatternTC)
-            RevisionPatternTC = s("RevisionPatternTC", RevisionPatternTC)
-            ContentTypePartIXT = s("ContentTypePartIXT", ContentTypePartIXT)
-            ContentTypeRevIXT = s("ContentTypeRevIXT", ContentTypeRevIXT)
-            ContentTypeDocIXT = s("ContentTypeDocIXT", ContentTypeDocIXT)
-            DefaultLanguage = CType(n("DefaultLanguage", DefaultLanguage), Language)
-            If d.ContainsKey("SupportedLanguages") AndAlso d("SupportedLanguages").Length > 0 Then
-                SupportedLanguages = d("SupportedLanguages").Split(","c).Select(Function(x) CType(CInt(x), Language)).ToList
+            d("VerzionSAC") = "0"
+            If path IsNot Nothing Then
+                For Each line As String In IO.File.ReadAllLines(path, System.Text.Encoding.UTF8)
+                    Dim i As Integer = line.IndexOf("="c)
+                    If i > 0 Then d(line.Substring(0, i).Trim) = line.Substring(i + 1)
+                Next
             End If
-            If d.ContainsKey("ReviewAliases") Then
-                ReviewAliases = New Collection
-                If d("ReviewAliases").Length > 0 Then
-                    For Each a As String In d("ReviewAliases").Split("|"c)
-                        ReviewAliases.Add(a)
-                    Next
-                End If
-            End If
-            If d.ContainsKey("VersionToCheck") Then VersionToCheck = New SmapVersion(d("VersionToCheck"))
+            Dim s = Function(k As String) d(k)
+            Dim n = Function(k As String) If(IsNumeric(d(k)), CInt(d(k)), 0)
+            Dim b = Function(k As String) d(k).Equals("True", StringComparison.OrdinalIgnoreCase)
+            VerzionSAC = n("VerzionSAC")
+            StandardFolder = s("StandardFolder")
+            WorkingFolder = s("WorkingFolder")
+            WorkingFolderManage = s("WorkingFolderManage")
+            GenFolder = s("GenFolder")
+            GenFolderManage = s("GenFolderManage")
+            HTMLFolder = s("HTMLFolder")
+            DBServer = s("DBServer")
+            DBName = s("DBName")
+            DBServerUser = s("DBServerUser")
+            DBServerPwd = s("DBServerPwd")
+            OldDBName = s("OldDBName")
+            IsLocalDBServer = b("IsLocalDBServer")
+            DBType = s("DBType")
+            UGSAppDBName = s("UGSAppDBName")
+            GUIDServer = s("GUIDServer")
+            GUIDDBName = s("GUIDDBName")
+            GUIDUserName = s("GUIDUserName")
+            GUIDDBType = CType(n("GUIDDBType"), GUID_DB)
+            GUIDAuthorityMode = CType(n("GUIDAuthorityMode"), GUID_AUTHORITY)
+            Firm = s("Firm")
+            TargetPlatform = CType(n("TargetPlatform"), eTargetPlatform)
+            WritePartNameIn = CType(n("WritePartNameIn"), eWritePartNameIn)
+            WritePartNameInStandard = n("WritePartNameInStandard")
+            WritePartNameInCustom = s("WritePartNameInCustom")
+            DisplayPartNameFrom = CType(n("DisplayPartNameFrom"), eDisplayPartNameFrom)
+            DisplayPartNameFromStandard = n("DisplayPartNameFromStandard")
+            DisplayPartNameFromCustom = s("DisplayPartNameFromCustom")
+            UseBeforePlace = b("UseBeforePlace")
+            OverwritePartsMode = CType(n("OverwritePartsMode"), eOverwritePartsMode)
+            PlaceToDraftMode = CType(n("PlaceToDraftMode"), ePlaceToDraftMode)
+            UseHTML = b("UseHTML")
+            CopyToWorkingFolder = b("CopyToWorkingFolder")
+            AccessCopyToWorkingFolder = b("AccessCopyToWorkingFolder")
+            ReadOnlyAfterGenerate = b("ReadOnlyAfterGenerate")
+            AddVersion = b("AddVersion")
+            SeparatorPrefix = s("SeparatorPrefix")
+            SeparatorSuffix = s("SeparatorSuffix")
+            PFA = b("PFA")
+            AllowUserChangeDisplayResult = b("AllowUserChangeDisplayResult")
+            AllowUserChangeProperties = b("AllowUserChangeProperties")
+            ItemTypeTC = s("ItemTypeTC")
+            ItemIDPatternTC = s("ItemIDPatternTC")
+            RevisionPatternTC = s("RevisionPatternTC")
+            ContentTypePartIXT = s("ContentTypePartIXT")
+            ContentTypeRevIXT = s("ContentTypeRevIXT")
+            ContentTypeDocIXT = s("ContentTypeDocIXT")
+            DefaultLanguage = CType(n("DefaultLanguage"), Language)
+            SupportedLanguages = d("SupportedLanguages").Split({","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) CType(CInt(x), Language)).ToList
+            ReviewAliases = New Collection
+            For Each a As String In d("ReviewAliases").Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                ReviewAliases.Add(a)
+            Next
+            VersionToCheck = New SmapVersion(d("VersionToCheck"))
         End Sub
 
         Private Shared Function CanWrite(folder As String) As Boolean
