@@ -117,4 +117,35 @@ Public Class DBTests
         Assert.True(Administrative.IsLocalServer("(localdb)\MSSQLLocalDB", "", ""))
         Assert.False(Administrative.IsLocalServer("(localdb)\MSSQLLocalDB", "sa", "smap"))
     End Sub
+    <Fact>
+    Public Sub ProcessFilter_FindsTheDocumentsOfAPropertyTermAndADocumentTerm()
+        Dim ids As New List(Of Integer)
+        For Each spec In {({"C:\flt\n1.par", "Steel", "1"}), ({"C:\flt\n2.par", "Brass", "1"}), ({"C:\flt\n3.par", "Steel", "2"})}
+            Dim d As New TestDoc(spec(0), "{FLT" & ids.Count & "}", 1, "Nut")
+            d.Val(DOCATTRIB.DOCC_PRIORITY) = CInt(spec(2))
+            DBDoc.WriteDoc(d)
+            ids.Add(CInt(d.Val(DOCATTRIB.ID_Doc)))
+            DBProp.WriteVal(ids.Last, Twin(9, spec(1), 0))
+        Next
+        Dim f As New DBFilter
+        f.Add(New FilterTerm From {New FilterClause(9, AlleVia.Common.Streams.PROP_CLASS.STANDARD, Comparation.Equal, "Steel")})
+        f.DocTerm = New DocDNFTerm From {New DocClause(DOCATTRIB.DOCC_PRIORITY, Comparation.Equal, 1), New DocClause(DOCATTRIB.FILEPATH, Comparation.like, "C:\flt\%")}
+        Dim table As String = DBDoc.ProcessFilter(f)
+        Assert.NotEqual("", table)
+        Assert.Equal({ids(0)}, Query("SELECT id_doc FROM " & table).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray)
+        Administrative.DropTempTable(table)
+        Dim log As New MemoryLogMan
+        SharedLogBase.lm = log
+        Assert.False(Administrative.RunSQLQuery("SELECT id_doc FROM " & table, Nothing))
+        Assert.Equal(1, log.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Gener_Get_MaxName_GivesTheHighestNameOfTheTemplate()
+        Assert.Equal("#", DBDoc.Gener_Get_MaxName("GEN??", "GEN00"))
+        For Each n In {"GEN07.par", "GEN12.par", "GENX.par", "OTHER99.par"}
+            DBDoc.WriteDoc(New TestDoc("C:\gen\" & n, "{" & n & "}", 1, n))
+        Next
+        Assert.Equal("GEN12.par", DBDoc.Gener_Get_MaxName("GEN??", "GEN00"))
+    End Sub
 End Class

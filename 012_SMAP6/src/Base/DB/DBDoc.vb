@@ -3,7 +3,7 @@ Imports AlleVia.Common
 
 Namespace Base.DB
     ''' <summary>Document records (Documents, lngDoc, links) in the database.</summary>
-    Public NotInheritable Class DBDoc
+    Partial Public NotInheritable Class DBDoc
         Public Shared Event DocumentRemoved(ByVal id_doc As Integer)
         Public Shared Event DocumentUpdated(ByVal D As I_SMAPDocument)
         Public Shared Event DocumentAdded(ByVal D As I_SMAPDocument)
