@@ -395,7 +395,8 @@ Namespace Base.Cad
             Dim setName As String = Nothing
             If Not bOnlySupported OrElse pm.IsClassSupported(PROP_CLASS.STANDARD) Then
                 For Each f As FILE_ID In FileIDs()
-                    Dim v As String = ReadProp(d, setName, StdLocation(f, setName))
+                    Dim name As String = StdLocation(f, setName)
+                    Dim v As String = ReadProp(d, setName, name)
                     If v IsNot Nothing Then o.NewStd(f, v)
                 Next
             End If
