@@ -17,8 +17,29 @@ Module modMain
     Friend Const CONTENT_TYPE_REV_DEF As String = "Part-Revision"
     Friend Const CONTENT_TYPE_DOC_DEF As String = "SESP-Document"
 
+    ''' <summary>
+    ''' The bits of the SaveSettings result, one per fault.
+    ''' </summary>
+    Friend Const TW_SMAP_FOLDER_ERROR As Integer = 2
+    Friend Const TW_DB_DS_ERROR As Integer = 4
+    Friend Const TW_DB_DS_URL_ERROR As Integer = 8
+    Friend Const TW_REGISTRY_ERROR As Integer = 16
+    Friend Const TW_WORK_FOLDER_ERROR As Integer = 64
+    Friend Const TW_STD_FOLDER_ERROR As Integer = 128
+    Friend Const TW_DIFFERENT_FOLDERS_ERROR As Integer = 4096
+    Friend Const TW_SMAP_FOLDER_LONG_PATH_ERROR As Integer = 16384
+    Friend Const TW_SMAP_FOLDER_INVALID_CHARS_ERROR As Integer = 32768
+    Friend Const TW_WORK_FOLDER_LONG_PATH_ERROR As Integer = 65536
+    Friend Const TW_WORK_FOLDER_INVALID_CHARS_ERROR As Integer = 131072
+    Friend Const TW_STD_FOLDER_LONG_PATH_ERROR As Integer = 262144
+    Friend Const TW_STD_FOLDER_INVALID_CHARS_ERROR As Integer = 524288
+    Friend Const TW_DB_DS_ACCESS_ERROR As Integer = 1048576
+    Friend Const TW_GEN_FOLDER_LONG_PATH_ERROR As Integer = 2097152
+    Friend Const TW_GEN_FOLDER_INVALID_CHARS_ERROR As Integer = 4194304
+    Friend Const TW_GEN_FOLDER_ERROR As Integer = 8388608
+
     Friend errDBText As String
-    Private LicClient As Licensing.LicenseClient
+    Private LicClient As New Base.Licensing.LicenseClient
     Private _Firm As String
     Private _DisplayedPartName As String
     Private _UseBeforePlace As Boolean = False
@@ -303,7 +324,6 @@ Module modMain
         ' The SMAP folder is stored here, before the database step, so it is already saved through
         ' the license client even when the database prompt is later cancelled.
         Settings.SMAPFolder = _SMAPFolder
-        ' LicClient is created only in LoadSettings, so LoadSettings must run before SaveSettings.
         LicClient.SMAPFolder = _SMAPFolder
         LicClient.SaveSMAPFolder()
 
@@ -786,7 +806,7 @@ Module modMain
         Dim newSettings As Settings
 
         ' A new client is made on each call, and SaveSettings uses it.
-        LicClient = New Licensing.LicenseClient
+        LicClient = New Base.Licensing.LicenseClient
 
         lRet = 0
 
