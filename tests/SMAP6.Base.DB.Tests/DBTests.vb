@@ -43,7 +43,7 @@ Public Class DBTests
 
     <Fact>
     Public Sub DBDoc_WritesReadsUpdatesAndDeletesADocument()
-        Dim doc As New TestDoc("C:\parts\bolt_m8.par", "{B0L7}", 3, "Bolt M8")
+        Dim doc As New TestDoc("C:\parts\bolt_m8.par", "{B0L7}", 3, "Bolt M8") With {.VariantID = 2}
         DBDoc.WriteDoc(doc)
         Dim id As Integer = CInt(doc.Val(DOCATTRIB.ID_Doc))
         Assert.True(id > 0)
@@ -56,6 +56,7 @@ Public Class DBTests
         Assert.Equal("Bolt M8", back.Val(DOCATTRIB.DOCC_PARTNAME))
         Assert.Equal("{B0L7}", back.GUIDVer.GUID)
         Assert.Equal(3, back.GUIDVer.Version.ToInteger)
+        Assert.Equal(2, back.VariantID)
         Assert.Equal(id, DBDoc.Get_DocID_By_GUIDVer(New GUIDVer("{B0L7}", 3)))
         Assert.Equal(-1, DBDoc.Get_DocID_By_GUIDVer("{B0L7}", 4))
 

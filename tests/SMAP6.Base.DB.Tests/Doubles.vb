@@ -5,6 +5,7 @@ Imports SMAP6.Base
 Friend Class TestDoc
     Implements I_DocDisplay
     Private ReadOnly m_Vals As New Dictionary(Of DOCATTRIB, Object)
+    Public Property VariantID As Integer = -1
 
     Public Sub New(ByVal path As String, ByVal guid As String, ByVal version As Integer, ByVal partname As String, Optional ByVal id_cat As Integer = -1)
         Val(DOCATTRIB.ID_Doc) = -1

@@ -83,6 +83,8 @@ Namespace Base.DB
             If dt.Rows.Count = 0 Then Return False
             Dim r As DataRow = dt.Rows(0)
             doc.Val(DOCATTRIB.ID_Doc) = CInt(r("id_doc"))
+            ' the variant (position in the part's SMAP stream) is a member of the database document only
+            If r("ivariant") IsNot DBNull.Value Then CObj(doc).VariantID = CInt(r("ivariant"))
             For Each a As DOCATTRIB In attribs.Distinct
                 Dim v As Object = r(Column(a).Substring(2))
                 If v IsNot DBNull.Value AndAlso a <> DOCATTRIB.ID_Doc Then doc.Val(a) = v
@@ -185,11 +187,11 @@ Namespace Base.DB
             Dim args As Object() = {"@fp", path, "@sp", doc.Val(DOCATTRIB.SourceFilepath), "@st", CInt(doc.Val(DOCATTRIB.DOCC_STATUS)),
                 "@ty", doc.Val(DOCATTRIB.DOCC_FORMAT), "@rev", doc.Val(DOCATTRIB.DOCC_REVISION), "@ver", doc.GUIDVer.Version.ToInteger,
                 "@cat", doc.Val(DOCATTRIB.ID_KATEG), "@pri", doc.Val(DOCATTRIB.DOCC_PRIORITY), "@g", doc.GUIDVer.GUID,
-                "@pf", doc.Val(DOCATTRIB.DOCPATH), "@ln", doc.Val(DOCATTRIB.LinkFN), "@fn", FileServer.GetFileName(path), "@id", id}
+                "@pf", doc.Val(DOCATTRIB.DOCPATH), "@ln", doc.Val(DOCATTRIB.LinkFN), "@fn", FileServer.GetFileName(path), "@iv", CObj(doc).VariantID, "@id", id}
             Using conn As SqlConnection = Administrative.Get_Connection()
-                If id <= 0 OrElse Administrative.Execute(conn, "UPDATE Documents SET filepath = @fp, sourcefilepath = @sp, status = @st, type = @ty, revision = @rev, version = @ver, id_cat = @cat, priority = @pri, aguid = @g, partfile = @pf, linkfn = @ln, filename = @fn WHERE id_doc = @id", args) = 0 Then
+                If id <= 0 OrElse Administrative.Execute(conn, "UPDATE Documents SET filepath = @fp, sourcefilepath = @sp, status = @st, type = @ty, revision = @rev, version = @ver, id_cat = @cat, priority = @pri, aguid = @g, partfile = @pf, linkfn = @ln, filename = @fn, ivariant = @iv WHERE id_doc = @id", args) = 0 Then
                     Administrative.Execute(conn, "INSERT INTO Documents (filepath, sourcefilepath, status, type, revision, version, id_cat, priority, ivariant, origdoc, parentdoc, lastrev, aguid, partfile, linkfn, filename) " &
-                                           "VALUES (@fp, @sp, @st, @ty, @rev, @ver, @cat, @pri, -1, -1, -1, -1, @g, @pf, @ln, @fn)", args)
+                                           "VALUES (@fp, @sp, @st, @ty, @rev, @ver, @cat, @pri, @iv, -1, -1, -1, @g, @pf, @ln, @fn)", args)
                     id = CInt(Administrative.Scalar(conn, "SELECT MAX(id_doc) FROM Documents WHERE filepath = @fp", "@fp", path))
                     doc.Val(DOCATTRIB.ID_Doc) = id
                 End If
