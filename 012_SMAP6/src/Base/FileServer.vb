@@ -34,11 +34,16 @@ Namespace Base
         End Sub
 
 #Region "paths"
-        Public Shared Function BuildPath(ByVal path As String, ByVal name As String) As String
-            If String.IsNullOrEmpty(path) Then Return name
-            If String.IsNullOrEmpty(name) Then Return path
-            Dim sep As String = If(IsURL(path), "/", "\")
-            Return TrimSlash(path) & sep & name.TrimStart("\"c, "/"c)
+        ''' <summary>Joins the names to the path with "\" ("/" for a URL).</summary>
+        Public Shared Function BuildPath(ByVal path As String, ByVal ParamArray names As String()) As String
+            For Each name As String In names
+                If String.IsNullOrEmpty(path) Then
+                    path = name
+                ElseIf Not String.IsNullOrEmpty(name) Then
+                    path = TrimSlash(path) & If(IsURL(path), "/", "\") & name.TrimStart("\"c, "/"c)
+                End If
+            Next
+            Return path
         End Function
 
         Public Shared Function TrimSlash(ByVal path As String) As String
