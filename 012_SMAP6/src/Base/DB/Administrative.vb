@@ -117,12 +117,13 @@ Namespace Base.DB
         End Function
 
         ''' <summary>
-        ''' LocalDB and local instance names resolve to the server that the settings name; any other
-        ''' name stays as it is.
+        ''' LocalDB and local instance names resolve to the server that the settings name, or, when
+        ''' that is a local name too, to the machine setting LocalDBServer; any other name stays.
         ''' </summary>
         Public Shared Function GetNormalizedLocalInstanceString(ByVal server As String) As String
-            If IsLocalName(server) AndAlso Not IsLocalName(Settings.DBServer) Then Return Settings.DBServer
-            Return server
+            If Not IsLocalName(server) Then Return server
+            If Not IsLocalName(Settings.DBServer) Then Return Settings.DBServer
+            Return CStr(RegServer.GetMachineTopSetting("LocalDBServer", server))
         End Function
 
         ''' <summary>The local instance offered when no server is set yet.</summary>
