@@ -20,7 +20,7 @@ CREATE TABLE dbo.lngcat (id_cat INT, id_lang INT, branch NVARCHAR(255), specific
 CREATE TABLE dbo.properties (id_prop INT PRIMARY KEY, name NVARCHAR(255), smaptype INT, unitclass INT, aguid NVARCHAR(40));
 CREATE TABLE dbo.lngprop (id_prop INT, id_lang INT, propname NVARCHAR(255));
 CREATE TABLE dbo.cats_prop (id_cat INT, id_prop INT, pos INT, smaptype INT, unitclass INT);
-CREATE TABLE dbo.documents (id_doc INT IDENTITY(1,1) PRIMARY KEY, filepath NVARCHAR(400), sourcefilepath NVARCHAR(400), status INT, type INT, revision INT, version INT, id_cat INT, priority INT, ivariant INT, origdoc INT, parentdoc INT, lastrev INT, aguid NVARCHAR(40), partfile NVARCHAR(400), linkfn NVARCHAR(400), filename NVARCHAR(260));
+CREATE TABLE dbo.documents (id_doc INT IDENTITY(1,1) PRIMARY KEY, filepath NVARCHAR(400), sourcefilepath NVARCHAR(400), status INT, type NVARCHAR(50), revision INT, version INT, id_cat INT, priority INT, ivariant INT, origdoc INT, parentdoc INT, lastrev INT, aguid NVARCHAR(40), partfile NVARCHAR(400), linkfn NVARCHAR(400), filename NVARCHAR(260), id_file INT, id_part INT);
 CREATE TABLE dbo.lngdoc (id_doc INT, id_lang INT, partname NVARCHAR(255));
 CREATE TABLE dbo.prop_vals (id_doc INT, id_prop INT, numval FLOAT, strval NVARCHAR(2000), prop_format INT);
 CREATE TABLE dbo.int_vals (id_doc INT, id_prop INT, numval FLOAT);
