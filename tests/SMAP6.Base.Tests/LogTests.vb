@@ -33,4 +33,12 @@ Public Class LogTests
         End Using
         Assert.Equal(MsgBoxResult.Ok, lm.Log(New Exception("dropped")))
     End Sub
+
+    <Fact>
+    Public Sub WithoutLogManagerTheErrorGoesToTheErrorLog()
+        Dim marker As String = Guid.NewGuid.ToString("N")
+        SharedLogBase.lm = Nothing
+        SharedLogBase.Log(New Exception(marker))
+        Assert.Contains(marker, IO.File.ReadAllText(ErrorLog.LogFile))
+    End Sub
 End Class

@@ -113,16 +113,31 @@ Namespace Base
         End Function
     End Class
 
-    ''' <summary>Base of classes that report through the one log manager the program sets (lm).</summary>
+    ''' <summary>
+    ''' Base of classes that report through the one log manager the program sets (lm). While none
+    ''' is set, errors go to the error log file.
+    ''' </summary>
     Public Class SharedLogBase
-        Public Shared lm As LogMan = New MessageLogMan(False)
+        Public Shared lm As LogMan
 
         Public Shared Function Log(ByVal ex As Exception, Optional ByVal lmFilter As LogMan.LOG_MODE = LogMan.LOG_MODE.ALL) As MsgBoxResult
-            Return lm.Log(ex, lmFilter)
+            Return LogTo(lm, ex, lmFilter)
         End Function
 
         Public Shared Function Log(ByVal txt As String, Optional ByVal ls As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal lmFilter As LogMan.LOG_MODE = LogMan.LOG_MODE.ALL, Optional ByVal txtLong As String = Nothing) As MsgBoxResult
-            Return lm.Log(txt, ls, lmFilter, txtLong)
+            Return LogTo(lm, txt, ls, lmFilter, txtLong)
+        End Function
+
+        Friend Shared Function LogTo(ByVal target As LogMan, ByVal ex As Exception, ByVal lmFilter As LogMan.LOG_MODE) As MsgBoxResult
+            If target IsNot Nothing Then Return target.Log(ex, lmFilter)
+            ErrorLog.DefaultLog(ex.ToString, ErrorLog.LogType.Error)
+            Return MsgBoxResult.Ok
+        End Function
+
+        Friend Shared Function LogTo(ByVal target As LogMan, ByVal txt As String, ByVal ls As MsgBoxStyle, ByVal lmFilter As LogMan.LOG_MODE, ByVal txtLong As String) As MsgBoxResult
+            If target IsNot Nothing Then Return target.Log(txt, ls, lmFilter, txtLong)
+            ErrorLog.DefaultLog(If(txtLong, txt), ErrorLog.LogType.Error)
+            Return MsgBoxResult.Ok
         End Function
     End Class
 
@@ -141,11 +156,11 @@ Namespace Base
         End Property
 
         Public Function Log(ByVal ex As Exception, Optional ByVal lmFilter As LogMan.LOG_MODE = LogMan.LOG_MODE.ALL) As MsgBoxResult
-            Return lm.Log(ex, lmFilter)
+            Return SharedLogBase.LogTo(lm, ex, lmFilter)
         End Function
 
         Public Function Log(ByVal txt As String, Optional ByVal ls As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal lmFilter As LogMan.LOG_MODE = LogMan.LOG_MODE.ALL, Optional ByVal txtLong As String = Nothing) As MsgBoxResult
-            Return lm.Log(txt, ls, lmFilter, txtLong)
+            Return SharedLogBase.LogTo(lm, txt, ls, lmFilter, txtLong)
         End Function
     End Class
 
