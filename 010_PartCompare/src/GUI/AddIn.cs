@@ -20,7 +20,6 @@ using SolidEdge.Framework.Interop;
 
 namespace PartCompare.GUI
 {
-    using static ViewModels.ConfigurationViewModel;
     using static MessageBox;
     using Application = SolidEdge.Framework.Interop.Application;
 

@@ -4,7 +4,6 @@ using PartCompare.Application.Interfaces;
 using PartCompare.Domain.Entities;
 using PartCompare.Domain.Enumerations;
 using PartCompare.Domain.ValueObjects;
-using PartCompare.Resources;
 using System;
 using System.Drawing;
 

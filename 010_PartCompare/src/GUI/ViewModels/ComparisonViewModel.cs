@@ -15,7 +15,7 @@ using PartCompare.Domain.ValueObjects;
 using PartCompare.GUI.Properties;
 using PartCompare.GUI.Views;
 using PartCompare.Utils;
-using PartCompareForSolidEdge.Views.ColorPicker;
+using static PartCompareForSolidEdge.Views.ColorPicker;
 using SolidEdge.Constant.Interop;
 using SolidEdge.Framework.Interop;
 
@@ -54,6 +54,8 @@ namespace PartCompare.GUI.ViewModels
 
         public ComparisonLegendViewModel Legend { get; }
 
+        public ReportOptions ReportOptions { get; set; }
+
         public bool IsComparisonEnabled { get; private set; }
 
         public bool IsReportEnabled { get; private set; }
@@ -74,6 +76,11 @@ namespace PartCompare.GUI.ViewModels
         /// selection. Selection events raised during that refill see it as true.
         /// </summary>
         public bool IsCSChainging { get; private set; }
+        /// <summary>
+        /// Set to true only while LoadPart refills the family member list. Selection events raised
+        /// during that refill see it as true.
+        /// </summary>
+        public bool IsFamilyMembersChanging { get; private set; }
         public DocumentViewModel ReferenceDocument { get; }
         public DocumentViewModel WorkingDocument { get; }
 
@@ -487,6 +494,7 @@ namespace PartCompare.GUI.ViewModels
 
                     if (!ignoreFamilyMembers && newDoc.FamilyMembers != null)
                     {
+                        IsFamilyMembersChanging = true;
                         if (newDoc.Type != DocumentTypeConstants.igAssemblyDocument)
                         {
                             // Non-assembly documents get an empty entry ahead of their members.
@@ -498,6 +506,7 @@ namespace PartCompare.GUI.ViewModels
                             .Select(x => new FamilyMemberViewModel(x.DisplayName, x.DocumentName))
                             .ToList()
                             .ForEach(x => documentViewModel.FamilyMembers.Add(x));
+                        IsFamilyMembersChanging = false;
                         if (newDoc.FamilyMembers.Any(x => !x.IsUpToDate))
                         {
                             MessageBox.Show(Resources.DocumentContainsNonPopulatedMembers, text,

@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.IO;
 using PartCompare.Application.Documents;
 using PartCompare.Domain.Entities;
-using PartCompare.Lcs.Shared;
 using PartCompare.Utils;
 using PartCompare.Application;
 

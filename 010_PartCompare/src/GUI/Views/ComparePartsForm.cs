@@ -76,8 +76,21 @@ namespace PartCompare.GUI.Views
 
          FormClosing += ComparePartsForm_FormClosing;
 
+         // Under Mono a data binding starts to work only once its control has a handle, and
+         // LoadDefault already fills bound controls.
+         CreateHandles(Controls);
+
          // LoadDefault may set bCloseMe. ComparePartsForm_Load then closes the form.
          LoadDefault();
+      }
+
+      static void CreateHandles(Control.ControlCollection controls)
+      {
+         foreach (Control control in controls)
+         {
+            var handle = control.Handle;
+            CreateHandles(control.Controls);
+         }
       }
 
       int WindowPositionX
@@ -285,7 +298,7 @@ namespace PartCompare.GUI.Views
             return;
          }
 
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             // The result document is opened only long enough to read its face styles for the
             // legend, and is disposed before the viewer loads it.
@@ -318,7 +331,7 @@ namespace PartCompare.GUI.Views
             return;
          }
 
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
 
             lstPropertiesAndMaterialsComparison.Items.Clear();
@@ -532,7 +545,7 @@ namespace PartCompare.GUI.Views
 
          this.Enabled = true;
 
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             // While a browsed file loads, selectedModel is non-empty.
             // comboModel_SelectedIndexChanged checks it and ignores the index changes that the
@@ -546,7 +559,7 @@ namespace PartCompare.GUI.Views
 
       void SelectedModelIndexChanged(DocumentViewModel documentViewModel, ComboBox comboBox)
       {
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             string filepath = (comboBox.SelectedItem as DocumentViewModel).Model;
 
@@ -684,7 +697,7 @@ namespace PartCompare.GUI.Views
 
       void FamilyMemberSelectedIndexChanged(DocumentViewModel documentViewModel, ComboBox comboBox)
       {
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             // save original model, close all previously opened
             string originalPath = "";
@@ -750,7 +763,7 @@ namespace PartCompare.GUI.Views
             existing.Path = documentViewModel.FamilyMember.Path;
          }
 
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             // Loads with the path just resolved. Failures here call ClearComparisonResult through
             // the callback.
@@ -797,7 +810,7 @@ namespace PartCompare.GUI.Views
          this.Enabled = false;
          try
          {
-            using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+            using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
             {
                // Screen updating in the host stays off for the whole comparison, and the finally
                // block turns it back on even if an exception is thrown.
@@ -952,7 +965,7 @@ namespace PartCompare.GUI.Views
 
       void ComparePartsForm_FormClosed(object sender, FormClosedEventArgs e)
       {
-         using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+         using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
          {
             // The documents are closed while PDM events are held off. MRU, suspended in the
             // constructor, is resumed here.
@@ -983,7 +996,7 @@ namespace PartCompare.GUI.Views
                Model.WorkingDocument.DocumentList.Add(new DocumentViewModel(filename));
             }
 
-            using (new CTurnOnDisplayAters(PartCompare.Application.SolidEdgeApplication.Instance))
+            using (new CTurnOnDisplayAters(SolidEdgeApplication.Instance))
             {
                filepath = SolidEdgeApplication.Instance.GetDefaultTemplatePath(DocumentTypeConstants.igPartDocument);
             }
@@ -996,7 +1009,7 @@ namespace PartCompare.GUI.Views
                return;
             }
 
-            using (new EnableDisablePDMEvent(PartCompare.Application.SolidEdgeApplication.Instance))
+            using (new EnableDisablePDMEvent(SolidEdgeApplication.Instance))
             {
                using (var defaultdoc = new DocumentFactory(SolidEdgeApplication.Instance, DocumentType.Part, filepath).CreateDocument(false))
                {
@@ -1399,25 +1412,25 @@ namespace PartCompare.GUI.Views
             // FaceStyles is a 1-based COM collection. Item(1)..Item(4) are its first four styles.
             // Each fallback is guarded by a Count check, so a document with fewer styles leaves
             // that id at its earlier value.
-            FaceStyle commonFaceStyle = document.FaceStyles.Item(1);
+            FaceStyle commonFaceStyle = (FaceStyle)document.FaceStyles.Item(1);
             AppConstants.DefaultCommonVolumeId = commonFaceStyle.StyleID;
          }
 
          if (!bFoundAddedVolumeFaceStyle && document.FaceStyles.Count > 1)
          {
-            FaceStyle addedFaceStyle = document.FaceStyles.Item(2);
+            FaceStyle addedFaceStyle = (FaceStyle)document.FaceStyles.Item(2);
             AppConstants.DefaultAddedVolumeId = addedFaceStyle.StyleID;
          }
 
          if (!bFoundTranslatedFaceStyle && document.FaceStyles.Count > 2)
          {
-            FaceStyle translatedFaceStyle = document.FaceStyles.Item(3);
+            FaceStyle translatedFaceStyle = (FaceStyle)document.FaceStyles.Item(3);
             AppConstants.TranslatedFaceStyleId = translatedFaceStyle.StyleID;
          }
 
          if (!bFoundGlassFaceStyle && document.FaceStyles.Count > 3)
          {
-            FaceStyle glassFaceStyle = document.FaceStyles.Item(4);
+            FaceStyle glassFaceStyle = (FaceStyle)document.FaceStyles.Item(4);
             AppConstants.GlassStyleId = glassFaceStyle.StyleID;
 
          }
@@ -1748,6 +1761,11 @@ namespace PartCompare.GUI.Views
 
       private void comboFamilyMember_SelectedIndexChanged(object sender, EventArgs e)
       {
+         if (Model.IsFamilyMembersChanging)
+         {
+            return;
+         }
+
          DocumentViewModel docVwMdl = (sender as Control).Tag as DocumentViewModel;
          FamilyMemberSelectedIndexChanged(docVwMdl, sender as ComboBox);
       }

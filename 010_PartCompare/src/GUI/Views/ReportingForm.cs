@@ -1,4 +1,3 @@
-using Microsoft.ApplicationBlocks.ApplicationLog;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -10,13 +9,10 @@ using PartCompare.Application;
 using PartCompare.Application.Commands;
 using PartCompare.Application.Documents;
 using PartCompare.Application.Reports;
-using PartCompare.Application.Reports.Legends;
 using PartCompare.Domain.Entities;
 using PartCompare.Domain.Exceptions;
-using PartCompare.GUI.Extensions;
 using PartCompare.GUI.Properties;
 using PartCompare.GUI.ViewModels;
-using PartCompare.Utility;
 using ViewerControl3d;
 using Application = PartCompare.Application;
 
