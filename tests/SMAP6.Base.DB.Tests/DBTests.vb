@@ -149,4 +149,23 @@ Public Class DBTests
         Next
         Assert.Equal("GEN12.par", DBDoc.Gener_Get_MaxName("GEN??", "GEN00"))
     End Sub
+    <Fact>
+    Public Sub MigrateDB_CopiesTheRowsOfAnOlderDatabase()
+        Dim name As String = "Mig" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Using conn As New SqlClient.SqlConnection("Data Source=" & m_Server.Server & ";Initial Catalog=master;User ID=sa;Password=smap")
+            conn.Open()
+            For Each stmt As String In {"CREATE DATABASE xse219_" & name, "USE xse219_" & name,
+                             "CREATE TABLE Documents (id_doc INT IDENTITY(1,1) PRIMARY KEY, filepath NVARCHAR(400), aguid NVARCHAR(40), version INT)",
+                             "INSERT INTO Documents (filepath, aguid, version) VALUES ('C:\old\a.par', '{OLD}', 7)"}
+                Using cmd As New SqlClient.SqlCommand(stmt, conn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Dim err As String = Nothing
+        Assert.True(DBCreator.MigrateDB(m_Server.Server, "sa", "smap", name, name, "xse219_", err), err)
+        Assert.True(DBCreator.IsDBExist(m_Server.Server, Administrative.DB_PREFIX, name, "sa", "smap"))
+        Assert.Equal(1, DBDoc.Get_DocID_By_GUIDVer("{OLD}", 7))
+        Assert.Equal(1, DBDoc.Get_DocID_By_FilePath("C:\old\a.par"))
+    End Sub
 End Class
