@@ -45,8 +45,9 @@ Namespace Base.DB
                 p.ID = CInt(id)
                 If sp IsNot Nothing Then
                     Administrative.Execute(conn, "DELETE FROM cats_prop WHERE id_cat = @c AND id_prop = @p", "@c", sp.id_cat, "@p", p.ID)
-                    Administrative.Execute(conn, "INSERT INTO cats_prop (id_cat, id_prop, pos, smaptype, unitclass) VALUES (@c, @p, @pos, @t, @u)",
-                                           "@c", sp.id_cat, "@p", p.ID, "@pos", CInt(sp.Flags), "@t", CInt(p.SmapType), "@u", CInt(p.UnitClass))
+                    Administrative.Execute(conn, "INSERT INTO cats_prop (id_cat, id_prop, flags, smaptype, unitclass, unit, customunit, variable, label) VALUES (@c, @p, @f, @t, @u, @un, @cu, @v, @l)",
+                                           "@c", sp.id_cat, "@p", p.ID, "@f", CInt(sp.Flags), "@t", CInt(p.SmapType), "@u", CInt(p.UnitClass),
+                                           "@un", CInt(sp.Unit), "@cu", sp.CustomUnit, "@v", sp.Variable, "@l", sp.Label)
                 End If
             End Using
             If res = SYNCHRONIZE_CMD.SYNC_NEW Then
@@ -89,7 +90,7 @@ Namespace Base.DB
 
         Friend Shared Sub ReadCatsProp(ByVal cpa As I_SMAPPropArray, ByVal id_cat As Integer?)
             Using conn As SqlConnection = Administrative.Get_Connection()
-                Dim sql As String = "SELECT c.id_cat, c.pos, p.id_prop, p.name, p.smaptype, p.unitclass, p.aguid FROM cats_prop c, Properties p WHERE c.id_prop = p.id_prop"
+                Dim sql As String = "SELECT c.id_cat, c.flags, c.unit, c.customunit, c.variable, c.label, p.id_prop, p.name, p.smaptype, p.unitclass, p.aguid FROM cats_prop c, Properties p WHERE c.id_prop = p.id_prop"
                 Dim dt As DataTable
                 If id_cat.HasValue Then
                     dt = Administrative.Fill(conn, sql & " AND c.id_cat = @c ORDER BY c.id_prop", "@c", id_cat.Value)
@@ -100,7 +101,11 @@ Namespace Base.DB
                     Dim sp As I_SMAPProperty = cpa.getNew()
                     LoadProperty(CType(sp, I_Property), r)
                     sp.id_cat = CInt(r("id_cat"))
-                    sp.Flags = CType(CInt(r("pos")), PROP_FLAG)
+                    If r("flags") IsNot DBNull.Value Then sp.Flags = CType(CInt(r("flags")), PROP_FLAG)
+                    If r("unit") IsNot DBNull.Value Then sp.Unit = CType(CInt(r("unit")), UNIT)
+                    sp.CustomUnit = Str(r("customunit"))
+                    sp.Variable = Str(r("variable"))
+                    sp.Label = Str(r("label"))
                     cpa.Add(sp)
                 Next
             End Using

@@ -15,7 +15,7 @@ Namespace Base.DB
             "lngCat (id_cat INT, id_lang INT, branch NVARCHAR(255), specification NVARCHAR(255))",
             "Properties (id_prop INT PRIMARY KEY, name NVARCHAR(255), smaptype INT, unitclass INT, aguid NVARCHAR(40))",
             "lngProp (id_prop INT, id_lang INT, propname NVARCHAR(255))",
-            "cats_prop (id_cat INT, id_prop INT, pos INT, smaptype INT, unitclass INT)",
+            "cats_prop (id_cat INT, id_prop INT, flags INT, smaptype INT, unitclass INT, unit INT, customunit NVARCHAR(50), variable NVARCHAR(255), label NVARCHAR(255))",
             "Documents (id_doc INT IDENTITY(1,1) PRIMARY KEY, filepath NVARCHAR(400), sourcefilepath NVARCHAR(400), status INT, type NVARCHAR(50), revision INT, version INT, id_cat INT, priority INT, ivariant INT, origdoc INT, parentdoc INT, lastrev INT, aguid NVARCHAR(40), partfile NVARCHAR(400), linkfn NVARCHAR(400), filename NVARCHAR(260), id_file INT, id_part INT)",
             "lngDoc (id_doc INT, id_lang INT, partname NVARCHAR(255))",
             "prop_vals (id_doc INT, id_prop INT, numval FLOAT, strval NVARCHAR(2000), prop_format INT)",
