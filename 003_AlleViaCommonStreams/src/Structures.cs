@@ -107,7 +107,8 @@ namespace AlleVia.Common.Streams
 		PART = 20,
 		CHARACT = 30,
 		PROP = 40,
-		DOC = 50
+		DOC = 50,
+		PROP_VALID_VAL_GUID = 60
 	};
 	#endregion
 
@@ -196,7 +197,8 @@ namespace AlleVia.Common.Streams
         BC = 1100,
         CS = 1200,
         DAS = 2000,
-        VARIABLE = 3000
+        VARIABLE = 3000,
+        VARIANT_CODE = 3100
     };
     #endregion
 

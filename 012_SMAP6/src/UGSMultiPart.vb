@@ -17,7 +17,7 @@ Public Class UGSMultiPart : Inherits SMAP6.Document.Category
         MyBase.Add(value)
         ' The base collection takes the document first. A duplicate GUID then throws here, after
         ' the base Add has already run.
-        DocByGuid.Add(Guids.GuidFromString(value.GUIDVer.GUID), value)
+        DocByGuid.Add(AlleVia.Common.Streams.Guids.GuidFromString(value.GUIDVer.GUID), value)
     End Sub
 
     Public Overrides Sub Clear()
@@ -29,7 +29,7 @@ Public Class UGSMultiPart : Inherits SMAP6.Document.Category
         ' The GUID entry is removed first, because the document must still be in the base
         ' collection to read its GUID.
         If DocbyID.ContainsKey(id) Then
-            DocByGuid.Remove(Guids.GuidFromString(CType(DocbyID.Item(id), SMAP6.Base.I_Document).GUIDVer.GUID))
+            DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(CType(DocbyID.Item(id), SMAP6.Base.I_Document).GUIDVer.GUID))
         End If
 
         MyBase.Delete(id)
@@ -37,7 +37,7 @@ Public Class UGSMultiPart : Inherits SMAP6.Document.Category
 
     Public Overrides Sub Delete(Filepath As String)
         If DocbyName.ContainsKey(Filepath) Then
-            DocByGuid.Remove(Guids.GuidFromString(CType(DocbyName.Item(Filepath), SMAP6.Base.I_Document).GUIDVer.GUID))
+            DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(CType(DocbyName.Item(Filepath), SMAP6.Base.I_Document).GUIDVer.GUID))
         End If
 
         MyBase.Delete(Filepath)

@@ -141,7 +141,7 @@ Namespace Base
         End Function
 
         Public Function GuidToString(ByVal g As Guid) As String
-            Return Guids.GuidToString(g)
+            Return AlleVia.Common.Streams.Guids.GuidToString(g)
         End Function
 
         ''' <summary>Adds a cell style per property class to a grid (named as PROP_CLASS in capitals).</summary>

@@ -165,7 +165,7 @@ Namespace Base
 
     ''' <summary>A GUID with its version: identifies a category or part across databases.</summary>
     Public Class GUIDVer
-        Public Shared ReadOnly EMPTY As New GUIDVer(Guids.EMPTY_GUID, New SmapVersion)
+        Public Shared ReadOnly EMPTY As New GUIDVer(AlleVia.Common.Streams.Guids.EMPTY_GUID, New SmapVersion)
         Public ReadOnly GUID As String
         Public ReadOnly Version As SmapVersion
 
@@ -205,6 +205,17 @@ Namespace Base
         Inherits ObjectModel.Collection(Of T)
         Public Delegate Sub ListChangeEventHandler()
         Public Event ListChange As ListChangeEventHandler
+
+        Public Sub AddFrom(ByVal other As IEnumerable(Of T))
+            For Each x As T In other
+                Add(x)
+            Next
+        End Sub
+
+        Public Sub Sort()
+            CType(Items, List(Of T)).Sort()
+            RaiseEvent ListChange()
+        End Sub
 
         Protected Overrides Sub InsertItem(index As Integer, item As T)
             MyBase.InsertItem(index, item)

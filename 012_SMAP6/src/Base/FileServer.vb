@@ -10,7 +10,7 @@ Namespace Base
         Public Enum FILE_TIME
             cTIME_CREATION = 0
             cTIME_ACCESS = 1
-            cTIME_WRITE = 2
+            cTIME_MODIFIED = 2
         End Enum
 
         Public Enum CHECK_OUT_STATE

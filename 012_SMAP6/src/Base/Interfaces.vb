@@ -69,6 +69,7 @@ Namespace Base
     End Interface
 
     Public Interface I_SMAPDocArray
+        Inherits I_DocArray, I_Reportable
         Function getNew() As I_Document
         Function getNew(ByVal id_cat As Integer) As I_SMAPDocument
         Function GetISmapDoc(ByVal ID As Integer) As I_SMAPDocument
@@ -88,6 +89,7 @@ Namespace Base
     End Interface
 
     Public Interface I_SmapLinkArray
+        Inherits I_LinkArray
         Function GetISmapDoc(ByVal index As Integer) As I_SMAPDocument
     End Interface
 
@@ -126,6 +128,7 @@ Namespace Base
 
     ''' <summary>A characteristic of a category.</summary>
     Public Interface I_SMAPProperty
+        Inherits I_Property
         Function getNew() As I_SMAPProperty
         Property Unit As UNIT
         Property CustomUnit As String

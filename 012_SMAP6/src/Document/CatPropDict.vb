@@ -56,7 +56,7 @@ Namespace Document
             Dim findBY_GUID As Boolean = False
             ' An empty GUID switches the search to match by name. Any other GUID is matched
             ' exactly.
-            If propGuid = Guids.EMPTY_GUID Then findBY_GUID = True
+            If propGuid = AlleVia.Common.Streams.Guids.EMPTY_GUID Then findBY_GUID = True
             For Each de As DictionaryEntry In Me
                 Dim p As Base.I_SMAPProperty = de.Value
                 If Not findBY_GUID Then

@@ -79,7 +79,7 @@ Public Class TableReportPropVal
     ''' DataSource wird im Smap-Modus automatisch gesetzt, wenn im Model Datensätze gefiltert werden
     ''' </summary>
     ''' <value>Datenquelle mit Möglichkeit zum Zurückschreiben der Daten</value>
-    Public Shadows Property Datasource() As I_ReportableUpdate
+    Public Shadows Property Datasource() As I_ReportableUpdate Implements I_DynamicReport.Datasource
         Get
             Return m_DSD
         End Get
@@ -108,7 +108,7 @@ Public Class TableReportPropVal
     ''' Übertragen der Daten in die Datenquelle
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub UpdateSource() Implements I_DynamicReport.UpdateDS
+    Public Sub UpdateSource() Implements I_DynamicReport.UpdateSource
         ' Writes the table, including any edits to its rows, back through the source. Datasource
         ' must be set first.
         m_DSD.Upload(Data)

@@ -183,7 +183,7 @@ Partial Public Class Category
             End If
         End Set
     End Property
-    Property Navigation As String
+    Property Navigation As String Implements Base.I_Category.Navigation
         Get
             Return m_Navigation
         End Get
@@ -271,7 +271,7 @@ Partial Public Class Category
         If Abort Then Return False
 
         'save multipart, single part
-        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MultiPartStream Then
+        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
             ' A multi-part file is only accepted from inside the standard folder, unless
             ' CheckStandardFolder is off.
             If CheckStandardFolder AndAlso Not Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) Then Abort = True
@@ -310,7 +310,7 @@ Partial Public Class Category
         Abort = tmpAbort
         If Abort Then Return False
         'setup std properties for each doc
-        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MultiPartStream Then
+        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
             ' Multi-part: the file's standard properties become category properties and are copied
             ' to every variant.
             propdoc = New StdDocument(Path)
@@ -368,7 +368,7 @@ Partial Public Class Category
                 val.StrVal = smapValueDef.DisplayValue
                 ' Number-class values get Single.MaxValue in NumVal(0); the readable text stays in
                 ' StrVal.
-                If smapValueDef.UnitClass = AlleVia.Common.Streams.UNIT_CLASS.UC_NUMBER Then val.NumVal(0) = Single.MaxValue
+                If smapValueDef.UnitClass = AlleVia.Common.Streams.UNIT_CLASS.NUMSTR Then val.NumVal(0) = Single.MaxValue
                 If val.Default Then Defaults.Add(val)
                 std.Properties.Add(val)
             Next
@@ -562,7 +562,7 @@ Partial Public Class Category
     Dim _ParttypeProp As Integer
     Dim _PipClass As Integer
     Dim xPIp As AlleVia.Common.Streams.PipingStream
-    Dim xPIPCSdef As Generic.Dictionary(Of Integer, Integer)
+    Dim xPIPCSdef As Integer()
     Dim xBC As AlleVia.Common.Streams.BCStream
     Dim m_UGSBranch As String
 

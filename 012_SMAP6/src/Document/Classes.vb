@@ -115,7 +115,7 @@ Public Class PropDef
             End If
         Else
             ' Extended properties get their custom GUID assigned before the database sync.
-            If SmapType = PROP_CLASS.PROP_CLASS_EXTEND Then
+            If SmapType = PROP_CLASS.CUSTOM Then
                 GUIDS.DataGuide.dg.AssignCustomGUID(Name, GUIDProp)
             End If
             If DB.DBProp.Synchronize(Me) = SYNCHRONIZE_CMD.SYNC_NEW Then
@@ -250,7 +250,7 @@ Public Class SMAPPropDef
     ''' <summary>Returns the name of the unit (etc. meters)</summary>
     Public Overloads Function GetStrUnit() As String
         ' For the custom class the unit text comes from CustomUnit, not from UnitMan.
-        If Me.UnitClass = UNIT_CLASS.CUSTOM_CLASS Then Return Me.CustomUnit
+        If Me.UnitClass = UNIT_CLASS.CUSTOM Then Return Me.CustomUnit
         Return UnitMan.UnitToString(Me.UnitClass, Me.Unit)
     End Function
     Public ReadOnly Property NameWithUnit As String
@@ -341,13 +341,13 @@ Public Class ValueDef
     End Sub
     Sub New(ByVal str As String)
         StrVal = str
-        m_ValFormat = VAL_FORMAT.VAL_FORMAT_STRING
+        m_ValFormat = VAL_FORMAT.COMMON
         m_default = False
     End Sub
     Sub New(ByVal str As String, ByVal id As Integer)
         m_idProp = id
         StrVal = str
-        m_ValFormat = VAL_FORMAT.VAL_FORMAT_STRING
+        m_ValFormat = VAL_FORMAT.COMMON
         m_default = False
     End Sub
     Function getNew() As Base.I_Value Implements Base.I_Value.getNew
@@ -370,7 +370,7 @@ Public Class ValueDef
         End Set
     End Property
     ''' <summary>Return the first number. If Me has only a string value please use the StrVal property instead</summary>
-    Public Property NumVal As Double Implements Base.I_Value.NumVal
+    Public Overloads Property NumVal As Double Implements Base.I_Value.NumVal
         Get
             Return m_Numval(0)
         End Get
@@ -448,12 +448,12 @@ Public Class ValueDef
         Get
             ' Only string-format values can be read here. Setting Value switches the format to
             ' string, while StrVal leaves it as it is.
-            If ValFormat <> VAL_FORMAT.VAL_FORMAT_STRING Then Throw New System.NotSupportedException
+            If ValFormat <> VAL_FORMAT.COMMON Then Throw New System.NotSupportedException
             Return m_Strval
         End Get
         Set(ByVal Value As String)
             m_Strval = Value
-            ValFormat = VAL_FORMAT.VAL_FORMAT_STRING
+            ValFormat = VAL_FORMAT.COMMON
         End Set
     End Property
     Shared Function getKey(ByVal id_prop As Integer, ByVal id_Doc As Long) As String

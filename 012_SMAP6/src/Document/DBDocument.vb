@@ -109,7 +109,7 @@ Namespace Document
 
 #End Region
 #Region "DocRec Reflection: Includes Base.Partname vs SMAPRec.Partname"
-        Public Property PartName As String
+        Public Property PartName As String Implements I_SMAPDocument.PartName
             Get
                 ' New, implicitly changed, or ID_Cat > 0 documents return the name stored in the
                 ' row. Others derive it from the property chosen in Settings. They fall back to

@@ -55,7 +55,7 @@ Namespace Document
         ''' Start and end are not counted. A second start clears the pending flag, and the first end
         ''' stops batching.
         ''' </summary>
-        Public Sub EventRememberStart()
+        Public Sub EventRememberStart() Implements I_SMAPDocArray.EventRememberStart
             m_RememberEv = True
             m_remChange = False
         End Sub
@@ -64,7 +64,7 @@ Namespace Document
         ''' DataChange is raised only if a delete or update arrived during batching. onFilterChanged
         ''' raises it directly regardless.
         ''' </summary>
-        Public Sub EventRememberEnd()
+        Public Sub EventRememberEnd() Implements I_SMAPDocArray.EventRememberEnd
             m_RememberEv = False
             If m_remChange Then
                 onDataChange()
@@ -84,7 +84,7 @@ Namespace Document
         ''' <summary>
         ''' ID_Changed is hooked so the array re-keys the document when the database assigns its ID.
         ''' </summary>
-        Public Overridable Function getNew(ByVal id_cat As Integer) As I_SMAPDocument Implements I_SMAPDocArray.getNew
+        Public Overridable Overloads Function getNew(ByVal id_cat As Integer) As I_SMAPDocument Implements I_SMAPDocArray.getNew
             Dim sdoc As DBDocument
             sdoc = CType(getNew(), DBDocument)
             AddHandler sdoc.ID_Changed, AddressOf OnDocIDChanged
@@ -469,7 +469,7 @@ Namespace Document
 
         End Sub
 
-        Protected Overridable Sub onDataChange() Implements SMAP6.Base.I_Reportable.onDataChange
+        Protected Overridable Sub onDataChange()
             RaiseEvent DataChange()
         End Sub
 

@@ -261,7 +261,7 @@ Partial Public Class Document
         End Set
     End Property
 
-    Property GUIDVer As GUIDVer Implements I_DocDisplay.GUIDVer
+    Property GUIDVer As GUIDVer Implements I_DocDisplay.GUIDVer, I_Document.GUIDVer
         Get
             Return mGUIDVer
         End Get
@@ -323,7 +323,7 @@ Partial Public Class Document
         Return " "
     End Function
 
-    Public Overridable Function DisplayPath() As String
+    Public Overridable Function DisplayPath() As String Implements I_DocDisplay.DisplayPath
         Return FilePath
     End Function
 
@@ -393,7 +393,7 @@ Partial Public Class Document
         RaiseEvent DataChange()
     End Sub
 
-    Protected Sub Fill(ByRef dt As dsPropRep.PropValDataTable, Pfilter As PropertyIDList, Dfilter As DocAttribList, FilterChanged As Boolean, units As Boolean, RemoveC As Boolean, SortCOl As Integer)
+    Protected Overloads Sub Fill(ByRef dt As dsPropRep.PropValDataTable, Pfilter As PropertyIDList, Dfilter As DocAttribList, FilterChanged As Boolean, units As Boolean, RemoveC As Boolean, SortCOl As Integer)
         ' The report table is rebuilt from scratch; the existing-row branch below is reached only
         ' when Properties yields the same id twice.
         dt.Clear()
@@ -419,7 +419,7 @@ Partial Public Class Document
                         row.StrVal = PTM.strValForm
                         ' Only these three classes carry category metadata; a failed lookup is
                         ' swallowed and the row keeps its name and value without label or unit.
-                        If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Or PTM.SmapTyp = PROP_CLASS.ASMPROP_VAR Or PTM.SmapTyp = PROP_CLASS.DEF_CSPROP Then
+                        If PTM.SmapTyp = PROP_CLASS.SMAPVAR Or PTM.SmapTyp = PROP_CLASS.SMAP Or PTM.SmapTyp = PROP_CLASS.SMAPINT Then
                             'kérni kell az alapján a label-t.
                             Try
                                 Dim cpi As I_SMAPProperty = DBCache.CatProp(Me.ID_Cat, PTM.Id_prop)
@@ -428,7 +428,7 @@ Partial Public Class Document
                                     Dim UAP As String = ""
                                     ' No unit is appended for value format 4.
                                     If PTM.ValFormat <> CType(4, VAL_FORMAT) Then
-                                        If cpi.UnitClass = UNIT_CLASS.UserDefined Then
+                                        If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                             UAP = cpi.CustomUnit
                                         Else
                                             UAP = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
@@ -446,7 +446,7 @@ Partial Public Class Document
                 Else
                     Dim row = dt.FindByid_prop(PTM.Id_prop)
                     row.StrVal = PTM.strValForm
-                    If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Or PTM.SmapTyp = PROP_CLASS.ASMPROP_VAR Or PTM.SmapTyp = PROP_CLASS.DEF_CSPROP Then
+                    If PTM.SmapTyp = PROP_CLASS.SMAPVAR Or PTM.SmapTyp = PROP_CLASS.SMAP Or PTM.SmapTyp = PROP_CLASS.SMAPINT Then
                         'kérni kell az alapján a label-t.
                         Try
                             Dim cpi As I_SMAPProperty = DBCache.CatProp(Me.ID_Cat, PTM.Id_prop)
@@ -454,7 +454,7 @@ Partial Public Class Document
                             If units Then
                                 Dim UAP As String = ""
                                 If PTM.ValFormat <> CType(4, VAL_FORMAT) Then
-                                    If cpi.UnitClass = UNIT_CLASS.UserDefined Then
+                                    If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                         UAP = cpi.CustomUnit
                                     Else
                                         UAP = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
@@ -475,7 +475,7 @@ Partial Public Class Document
         dt.DefaultView.Sort = "smap_type,name"
     End Sub
 
-    Protected Sub Fill(ByRef dt As dsPropEditRep.PropValDataTable, Pfilter As PropertyIDList, Dfilter As DocAttribList, FilterChanged As Boolean)
+    Protected Overloads Sub Fill(ByRef dt As dsPropEditRep.PropValDataTable, Pfilter As PropertyIDList, Dfilter As DocAttribList, FilterChanged As Boolean)
         ' Unlike the report fill, existing rows are kept; only rows outside the filter or no
         ' longer in Properties are removed.
         If Pfilter.Count > 0 Then
@@ -501,14 +501,14 @@ Partial Public Class Document
                         row.id_prop = PTM.Id_prop
                         row.Name = PTM.Name
                         row.Smap_Type = CInt(PTM.SmapTyp)
-                        If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Or PTM.SmapTyp = PROP_CLASS.ASMPROP_VAR Or PTM.SmapTyp = PROP_CLASS.DEF_CSPROP Then
+                        If PTM.SmapTyp = PROP_CLASS.SMAPVAR Or PTM.SmapTyp = PROP_CLASS.SMAP Or PTM.SmapTyp = PROP_CLASS.SMAPINT Then
                             'kérni kell az alapján a label, bConst, unit-ot.
                             Try
                                 Dim cpi As I_SMAPProperty = DBCache.CatProp(Me.ID_Cat, PTM.Id_prop)
                                 ' A category variable shows its variable expression and is marked
                                 ' not constant; the other two classes show the formatted value and
                                 ' are constant.
-                                If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Then
+                                If PTM.SmapTyp = PROP_CLASS.SMAPVAR Then
                                     row.bConst = False
                                     row.StrVal = cpi.Variable
                                 Else
@@ -516,7 +516,7 @@ Partial Public Class Document
                                     row.StrVal = PTM.strValForm
                                 End If
                                 row.UnitClass = UnitMan.UnitClassToString(CType(cpi, I_Property).UnitClass)
-                                If cpi.UnitClass = UNIT_CLASS.UserDefined Then
+                                If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                     row.Unit = cpi.CustomUnit
                                 Else
                                     row.Unit = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
@@ -532,11 +532,11 @@ Partial Public Class Document
                     ' Existing rows get class, value and unit refreshed, but keep their name.
                     Dim row = dt.FindByid_prop(PTM.Id_prop)
                     row.Smap_Type = CInt(PTM.SmapTyp)
-                    If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Or PTM.SmapTyp = PROP_CLASS.ASMPROP_VAR Or PTM.SmapTyp = PROP_CLASS.DEF_CSPROP Then
+                    If PTM.SmapTyp = PROP_CLASS.SMAPVAR Or PTM.SmapTyp = PROP_CLASS.SMAP Or PTM.SmapTyp = PROP_CLASS.SMAPINT Then
                         'kérni kell az alapján a label, bConst, unit-ot.
                         Try
                             Dim cpi As I_SMAPProperty = DBCache.CatProp(Me.ID_Cat, PTM.Id_prop)
-                            If PTM.SmapTyp = PROP_CLASS.CATPROP_VAR Then
+                            If PTM.SmapTyp = PROP_CLASS.SMAPVAR Then
                                 row.bConst = False
                                 row.StrVal = cpi.Variable
                             Else
@@ -544,7 +544,7 @@ Partial Public Class Document
                                 row.StrVal = PTM.strValForm
                             End If
                             row.UnitClass = UnitMan.UnitClassToString(CType(cpi, I_Property).UnitClass)
-                            If cpi.UnitClass = UNIT_CLASS.UserDefined Then
+                            If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                 row.Unit = cpi.CustomUnit
                             Else
                                 row.Unit = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)

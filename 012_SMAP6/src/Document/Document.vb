@@ -51,12 +51,12 @@ Namespace Document
             d.ID = MaxID
             MaxID -= 1
         End Sub
-        Public ReadOnly Property Item(ByVal id As Integer) As I_Document Implements I_DocArray.Item
+        Default Public ReadOnly Property Item(ByVal id As Integer) As I_Document Implements I_DocArray.Item
             Get
                 Return DocbyID.Item(id.ToString)
             End Get
         End Property
-        Public ReadOnly Property Item(ByVal Filepath As String) As I_Document Implements I_DocArray.Item
+        Default Public ReadOnly Property Item(ByVal Filepath As String) As I_Document Implements I_DocArray.Item
             Get
                 Return DocbyName.Item(Filepath)
             End Get

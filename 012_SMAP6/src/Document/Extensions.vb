@@ -13,6 +13,7 @@ Public Module Extensions
     ''' ponizsza kolejnoc sluzy do wyboru
     ''' DbLanguage, DefaultLanguage, First
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Function nAnyLang(ByVal si As SMAPInfo) As Language
         If si.HasLang(DbLanguage) Then Return DbLanguage
         If si.HasLang(Settings.DefaultLanguage) Then Return Settings.DefaultLanguage
@@ -49,12 +50,12 @@ Public Module Extensions
                 IinfOut.Label = .strDesc
                 Dim tmpStr As String
                 Select Case CType(.nMultiValClass, MULTI_VAL_CLASS)
-                    Case MULTI_VAL_CLASS.Unsupported, MULTI_VAL_CLASS.SingleVal
+                    Case MULTI_VAL_CLASS.EMPTY, MULTI_VAL_CLASS.NO_MULTI
                         ' This test does not trim, so a variable made only of spaces counts as
                         ' Normal while Variable above becomes "#".
-                        IinfOut.SmapType = CType(IIf(.strVariable = "", PROP_CLASS.Filed, PROP_CLASS.Normal), PROP_CLASS)
-                    Case MULTI_VAL_CLASS.IntervalVal, MULTI_VAL_CLASS.DoubleVal
-                        IinfOut.SmapType = PROP_CLASS.Interval
+                        IinfOut.SmapType = CType(IIf(.strVariable = "", PROP_CLASS.SMAP, PROP_CLASS.SMAPVAR), PROP_CLASS)
+                    Case MULTI_VAL_CLASS.INTERVAL, MULTI_VAL_CLASS.VECTOR
+                        IinfOut.SmapType = PROP_CLASS.SMAPINT
                     Case Else
                         ' Any other multi-value class is rejected.
                         Throw New NotSupportedException("multival=" & CType(.nMultiValClass, MULTI_VAL_CLASS).ToString)
@@ -97,8 +98,8 @@ Public Module Extensions
             .NumVal = ipm.numVal(id_prop, id_var)
             ' Only IntervalVal copies the second number to index 1. DoubleVal, which LNG_Item also
             ' treats as Interval, keeps only the first.
-            If ipm.nMultiValClass(id_prop) = MULTI_VAL_CLASS.IntervalVal Then
-                .NumVal(CType(1, VAL)) = ipm.numVal(id_prop, id_var, 1)
+            If ipm.nMultiValClass(id_prop) = MULTI_VAL_CLASS.INTERVAL Then
+                .NumVal(1) = ipm.numVal(id_prop, id_var, 1)
             End If
             .ValFormat = ipm.nValFormat(id_prop, id_var)
             .Default = ipm.bIsDefault(id_prop, id_var)
@@ -113,9 +114,9 @@ Public Module Extensions
             Dim row As Datasets.GenStreamSet.PropsRow = CType(rowView.Row, Datasets.GenStreamSet.PropsRow)
             If Len(Trim(row.strValue)) > 0 Then
                 Select Case row.nClass
-                    Case PROP_CLASS.STDP
+                    Case PROP_CLASS.STANDARD
                         pm.NewStd(CType(row.nFileID, FILE_ID), row.strValue)
-                    Case PROP_CLASS.CADExtraBlockAttributeVal
+                    Case PROP_CLASS.CAD
                         pm.NewCad(CType(row.nFileID, CAD_ID), row.strValue)
                     Case PROP_CLASS.Custom
                         If Len(Trim(row.strName)) > 0 Then pm.NewCustom(row.strName, row.strValue)
@@ -135,11 +136,11 @@ Public Module Extensions
         ' Row IDs run from 0 to n-1 within this call and count only the stored properties.
         Dim ID_prop As Integer = 0
         For Each pvt As PropValTwin In pm
-            If pvt.SmapTyp = PROP_CLASS.Custom Or pvt.SmapTyp = PROP_CLASS.CADExtraBlockAttributeVal Or pvt.SmapTyp = PROP_CLASS.STDP Then
+            If pvt.SmapTyp = PROP_CLASS.Custom Or pvt.SmapTyp = PROP_CLASS.CAD Or pvt.SmapTyp = PROP_CLASS.STANDARD Then
                 Select Case pvt.SmapTyp
-                    Case PROP_CLASS.STDP
+                    Case PROP_CLASS.STANDARD
                         gs.gds.Props.AddPropsRow(ID_prop, idVariant, pvt.SmapTyp, pvt.Id_prop, "", pvt.strVal)
-                    Case PROP_CLASS.CADExtraBlockAttributeVal
+                    Case PROP_CLASS.CAD
                         ' CAD IDs are stored relative to PropCadStart. For example, PropCadStart +
                         ' 3 is stored as 3.
                         gs.gds.Props.AddPropsRow(ID_prop, idVariant, pvt.SmapTyp, pvt.Id_prop - PropCadStart, "", pvt.strVal)

@@ -180,7 +180,7 @@ Public Class FileDocument
 #End Region
 
 #Region "PROPERTIES"
-    Private m_FilePropsloaded As Boolean = False
+    Protected m_FilePropsloaded As Boolean = False
     Public Property File_PropsLoaded() As Boolean
         Get
             Return m_FilePropsloaded

@@ -79,7 +79,7 @@ Public Class MultiDocArray : Inherits DBDocArray
                     ' Row numbers start at 0 for each variant.
                     Dim icnt As Integer = 0
                     For Each pt As PropValTwin In vd.Properties
-                        If (pt.SmapTyp = PROP_CLASS.GROUP_CALC) Or (pt.SmapTyp = PROP_CLASS.GROUP_BASE) Or (pt.SmapTyp = PROP_CLASS.GROUP_WORK) Then
+                        If (pt.SmapTyp = PROP_CLASS.CUSTOM) Or (pt.SmapTyp = PROP_CLASS.CAD) Or (pt.SmapTyp = PROP_CLASS.STANDARD) Then
                             ' пробуем найти это свойство-значение
                             Dim fhas As Boolean = True
                             ' A property is written only if the file lacks it or holds a different
@@ -93,14 +93,14 @@ Public Class MultiDocArray : Inherits DBDocArray
                             End If
                             If Not fhas Then
                                 Select Case pt.SmapTyp
-                                    Case PROP_CLASS.GROUP_CALC
+                                    Case PROP_CLASS.CUSTOM
                                         smi.gs.gds.Props.AddPropsRow(icnt, vd.VariantID, CInt(pt.SmapTyp), 0, pt.Name, pt.strVal)
-                                    Case PROP_CLASS.GROUP_BASE
+                                    Case PROP_CLASS.CAD
                                         ' Base properties are stored relative to
                                         ' Core.PropCadStart, so an Id_prop of PropCadStart + 5 is
                                         ' written as 5.
                                         smi.gs.gds.Props.AddPropsRow(icnt, vd.VariantID, CInt(pt.SmapTyp), pt.Id_prop - Core.PropCadStart, "", pt.strVal)
-                                    Case PROP_CLASS.GROUP_WORK
+                                    Case PROP_CLASS.STANDARD
                                         smi.gs.gds.Props.AddPropsRow(icnt, vd.VariantID, CInt(pt.SmapTyp), pt.Id_prop, "", pt.strVal)
                                 End Select
                                 icnt += 1

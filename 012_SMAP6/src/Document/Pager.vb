@@ -278,7 +278,7 @@ Namespace Document
 
         Public Event DataChange() Implements Base.I_Reportable.DataChange
 
-        Friend Sub Fill(ByRef DT As DataTable, ByVal Pfilter As Base.PropertyIDList, Dfilter As Base.DocAttribList, ByVal FilterChanged As Boolean, ByVal units As Boolean, ByVal RemoveC As Boolean, ByVal SortCOl As Integer)
+        Friend Sub Fill(ByRef DT As DataTable, ByVal Pfilter As Base.PropertyIDList, Dfilter As Base.DocAttribList, ByVal FilterChanged As Boolean, ByVal units As Boolean, ByVal RemoveC As Boolean, ByVal SortCOl As Integer) Implements Base.I_Reportable.Fill
             CType(Data, MultiDocArray).Fill(DT, Pfilter, Dfilter, FilterChanged, units, RemoveC, SortCOl)
         End Sub
 
@@ -292,7 +292,7 @@ Namespace Document
         ''' <summary>
         ''' set the DBFilter of current pager , load new docs according toit
         ''' </summary>
-        Property Filter() As Base.DBFilter
+        Property Filter() As Base.DBFilter Implements Base.I_Filtrable.Filter
             Get
                 ' The filter is created on first access and hooked so that any later update
                 ' reloads the pager.

@@ -103,14 +103,14 @@ Namespace Document
                 prval.NumVal(1) = maxVal
 
                 prval.StrVal = strval
-                prval.ValFormat = VAL_FORMAT.val_rangeorval
+                prval.ValFormat = VAL_FORMAT.COMMON
                 vd.Add(prval)
             Else
                 prval = CType(vd(id_prop), ValueDef)
                 prval.NumVal(0) = minVal
                 prval.NumVal(1) = maxVal
                 prval.StrVal = strval
-                prval.ValFormat = VAL_FORMAT.val_rangeorval
+                prval.ValFormat = VAL_FORMAT.COMMON
             End If
         End Sub
 
@@ -230,9 +230,9 @@ Namespace Document
         Public Shared ReadOnly Property CadPropsByCad(ByVal ct As CAD_TYPE) As CAD_ID()
             Get
                 Select Case ct
-                    Case CAD_TYPE.SolidEdge
+                    Case CAD_TYPE.SOLIDEDGE
                         Return SolidEdgeProps
-                    Case CAD_TYPE.ThinkDesign
+                    Case CAD_TYPE.EMPTY
                         Return New CAD_ID() {}
                     Case Else
                         Return New CAD_ID() {}
@@ -242,9 +242,9 @@ Namespace Document
         Public Shared ReadOnly Property CadCountByCad(ByVal ct As CAD_TYPE) As Integer
             Get
                 Select Case ct
-                    Case CAD_TYPE.SolidEdge
+                    Case CAD_TYPE.SOLIDEDGE
                         Return SolidEdgeCount
-                    Case CAD_TYPE.ThinkDesign
+                    Case CAD_TYPE.EMPTY
                         Return 0
                     Case Else
                         Return 0
@@ -293,13 +293,10 @@ Namespace Document
         ''' </summary>
         Public Shared Function GetPropCadType(ByVal cid As AlleVia.Common.Streams.CAD_ID) As CAD_TYPE
             Select Case cid
-                Case CAD_ID.NOT_TO_REPORT
-                    Return CAD_TYPE.Unknown
-                Case CAD_ID.de_Part_Number _
-                , CAD_ID.de_Revision_Number _
-                , CAD_ID.de_GUID _
-                , CAD_ID.de_Design_State
-                    Return CAD_TYPE.SolidEdge
+                Case CAD_ID.EMPTY
+                    Return CAD_TYPE.EMPTY
+                Case CAD_ID.strMaterial To CAD_ID.strWeb
+                    Return CAD_TYPE.SOLIDEDGE
                 Case Else
                     Throw New ArgumentException("unknown cad prop id=" & cid.ToString)
             End Select
@@ -417,7 +414,7 @@ Namespace Document
         Property File(ByVal pc As AlleVia.Common.Streams.PROP_CLASS, ByVal id As Integer) As String
             Get
                 Select Case pc
-                    Case PROP_CLASS.std
+                    Case PROP_CLASS.STANDARD
                         Return Std(id)
                     Case PROP_CLASS.cad
                         Return Cad(id)
@@ -427,7 +424,7 @@ Namespace Document
             End Get
             Set(ByVal Value As String)
                 Select Case pc
-                    Case PROP_CLASS.std
+                    Case PROP_CLASS.STANDARD
                         Std(id) = Value
                     Case PROP_CLASS.cad
                         Cad(id) = Value
@@ -712,7 +709,7 @@ Namespace Document
 
         Public Overridable Function IsClassSupported(pc As PROP_CLASS) As Boolean Implements SMAP6.Base.I_PropMan.IsClassSupported
             Select Case pc
-                Case PROP_CLASS.std _
+                Case PROP_CLASS.STANDARD _
                 , PROP_CLASS.cad _
                 , PROP_CLASS.custom
                     Return True

@@ -116,7 +116,7 @@ Namespace Document
             Try
                 ' Write errors are only reported through ErrFileList. Without a list they are
                 ' dropped silently.
-                WriteXML(Me, Me.srcPath, System.Data.XmlWriteMode.IgnoreSchema)
+                FileServer.WriteXML(Me, Me.srcPath, System.Data.XmlWriteMode.IgnoreSchema)
             Catch ex As Exception
                 If ErrFileList IsNot Nothing Then
                     ErrFileList.Add(String.Format("'{0}': {1}", Me.srcPath, ex.Message))
@@ -130,7 +130,7 @@ Namespace Document
             Clear()
 
             Try
-                ReadXML(Me, Me.srcPath, System.Data.XmlReadMode.IgnoreSchema)
+                FileServer.ReadXML(Me, Me.srcPath, System.Data.XmlReadMode.IgnoreSchema)
             Catch ex As Exception
                 ' A missing file is the normal first run and is not reported. An unreadable file
                 ' may have left partial rows, so the table is cleared again.
@@ -316,13 +316,13 @@ Namespace Document
             T = prop
         End Sub
 
-        Public Overloads Sub AcceptChanges() Implements I_Reportable.AcceptChanges
+        Public Overloads Sub AcceptChanges()
             MyBase.AcceptChanges()
             RaiseEvent DataChange()
         End Sub
 
         Public Event EditRequest()
-        Public Sub OnEditRequest() Implements I_Reportable.OnEditRequest
+        Public Sub OnEditRequest()
             RaiseEvent EditRequest()
         End Sub
     End Class

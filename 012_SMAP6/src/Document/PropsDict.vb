@@ -248,7 +248,7 @@ Public Class PropIDByTypeNameComparer
     ''' Here x and y are property IDs, looked up in DBCache.Properties before comparing.
     ''' </summary>
     Public Overrides Function Compare(x As Object, y As Object) As Integer
-        Return MyBase.Compare(Base.DBCache.Properties(CInt(x)), Base.DBCache.Properties(CInt(y)))
+        Return MyBase.Compare(DBCache.Properties(CInt(x)), DBCache.Properties(CInt(y)))
     End Function
 End Class
 Public Class PropByTypeNameComparer

@@ -40,7 +40,7 @@ Namespace Document
         End Property
         Public Property DisplayUnit() As String
             Get
-                If UnitClass = UNIT_CLASS.U_CUSTOM Then
+                If UnitClass = UNIT_CLASS.CUSTOM Then
                     Return CustomUnit
                 Else
                     Return UnitMan.UnitToString(UnitClass, Unit)
@@ -57,8 +57,8 @@ Namespace Document
 
                 ' A bare "-" maps to radians in the angle class.
                 If aString = "-" Then
-                    UnitClass = UNIT_CLASS.U_ANGLE
-                    Unit = Streams.UNIT.U_RAD
+                    UnitClass = UNIT_CLASS.ANGLE
+                    Unit = Streams.UNIT.RAD_UNIT
                     Exit Property
                 End If
 
@@ -85,14 +85,14 @@ Namespace Document
                     Case -1
                         Return ""
                     Case 10, 20
-                        If VarType = VAR_TYPE.VT_BOOL Then
+                        If VarType = VAR_TYPE.BOOL Then
                             Try
                                 Return Singleton(Of LRS).Instance(BOOL.ToString, "#" & BOOL.ToString)
                             Catch
                                 Return BOOL.ToString
                             End Try
                         Else
-                            If ValFormat = VAL_FORMAT.F_TYPE_STRING Then
+                            If ValFormat = VAL_FORMAT.COMMON Then
                                 Return StrVal
                             Else
                                 Return UnitMan.ValueToString(objValue, UnitClass, Unit, ValFormat)
@@ -123,7 +123,7 @@ Namespace Document
                         Else
                             objValue = UnitMan.ValueFromStringAndUnit(Value, UnitClass, Unit, ValFormat)
                         End If
-                        If ValFormat = VAL_FORMAT.F_TYPE_STRING Then
+                        If ValFormat = VAL_FORMAT.COMMON Then
                             StrVal = Value
                         End If
                     Case 30
@@ -156,7 +156,7 @@ Namespace Document
             Get
                 ' The unit is appended after a space only if there is unit text and the value is
                 ' not a string. A value "12.5" with unit "m" gives "12.5 m".
-                If DisplayUnit.Length > 0 And ValFormat <> VAL_FORMAT.F_TYPE_STRING Then
+                If DisplayUnit.Length > 0 And ValFormat <> VAL_FORMAT.COMMON Then
                     Return DisplayValue & " " & DisplayUnit
                 Else
                     Return DisplayValue
@@ -220,13 +220,13 @@ Namespace Document
                 ' The accessor follows the VarType derived from UnitClass. An unknown type reads
                 ' as Nothing, and writing to it clears both the text and the number.
                 Select Case VarType
-                    Case VAR_TYPE.VT_R8
+                    Case VAR_TYPE.DBL
                         Return DBL
-                    Case VAR_TYPE.VT_LPSTR
+                    Case VAR_TYPE.STR
                         Return STR
-                    Case VAR_TYPE.VT_BOOL
+                    Case VAR_TYPE.BOOL
                         Return BOOL
-                    Case VAR_TYPE.VT_FILETIME
+                    Case VAR_TYPE.DAT
                         Return DAT
                     Case Else
                         Return Nothing
@@ -235,13 +235,13 @@ Namespace Document
             Set(ByVal Value As Object)
                 Try
                     Select Case VarType
-                        Case VAR_TYPE.VT_R8
+                        Case VAR_TYPE.DBL
                             DBL = Value
-                        Case VAR_TYPE.VT_LPSTR
+                        Case VAR_TYPE.STR
                             STR = Value
-                        Case VAR_TYPE.VT_BOOL
+                        Case VAR_TYPE.BOOL
                             BOOL = Value
-                        Case VAR_TYPE.VT_FILETIME
+                        Case VAR_TYPE.DAT
                             DAT = Value
                         Case Else
                             StrVal = ""
@@ -259,7 +259,7 @@ Namespace Document
             StrVal = ""
             ' Clear also resets the format to double, so a cleared string value is no longer shown
             ' from StrVal.
-            ValFormat = VAL_FORMAT.F_TYPE_DOUBLE
+            ValFormat = VAL_FORMAT.COMMON
 
         End Sub
     End Class
@@ -298,10 +298,8 @@ Namespace Document
         ''' </summary>
         Public Overrides Function IsClassSupported(ByVal pc As PROP_CLASS) As Boolean
             Select Case pc
-                Case PROP_CLASS.SC_NOTE, PROP_CLASS.SC_DOUB, _
-                    PROP_CLASS.SC_INTERVAL, PROP_CLASS.SC_FRACT, _
-                    PROP_CLASS.SC_DOUBHEX, PROP_CLASS.SC_SELECT,
-                    PROP_CLASS.SC_CUSTOM
+                Case PROP_CLASS.SMAP, PROP_CLASS.SMAPVAR, _
+                    PROP_CLASS.SMAPINT, PROP_CLASS.SMAPVECT
                     Return True
                 Case Else
                     Return False

@@ -119,7 +119,7 @@ Namespace Document
             pSAPFlag = New SmapManagProperty(sSAPFlag)
             pUserGUID = New SmapManagProperty(sUserGUID)
 
-            Status.SetValue(StatusResolver.GetStatus(STATUS.InWork))
+            Status.SetValue(StatusResolver.GetStatus(Base.STATUS.InWork))
             Revision.SetValue("0")
             Version.SetValue("0")
             OriginDocument.SetByNewFileName()
@@ -130,7 +130,7 @@ Namespace Document
             SAPFlag.ChangeValue("0")
             ' A fresh GUID is generated for every instance, so no two seeded documents share a
             ' UserGUID.
-            UserGUID.SetValue(Guids.GuidToString(System.Guid.NewGuid))
+            UserGUID.SetValue(AlleVia.Common.Streams.Guids.GuidToString(System.Guid.NewGuid))
 
 
         End Sub

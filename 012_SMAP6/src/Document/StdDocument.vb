@@ -69,7 +69,7 @@ Namespace Document
 
 #Region "generation"
 
-		Public Sub Generate(lm As SMAP6.Base.LogMan, Optional ShowProgress As Boolean = True, Optional ByVal cm As Cad.CADClient = Nothing)
+		Public Sub Generate(lm As SMAP6.Base.LogMan, Optional ShowProgress As Boolean = True, Optional ByVal cm As Base.Cad.CADClient = Nothing)
 
 			' A missing source is saved as status missing and listeners are notified before
 			' leaving. Once the source exists again, a stale missing status is cleared.
@@ -158,15 +158,15 @@ Namespace Document
 			End If
 		End Function
 
-		Public Sub Generate(xCAD As Cad.CADClient, lm As SMAP6.Base.LogMan, Optional ByVal ShowProgress As Boolean = True, Optional ByVal bShowEdit As Boolean = False)
+		Public Sub Generate(xCAD As Base.Cad.CADClient, lm As SMAP6.Base.LogMan, Optional ByVal ShowProgress As Boolean = True, Optional ByVal bShowEdit As Boolean = False)
 			Dim pm As New PropMan
 			GenerateFromSMAPInfo(ReadSMAPInfoFromDB(pm), pm, Me.VariantID, Me.SourceFP, Me.FilePath, lm, xCAD, ShowProgress, bShowEdit)
 			Me.StatusID = STATUS.docstat_generated
 			If FileServer.FileExists(Me.FilePath) Then
 				' The global CAD client is xCAD while synchronizing and is restored after
 				' OnDataChange.
-				Dim oldcm As SMAP6.Base.Cad.CADClient = Cad.CadServer.CADMan
-				Cad.CadServer.CADMan = xCAD
+				Dim oldcm As SMAP6.Base.Cad.CADClient = Base.Cad.CadServer.CADMan
+				Base.Cad.CadServer.CADMan = xCAD
 				m_AfterGener = True
 
 
@@ -176,7 +176,7 @@ Namespace Document
 				DBDoc._DeleteUGSrecord = True
 				m_AfterGener = False
 				OnDataChange()
-				Cad.CadServer.CADMan = oldcm
+				Base.Cad.CadServer.CADMan = oldcm
 			End If
 
 		End Sub
@@ -227,7 +227,7 @@ Namespace Document
 					End If
 				Next
 			End If
-			sif.nStreamType = STREAM_TYPE.SMAPINFO
+			sif.nStreamType = STREAM_TYPE.SINGLESTREAM
 			sif.strStreamFilePath = FilePath
 			sif.ss.SD.nPriority = Me.PriorityID
 
@@ -262,9 +262,9 @@ Namespace Document
 
 				' Only CAD, file and revision-class properties are transferred.
 				Select Case pvt.SmapTyp
-					Case PROP_CLASS.PC_SMAPCAD
-					Case PROP_CLASS.PC_FILE
-					Case PROP_CLASS.PC_SMAPREV
+					Case PROP_CLASS.SMAP
+					Case PROP_CLASS.SMAPVAR
+					Case PROP_CLASS.SMAPINT
 
 					Case Else
 						Continue For
@@ -303,7 +303,7 @@ Namespace Document
 						End If
 					End If
 				Next
-				If pvt.SmapTyp = PROP_CLASS.PC_SMAPREV Then
+				If pvt.SmapTyp = PROP_CLASS.SMAPINT Then
 					sif.pm.AddVal(0, itemID, 1, pvt.numVal(1), pvt.strVal, pvt.ValFormat)
 				End If
 			Next
@@ -386,7 +386,7 @@ Namespace Document
 						Dim pi As PropItem = si.pm.GetItem(index, 0, si.nAnyLang())
 						cm.g_SetMaterial(pi.strDisplayValue(), Nothing, False)
 					Else
-						cm.g_SetMaterial(pm.Cad(CAD_ID.CAD_MATERIAL), Nothing, False)
+						cm.g_SetMaterial(pm.Cad(CAD_ID.strMaterial), Nothing, False)
 					End If
 				Catch ex As Exception
 				End Try
@@ -485,7 +485,7 @@ Namespace Document
 				genf.strPartName = sif.ss.strAnyPartName
 
 				Try
-					pm.NewStd(FILE_ID.STD_TYPENUMMER, SystemInformation.UserName)
+					pm.NewStd(FILE_ID.strAuthor, SystemInformation.UserName)
 				Catch ex As Exception
 				End Try
 
@@ -497,14 +497,14 @@ Namespace Document
 					If Not rk Is Nothing Then company = CStr(rk.GetValue("Company", "Example Vendor Ltd"))
 					If Len(company) = 0 Then company = "Example Vendor Ltd"
 					If Not rk Is Nothing Then rk.Close()
-					pm.NewStd(FILE_ID.STD_LIEFERANT, company)
+					pm.NewStd(FILE_ID.strCompany, company)
 				Catch ex As Exception
 				End Try
 
 				Try
 					Select Case WritePartNameIn
 						Case NONE
-						Case STANDARD
+						Case eWritePartNameIn.STANDARD
 							If WritePartNameInStandard > 0 Then
 								If WritePartNameInStandard <= PropCadStart() Then
 									pm.NewStd(WritePartNameInStandard, sif.ss.strAnyPartName())
@@ -513,7 +513,7 @@ Namespace Document
 									pm.NewCad(cid4, sif.ss.strAnyPartName())
 								End If
 							End If
-						Case CUSTOM
+						Case eWritePartNameIn.CUSTOM
 							' When Part.Title, Revision.Title and STD_BENENNUNG are equal
 							' (including all empty), the last two are overwritten with the part
 							' name. Otherwise only the empty ones are filled. Part.Title itself is
@@ -526,14 +526,14 @@ Namespace Document
 								If pm.HasCustom("Revision.Title") Then tmp2 = pm.Custom("Revision.Title")
 
 								Dim tmp4 As String = ""
-								If pm.HasStd(FILE_ID.STD_BENENNUNG) Then tmp4 = pm.Std(FILE_ID.STD_BENENNUNG)
+								If pm.HasStd(FILE_ID.strTitle) Then tmp4 = pm.Std(FILE_ID.strTitle)
 
 								If tmp1 = tmp2 AndAlso tmp1 = tmp4 Then
 									pm.Custom("Revision.Title") = sif.ss.strAnyPartName()
-									pm.Std(FILE_ID.STD_BENENNUNG) = sif.ss.strAnyPartName()
+									pm.Std(FILE_ID.strTitle) = sif.ss.strAnyPartName()
 								Else
 									If Len(tmp2) = 0 Then pm.Custom("Revision.Title") = sif.ss.strAnyPartName()
-									If Len(tmp4) = 0 Then pm.Std(FILE_ID.STD_BENENNUNG) = sif.ss.strAnyPartName()
+									If Len(tmp4) = 0 Then pm.Std(FILE_ID.strTitle) = sif.ss.strAnyPartName()
 								End If
 							End If
 							pm.Custom(WritePartNameInCustom) = sif.ss.strAnyPartName()
@@ -551,9 +551,9 @@ Namespace Document
 					' The material is turned into a "mtr" key for the multilingual table. If the
 					' DB language has an entry, the text in the CAD install language replaces the
 					' material.
-					Dim strMat As String = "mtr" & Core.RemoveWhiteSpace(pm.Cad(CAD_ID.CAD_MATERIAL).Trim, " _'-.,;|/\")
+					Dim strMat As String = "mtr" & Core.RemoveWhiteSpace(pm.Cad(CAD_ID.strMaterial).Trim, " _'-.,;|/\")
 					If HasMulstr(strMat, DbLanguage) Then
-						pm.Cad(CAD_ID.CAD_MATERIAL) = GetMulStr(strMat, Cad.CADClient.CADInstallLang).Trim
+						pm.Cad(CAD_ID.strMaterial) = GetMulStr(strMat, Base.Cad.CADClient.CADInstallLang).Trim
 					End If
 				Catch ex As Exception
 				End Try
@@ -564,16 +564,16 @@ Namespace Document
 				' local path of the target.
 				Select Case FileServer.GetFileSystem(strTarget)
 					Case FILE_SYSTEM.FILESYSTEM
-						If cm Is Nothing Then cm = Cad.CadServer.CADMan
+						If cm Is Nothing Then cm = Base.Cad.CadServer.CADMan
 						Dim docnum As String = ""
 						Try
-							docnum = pm.Cad(CAD_ID.CAD_DOKNR)
+							docnum = pm.Cad(CAD_ID.strDocumentNumber)
 						Catch ex As Exception
 						End Try
 
 						Dim docrev As String = ""
 						Try
-							docrev = pm.Cad(CAD_ID.CAD_INDEX)
+							docrev = pm.Cad(CAD_ID.strRevisionNumber)
 						Catch ex As Exception
 						End Try
 
@@ -582,18 +582,18 @@ Namespace Document
 						If cm.g_AssignDocNumRev(docnum, docrev) Then
 							If docnum Is Nothing Then
 							Else
-								pm.Cad(CAD_ID.CAD_DOKNR) = docnum
+								pm.Cad(CAD_ID.strDocumentNumber) = docnum
 							End If
 							If docrev Is Nothing Then
 							Else
-								pm.Cad(CAD_ID.CAD_INDEX) = docrev
+								pm.Cad(CAD_ID.strRevisionNumber) = docrev
 							End If
 						End If
 						FileServer.Copy(strMother, strTarget, True)
 						GenerateInCAD(sif, pm, idVariant, strTarget, strTarget, cm, bShowEdit)
 
 					Case FILE_SYSTEM.SERVER
-						If cm Is Nothing Then cm = Cad.CadServer.CADMan
+						If cm Is Nothing Then cm = Base.Cad.CadServer.CADMan
 						GenerateInCAD(sif, pm, idVariant, strMother, strTarget, cm, bShowEdit)
 						FileServer.CheckOut(strTarget)
 
@@ -616,8 +616,8 @@ Namespace Document
 						' A private CAD instance is created and quit afterwards when no client or
 						' the global client was passed. ManagedMode is off for the generation and
 						' then restored.
-						If cm Is Nothing OrElse cm Is Cad.CadServer.CADMan Then
-							cm = New Cad.CADClient()
+						If cm Is Nothing OrElse cm Is Base.Cad.CadServer.CADMan Then
+							cm = New Base.Cad.CADClient()
 							cm.CAD_Create_Object(False)
 							mustQuit = True
 						End If

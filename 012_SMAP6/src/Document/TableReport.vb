@@ -1,4 +1,3 @@
-Imports SMAP6.Base.I_Report
 Imports System.ComponentModel
 Imports System.Data
 Imports AlleVia.Common
@@ -58,7 +57,7 @@ Public Class TableReport
 
 #Region "SmapProperty"
 
-    Public Property SortPropID() As Integer Implements Base.I_Report.SortPropID
+    Public Property SortPropID() As Integer
         Get
             Return m_SortCol
         End Get
@@ -67,7 +66,7 @@ Public Class TableReport
         End Set
     End Property
 
-    Public Property DisplayUnits() As Boolean Implements Base.I_Report.DisplayUnits
+    Public Property DisplayUnits() As Boolean
         Get
             Return m_DisplayUnits
         End Get
@@ -75,7 +74,7 @@ Public Class TableReport
             m_DisplayUnits = Value
         End Set
     End Property
-    Public Property RemoveEmptyCols() As Boolean Implements Base.I_Report.RemoveEmptyCols
+    Public Property RemoveEmptyCols() As Boolean
         Get
             Return m_RemoveEmptyC
         End Get
@@ -85,7 +84,7 @@ Public Class TableReport
     End Property
 
 
-    Public Overridable ReadOnly Property Data() As DataTable Implements Base.I_Report.Data
+    Public Overridable ReadOnly Property Data() As DataTable
         Get
             If m_Data Is Nothing Then m_Data = New DataTable
             Return m_Data
@@ -186,13 +185,13 @@ Public Class TableReport
 
     End Sub
 
-    Public Sub NotifyDataChange() Implements Base.I_Report.NotifyDataChange
+    Public Sub NotifyDataChange()
         RaiseEvent ReportDataChanged(Data)
     End Sub
 #End Region
 
 #Region "SmapPropColumns"
-    Public ReadOnly Property DataDisplayColumn(ByVal propID As Integer) As DataColumn Implements Base.I_Report.DataDisplayColumn
+    Public ReadOnly Property DataDisplayColumn(ByVal propID As Integer) As DataColumn
         Get
             ' Column names come from DBDocArray per property ID. A missing column yields Nothing,
             ' not an exception.
@@ -200,14 +199,14 @@ Public Class TableReport
         End Get
     End Property
 
-    Public ReadOnly Property DataNoUnitColumn(ByVal propID As Integer) As DataColumn Implements Base.I_Report.DataNoUnitColumn
+    Public ReadOnly Property DataNoUnitColumn(ByVal propID As Integer) As DataColumn
         Get
             Return Data.Columns(DBDocArray.GetNoUnitColName(propID))
         End Get
 
     End Property
 
-    Public ReadOnly Property DataNum0Column(ByVal propID As Integer) As DataColumn Implements Base.I_Report.DataNum0Column
+    Public ReadOnly Property DataNum0Column(ByVal propID As Integer) As DataColumn
         Get
             Return Data.Columns(DBDocArray.GetNum0ColName(propID))
         End Get
@@ -215,13 +214,13 @@ Public Class TableReport
     End Property
 
 
-    Public ReadOnly Property DataNum1Column(ByVal propID As Integer) As DataColumn Implements Base.I_Report.DataNum1Column
+    Public ReadOnly Property DataNum1Column(ByVal propID As Integer) As DataColumn
         Get
             Return Data.Columns(DBDocArray.GetNum1ColName(propID))
         End Get
     End Property
 
-    Public ReadOnly Property DataIsNumColumn(ByVal propID As Integer) As DataColumn Implements Base.I_Report.DataIsNumColumn
+    Public ReadOnly Property DataIsNumColumn(ByVal propID As Integer) As DataColumn
         Get
             Return Data.Columns(DBDocArray.GetIsNumColName(propID))
         End Get

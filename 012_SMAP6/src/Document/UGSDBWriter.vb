@@ -66,7 +66,7 @@ Public Class UGSDBWriter
                             prop.nUnit = nUnit
                             nUnitClass = ddat.nUnitClass
                             prop.nUnitClass = nUnitClass
-                            prop.nMultiValClass = MULTI_VAL_CLASS.MULTI_VAL_NO
+                            prop.nMultiValClass = MULTI_VAL_CLASS.NO_MULTI
                             nValFormat = .Item("nValFormat")
                             prop.setValFormat(.Item("nValFormat"), 0)
                             prop.setVal(CStr(.Item("strVal")), 0)

@@ -12,7 +12,7 @@ Public Class ChangeCatNameGuidException
     ''' </summary>
     Public Sub New(ByVal t As AlleVia.Common.Streams.GUID_TYPE, ByVal det As String)
         MyBase.New(t.ToString & ": " & det)
-        Me.Severity = AlleVia.Common.Messaging.MSG.Type.Information
+        Me.Severity = AlleVia.Common.Messaging.MSG.Type.INFO
     End Sub
 End Class
 End Namespace

@@ -369,10 +369,10 @@ Public MustInherit Class GuidAuthority
 
             'Read part guid
             Select Case si.nStreamType
-                Case STREAM_TYPE.PART
+                Case STREAM_TYPE.SINGLESTREAM
                     Streams.Guids.CheckGuid(si.ss.SD.guidPart)
                     If Not AssignPartGUID(si.stream.SH.guidCat, si.stream.SH.PartVersion, si.ss.SD.guidPart) Then ok = False
-                Case STREAM_TYPE.MULTI_PART
+                Case STREAM_TYPE.MULTISTREAM
                     Dim icat As Integer
                     For icat = 0 To si.ms.nPartCount - 1
                         Streams.Guids.CheckGuid(si.ms.SD(icat).guidPart)

@@ -62,7 +62,7 @@ Public Class GuidDBAuthority
             Then
             ' no guid could be found, return a new one
             If bSearchMode Then
-                Throw New GuidNotFoundException(GUID_TYPE.Category)
+                Throw New GuidNotFoundException(GUID_TYPE.CAT)
             End If
 
             If AlleVia.Common.Streams.Guids.IsEmptyGuid(guidCat) Then
@@ -123,7 +123,7 @@ Public Class GuidDBAuthority
             ' Only reachable when the path was found in the database.
             If sCatPathGuidNew Is Nothing Then
                 'Properties mismatch so we're considering whether to change the Cat-Name
-                Throw New ChangeCatNameGuidException(GUID_TYPE.Category, sCatPathGuidKeep & "; " & sErrPath)
+                Throw New ChangeCatNameGuidException(GUID_TYPE.CAT, sCatPathGuidKeep & "; " & sErrPath)
             End If
 
             ' may fail in failover-settings
@@ -177,7 +177,7 @@ Public Class GuidDBAuthority
         Return CheckAndAssign( _
                     guidCat, _
                     sCatPathGuidNew, _
-                    GUID_TYPE.Category, _
+                    GUID_TYPE.CAT, _
                     sErrPath)
     End Function
 
@@ -239,7 +239,7 @@ Public Class GuidDBAuthority
                     Len(sTst) > 1 _
                     AndAlso sTst <> sCharGuidDb _
                     Then
-                    Throw New GuidMergeException(GUID_TYPE.Custom, sCharGuidDb & " x " & sTst & " [" & AlleVia.Common.LRS.LangToSymbol([char].iLangID) & ": " & [char].strName & "]")
+                    Throw New GuidMergeException(GUID_TYPE.PROP, sCharGuidDb & " x " & sTst & " [" & AlleVia.Common.LRS.LangToSymbol([char].iLangID) & ": " & [char].strName & "]")
                 End If
             Next
         End If
@@ -252,7 +252,7 @@ Public Class GuidDBAuthority
             NewChar(a)
             If a.Cancel _
                 Or bSearchMode Then
-                Throw New GuidNotFoundException(GUID_TYPE.Custom)
+                Throw New GuidNotFoundException(GUID_TYPE.PROP)
             End If
 
             If AlleVia.Common.Streams.Guids.IsEmptyGuid(guidChar) Then
@@ -281,7 +281,7 @@ Public Class GuidDBAuthority
         Return CheckAndAssign( _
                     guidChar, _
                     sAuthority, _
-                    GUID_TYPE.Property, _
+                    GUID_TYPE.CHARACT, _
                     "#" & iProp)
     End Function
 
@@ -300,7 +300,7 @@ Public Class GuidDBAuthority
         Return CheckAndAssign( _
                     guidPart, _
                     sAuthority, _
-                    GUID_TYPE.Part, _
+                    GUID_TYPE.PART, _
                     sErr)
     End Function
 
@@ -335,7 +335,7 @@ Public Class GuidDBAuthority
         Return CheckAndAssign( _
                     guidCustom, _
                     sAuthority, _
-                    GUID_TYPE.Custom, _
+                    GUID_TYPE.PROP, _
                     "")
     End Function
 End Class

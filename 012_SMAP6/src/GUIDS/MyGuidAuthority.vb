@@ -16,7 +16,7 @@ Public Class MyGuidAuthority
 
     Public Overrides ReadOnly Property Type() As Base.GUID_AUTHORITY
         Get
-            Return Base.GUID_AUTHORITY.SMAP_DOC
+            Return Base.GUID_AUTHORITY.MY
         End Get
     End Property
 
@@ -39,7 +39,7 @@ Public Class MyGuidAuthority
         Return CheckAndAssign( _
                     guidChar, _
                     sAuthority, _
-                    GUID_TYPE.Custom, _
+                    GUID_TYPE.PROP, _
                     "#" & iProp) ' no db-def for prop name
     End Function
 
@@ -58,7 +58,7 @@ Public Class MyGuidAuthority
         Return CheckAndAssign( _
                     guidCat, _
                     sAuthority, _
-                    GUID_TYPE.Category, _
+                    GUID_TYPE.CAT, _
                     "") ' no state
     End Function
 
@@ -78,7 +78,7 @@ Public Class MyGuidAuthority
         Return CheckAndAssign( _
                     guidPart, _
                     sAuthority, _
-                    GUID_TYPE.Part, _
+                    GUID_TYPE.PART, _
                     "") ' no state
     End Function
 
@@ -98,7 +98,7 @@ Public Class MyGuidAuthority
         Return CheckAndAssign( _
                     guidCustom, _
                     sAuthority, _
-                    GUID_TYPE.Part, _
+                    GUID_TYPE.PART, _
                     "") ' no state
     End Function
 End Class

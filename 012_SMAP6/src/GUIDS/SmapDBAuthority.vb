@@ -4,7 +4,7 @@ Public Class SmapDBAuthority
 
     Public Overrides ReadOnly Property Type() As Base.GUID_AUTHORITY
         Get
-            Return Base.GUID_AUTHORITY.SMAP_DB
+            Return Base.GUID_AUTHORITY.DBFILE
         End Get
     End Property
 
