@@ -576,3 +576,114 @@ Namespace Document
         End Class
     End Class
 End Namespace
+
+Namespace Document
+    ''' <summary>The visual navigation tree (VisNavReport): nodes by navigation code and version, and the norms shown.</summary>
+    Public Class VisNavSet
+        Inherits DataSet
+        Public ReadOnly VisualNode As New VisualNodeDataTable
+        Public ReadOnly Norm As New NormDataTable
+        Public Sub New()
+            DataSetName = "VisNavSet"
+            Tables.Add(VisualNode)
+            Tables.Add(Norm)
+            Relations.Add("VisualNode_VisualNode", VisualNode.Columns("ID"), VisualNode.Columns("ParentID"), False)
+        End Sub
+
+        Public Class VisualNodeDataTable
+            Inherits TypedTable(Of VisualNodeRow)
+            Public Sub New()
+                MyBase.New("VisualNode", 0, "ID", GetType(Integer), "ID_cat", GetType(Integer), "VNC", GetType(String), "LangDesc", GetType(String),
+                           "Version", GetType(Integer), "ParentID", GetType(Integer), "NormID", GetType(Integer))
+                Columns("ID").AutoIncrement = True
+                Columns("ID_cat").DefaultValue = -1
+                Columns("VNC").DefaultValue = ""
+                Columns("Version").DefaultValue = Base.GUIDVer.EMPTY.Version.ToInteger
+                PrimaryKey = {Columns("VNC"), Columns("Version")}
+            End Sub
+            Public Function NewVisualNodeRow() As VisualNodeRow
+                Return NewTypedRow()
+            End Function
+            Public Sub AddVisualNodeRow(ByVal row As VisualNodeRow)
+                Rows.Add(row)
+            End Sub
+            Public Function AddVisualNodeRow(ByVal ID_cat As Integer, ByVal VNC As String, ByVal LangDesc As String, ByVal Version As Integer, ByVal parent As VisualNodeRow, ByVal norm As NormRow) As VisualNodeRow
+                Return AddTypedRow(Nothing, ID_cat, VNC, LangDesc, Version, If(parent Is Nothing, Nothing, parent("ID")), If(norm Is Nothing, Nothing, norm("ID")))
+            End Function
+            Public Function FindByVNCVersion(ByVal VNC As String, ByVal Version As Integer) As VisualNodeRow
+                Return CType(Rows.Find(New Object() {VNC, Version}), VisualNodeRow)
+            End Function
+        End Class
+
+        Public Class VisualNodeRow
+            Inherits DataRow
+            Friend Sub New(ByVal rb As DataRowBuilder)
+                MyBase.New(rb)
+            End Sub
+            Public ReadOnly Property ID_cat As Integer
+                Get
+                    Return CInt(Me("ID_cat"))
+                End Get
+            End Property
+            Public ReadOnly Property VNC As String
+                Get
+                    Return CStr(Me("VNC"))
+                End Get
+            End Property
+            Public ReadOnly Property LangDesc As String
+                Get
+                    Return CStr(Me("LangDesc"))
+                End Get
+            End Property
+            Public ReadOnly Property Version As Integer
+                Get
+                    Return CInt(Me("Version"))
+                End Get
+            End Property
+            Public Function GetVisualNodeRows() As VisualNodeRow()
+                Return GetChildRows("VisualNode_VisualNode").Cast(Of VisualNodeRow).ToArray
+            End Function
+        End Class
+
+        Public Class NormDataTable
+            Inherits TypedTable(Of NormRow)
+            Public Sub New()
+                MyBase.New("Norm", 1, "ID", GetType(Integer), "Name", GetType(String), "IsSelected", GetType(Boolean), "IsValid", GetType(Boolean))
+            End Sub
+            Public Function FindByID(ByVal ID As Integer) As NormRow
+                Return CType(Rows.Find(ID), NormRow)
+            End Function
+            Public Function AddNormRow(ByVal ID As Integer, ByVal Name As String, ByVal IsSelected As Boolean, ByVal IsValid As Boolean) As NormRow
+                Return AddTypedRow(ID, Name, IsSelected, IsValid)
+            End Function
+        End Class
+
+        Public Class NormRow
+            Inherits DataRow
+            Friend Sub New(ByVal rb As DataRowBuilder)
+                MyBase.New(rb)
+            End Sub
+            Public Property Name As String
+                Get
+                    Return CStr(Me("Name"))
+                End Get
+                Set(value As String)
+                    Me("Name") = value
+                End Set
+            End Property
+            Public ReadOnly Property IsSelected As Boolean
+                Get
+                    Return CBool(Me("IsSelected"))
+                End Get
+            End Property
+            Public Property IsValid As Boolean
+                Get
+                    Return CBool(Me("IsValid"))
+                End Get
+                Set(value As Boolean)
+                    Me("IsValid") = value
+                End Set
+            End Property
+        End Class
+    End Class
+End Namespace
