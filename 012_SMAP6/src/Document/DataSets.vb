@@ -671,10 +671,13 @@ Namespace Document
                     Me("Name") = value
                 End Set
             End Property
-            Public ReadOnly Property IsSelected As Boolean
+            Public Property IsSelected As Boolean
                 Get
                     Return CBool(Me("IsSelected"))
                 End Get
+                Set(value As Boolean)
+                    Me("IsSelected") = value
+                End Set
             End Property
             Public Property IsValid As Boolean
                 Get
@@ -682,6 +685,49 @@ Namespace Document
                 End Get
                 Set(value As Boolean)
                     Me("IsValid") = value
+                End Set
+            End Property
+        End Class
+    End Class
+End Namespace
+
+Namespace Document
+    ''' <summary>Bookmarked documents by path (BookmarkArray, kept in document.bmk).</summary>
+    Public Class BookMarkSet
+        Inherits DataSet
+        Public ReadOnly Bookmark As New BookmarkDataTable
+        Public Sub New()
+            DataSetName = "BookMarkSet"
+            Tables.Add(Bookmark)
+        End Sub
+
+        Public Class BookmarkDataTable
+            Inherits TypedTable(Of BookmarkRow)
+            Public Sub New()
+                MyBase.New("Bookmark", 1, "FilePath", GetType(String))
+            End Sub
+            Public Function FindByFilePath(ByVal FilePath As String) As BookmarkRow
+                Return CType(Rows.Find(FilePath), BookmarkRow)
+            End Function
+            Public Sub AddBookmarkRow(ByVal FilePath As String)
+                AddTypedRow(FilePath)
+            End Sub
+            Public Sub RemoveBookmarkRow(ByVal row As BookmarkRow)
+                Rows.Remove(row)
+            End Sub
+        End Class
+
+        Public Class BookmarkRow
+            Inherits DataRow
+            Friend Sub New(ByVal rb As DataRowBuilder)
+                MyBase.New(rb)
+            End Sub
+            Public Property FilePath As String
+                Get
+                    Return CStr(Me("FilePath"))
+                End Get
+                Set(value As String)
+                    Me("FilePath") = value
                 End Set
             End Property
         End Class

@@ -93,3 +93,9 @@ Namespace Document
         End Function
     End Class
 End Namespace
+
+Namespace Document
+    Partial Public Class BookmarkArray
+        Public Const DOC_SRC_NAME As String = "document.bmk"
+    End Class
+End Namespace

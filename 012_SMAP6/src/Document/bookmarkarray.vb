@@ -65,7 +65,7 @@ Public Class BookmarkArray
                End If
                ' A document with an empty GUID skips the ID list check. A Nothing list shows all
                ' documents, but an empty list hides every document that has a GUID.
-               If db_doc.GUIDVer.GUID <> GUIDs.EMPTY_GUID And m_guidA IsNot Nothing Then
+               If db_doc.GUIDVer.GUID <> AlleVia.Common.Streams.Guids.EMPTY_GUID And m_guidA IsNot Nothing Then
                   If Array.BinarySearch(m_guidA, db_doc.GUIDVer.GUID) < 0 Then
                      isShown = False
                   End If
@@ -101,7 +101,7 @@ Public Class BookmarkArray
                   Else
                      isShown = True
                   End If
-                  If db_doc.GUIDVer.GUID <> GUIDs.EMPTY_GUID And m_guidA IsNot Nothing Then
+                  If db_doc.GUIDVer.GUID <> AlleVia.Common.Streams.Guids.EMPTY_GUID And m_guidA IsNot Nothing Then
                      If Array.BinarySearch(m_guidA, db_doc.GUIDVer.GUID) < 0 Then
                         isShown = False
                      End If
