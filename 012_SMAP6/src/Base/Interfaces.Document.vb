@@ -4,6 +4,7 @@ Namespace Base
     ''' file builds together with the Document files.
     ''' </summary>
     Public Interface I_PropArray
+        Inherits IEnumerable
         Sub Add(ByVal value As I_Property)
         Function getNew() As I_Property
         ReadOnly Property Item(ByVal id As Integer) As I_Property
