@@ -118,10 +118,10 @@ Namespace Base
     End Enum
 
     Public Enum SmapPropTypes
-        SMAPAttribute = 0
-        SMAPInternal = 1
-        SmapHidden = 2
-        Custom = 3
+        SMAPAttribute = PROP_CLASS.SMAP
+        SMAPInternal = PROP_CLASS.SMAPVAR
+        SmapHidden = PROP_CLASS.SMAPINT
+        Custom = PROP_CLASS.CUSTOM
     End Enum
 
     Public Enum LinkType

@@ -47,7 +47,7 @@ Public Class PropsDict
         MaxID -= 1
         Return PropD
     End Function
-    Public ReadOnly Property Item(ByVal id As Integer) As I_Property Implements I_PropArray.Item
+    Default Public Overloads ReadOnly Property Item(ByVal id As Integer) As I_Property Implements I_PropArray.Item
         Get
             If Not MyBase.Contains(id.ToString) Then
                 Return Nothing
