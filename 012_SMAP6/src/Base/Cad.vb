@@ -1,5 +1,6 @@
 Imports AlleVia.Common
 Imports AlleVia.Common.Streams
+Imports SolidEdge.Constant.Interop
 
 Namespace Base.Cad
     Public Enum CheckSelectSetMode
@@ -270,10 +271,35 @@ Namespace Base.Cad
             WriteProp(GetDoc(doc), SET_EXTENDED, "Status", status.ToString)
         End Sub
 
-        ''' <summary>Shows the file properties of the document for editing.</summary>
+        ''' <summary>Lets the user edit the document's file properties (name and value per property set); OK writes them back.</summary>
         Public Sub g_EditProperties(ByVal doc As Object)
-            GetDoc(doc).Activate()
-            App.StartCommand(CInt(&HBB8B))
+            Dim d As Object = GetDoc(doc)
+            Dim t As New DataTable
+            t.Columns.Add("Set", GetType(String)).ReadOnly = True
+            t.Columns.Add("Name", GetType(String)).ReadOnly = True
+            t.Columns.Add("Value", GetType(String))
+            For Each pset As Object In d.Properties
+                For Each p As Object In pset
+                    t.Rows.Add(CStr(pset.Name), CStr(p.Name), If(p.Value Is Nothing, "", CStr(p.Value)))
+                Next
+            Next
+            t.AcceptChanges()
+            Using frm As New Form, grid As New DataGridView, ok As New Button, cancel As New Button
+                frm.Text = CStr(d.Name)
+                frm.Size = New Size(500, 400)
+                ok.Text = "OK" : ok.DialogResult = DialogResult.OK : ok.Dock = DockStyle.Bottom
+                cancel.Text = Singleton(Of LRS).Instance("strCancel", "Cancel") : cancel.DialogResult = DialogResult.Cancel : cancel.Dock = DockStyle.Bottom
+                grid.Dock = DockStyle.Fill
+                grid.AllowUserToAddRows = False
+                grid.DataSource = t
+                frm.Controls.AddRange({grid, ok, cancel})
+                frm.AcceptButton = ok
+                frm.CancelButton = cancel
+                If frm.ShowDialog() <> DialogResult.OK Then Return
+            End Using
+            For Each r As DataRow In t.Rows
+                If r.RowState = DataRowState.Modified Then WriteProp(d, CStr(r("Set")), CStr(r("Name")), CStr(r("Value")))
+            Next
         End Sub
 
         ''' <summary>
@@ -508,22 +534,22 @@ Namespace Base.Cad
             FileServer.DeleteFile(path, True)
         End Sub
 
-        ''' <summary>The length unit of the part selected (or open) in the CAD, for the mode's dialog.</summary>
+        ''' <summary>The length unit of the active document (the part just opened), for the mode's dialog; mm when none.</summary>
         Public Sub CheckSelectSetFile(ByVal mode As CheckSelectSetMode, ByRef nUnit As Integer)
             nUnit = CInt(UNIT.MM_UNIT)
             If m_App Is Nothing OrElse m_App.ActiveDocument Is Nothing Then Return
-            Try
-                Dim u As Object = m_App.ActiveDocument.UnitsOfMeasure
-                For Each uom As Object In u
-                    If CInt(uom.Type) = 1 Then 'length
-                        nUnit = If(CInt(uom.Value) = 59, CInt(UNIT.INCH_UNIT), CInt(UNIT.MM_UNIT))
-                    End If
-                Next
-            Catch ex As Exception
-            End Try
+            For Each uom As Object In m_App.ActiveDocument.UnitsOfMeasure
+                If CInt(uom.Type) = SolidEdge.Framework.Interop.UnitTypeConstants.igUnitDistance Then
+                    Select Case CType(CInt(uom.Units), UnitOfMeasureLengthReadoutConstants)
+                        Case UnitOfMeasureLengthReadoutConstants.seLengthMeter : nUnit = CInt(UNIT.M_UNIT)
+                        Case UnitOfMeasureLengthReadoutConstants.seLengthFoot, UnitOfMeasureLengthReadoutConstants.seLengthFootAbbr : nUnit = CInt(UNIT.FT_UNIT)
+                        Case Is < UnitOfMeasureLengthReadoutConstants.seLengthMeter : nUnit = CInt(UNIT.INCH_UNIT)
+                    End Select
+                End If
+            Next
         End Sub
 
-        ''' <summary>Places the part into the active assembly (bEmbed copies it into the SMAP folder's working area first).</summary>
+        ''' <summary>Places the part into the active assembly.</summary>
         Public Sub pf_Place(ByVal path As String, ByVal bEmbed As Boolean, ByVal bSimplify As Boolean, ByVal smapFolder As String)
             Dim asm As Object = GetDoc(Nothing)
             asm.Occurrences.AddByFilename(FileServer.GetLocalPath(path))
