@@ -246,11 +246,17 @@ Namespace Base.Cad
             v.Value = n
         End Sub
 
-        ''' <summary>Sets the description of a thread feature (the norm names its table).</summary>
+        ''' <summary>Sets the thread description of the part's thread feature with this name.</summary>
         Public Sub g_SetThreadDesc(ByVal feature As String, ByVal desc As String, ByVal norm As NORM_ID, ByVal doc As Object)
-            Dim d As Object = GetDoc(doc)
-            Dim v As Object = FindVariable(d, feature)
-            If v IsNot Nothing Then v.Formula = desc
+            For Each m As Object In GetDoc(doc).Models
+                For Each t As Object In m.Threads
+                    If String.Equals(CStr(t.Name), feature, StringComparison.OrdinalIgnoreCase) Then
+                        t.ThreadDescription = desc
+                        Return
+                    End If
+                Next
+            Next
+            Throw New ArgumentException("No thread feature " & feature)
         End Sub
 
         ''' <summary>A variable chosen from a list (DAS): the variable and its display name.</summary>
