@@ -87,7 +87,8 @@ namespace ViewerControl3d
         /// <summary>Writes the model seen with the given rotation (degrees) and zoom to an image file (format by extension, PNG otherwise).</summary>
         public void SaveImage(string path, string viewName, float rx, float ry, float rz, float zoom)
         {
-            var size = Width > 0 && Height > 0 ? Size : new Size(400, 300);
+            // A viewer kept out of sight (no size of its own) renders at a plain default size.
+            var size = Width >= 64 && Height >= 64 ? Size : new Size(640, 480);
             using (var bitmap = new Bitmap(size.Width, size.Height))
             using (var g = Graphics.FromImage(bitmap))
             {

@@ -3,6 +3,7 @@ using System.Runtime.CompilerServices;
 
 namespace PartCompare.GUI.ViewModels
 {
+    [TypeDescriptionProvider(typeof(PropertyChangedEventsProvider))]
     public class BaseViewModel : INotifyPropertyChanged
     {
         public event PropertyChangedEventHandler PropertyChanged;
