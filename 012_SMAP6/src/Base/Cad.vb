@@ -37,7 +37,7 @@ Namespace Base.Cad
     ''' </summary>
     Public Class CADClient
         Public Const PROG_ID As String = "SolidEdge.Application"
-        ''' <summary>Language the CAD system is installed in (material names are in it).</summary>
+        ''' <summary>Language the CAD system is installed in (material names are in it); set when the CAD is started.</summary>
         Public Shared CADInstallLang As Language = Language.English
         Private Shared ReadOnly CAD_EXTENSIONS As String() = {"par", "psm", "asm", "dft", "pwd"}
         Private Const SET_SUMMARY As String = "SummaryInformation"
@@ -88,6 +88,9 @@ Namespace Base.Cad
         Public Sub CAD_Create_Object(ByVal bVisible As Boolean)
             m_App = CreateObject(PROG_ID)
             Visible = bVisible
+            Dim lcid As Object = Nothing
+            m_App.GetGlobalParameter(SolidEdge.Framework.Interop.ApplicationGlobalConstants.seApplicationGlobalDefaultUserLangID, lcid)
+            CADInstallLang = LRS.LangFromLCID(CInt(lcid))
         End Sub
 
         ''' <summary>Works with an instance the caller already has.</summary>

@@ -147,16 +147,12 @@ Namespace Base
             Return FILE_SYSTEM.FILESYSTEM
         End Function
 
-        ''' <summary>Longest root folder a URL may have on the platform.</summary>
+        ''' <summary>
+        ''' Longest root folder a URL may have: half of the 256 characters a web store's address may
+        ''' have, the other half being left to the folders and files the suite puts below it.
+        ''' </summary>
         Public Shared Function URL_MAX_ROOT_LENGTH(ByVal platform As Settings.eTargetPlatform) As Integer
-            Select Case platform
-                Case Settings.eTargetPlatform.TDCE2
-                    Return 80
-                Case Settings.eTargetPlatform.MngIntegration
-                    Return 120
-                Case Else
-                    Return 150
-            End Select
+            Return 128
         End Function
 
         Public Shared Function IsValidPath(ByVal path As String) As Boolean
