@@ -116,7 +116,7 @@ Namespace Controls
                     node.catGUID = CStr(If(IsDBNull(row("aGUID")), Streams.Guids.EMPTY_GUID, row("aGUID")))
                     node.Norm = CInt(row("norm"))
                     node.Catalog = CInt(row("catalog"))
-                    node.nPartVersion = CInt(Conversion.Val(CStr(If(IsDBNull(row("version")), "0", row("version")))))
+                    node.nPartVersion = PartVersion(row("version"))
                 Next
                 For Each path As String In expanded
                     Dim n As CatNode = FindNode(path, False)
@@ -130,6 +130,16 @@ Namespace Controls
                 If n IsNot Nothing Then SelectedNode = n
             End If
         End Sub
+
+        ''' <summary>The version text of the table as the integer the streams keep (0 when there is none).</summary>
+        Private Shared Function PartVersion(ByVal v As Object) As Integer
+            If IsDBNull(v) OrElse String.IsNullOrEmpty(CStr(v)) Then Return 0
+            Try
+                Return New SmapVersion(CStr(v)).ToInteger
+            Catch ex As Exception
+                Return 0
+            End Try
+        End Function
 
         Private Sub m_Report_ReportDataChanged(ByVal sender As Object) Handles m_Report.ReportDataChanged
             Fill()

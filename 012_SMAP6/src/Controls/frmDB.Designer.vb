@@ -13,7 +13,7 @@ Namespace Controls
 
         Private components As System.ComponentModel.IContainer
 
-        Friend WithEvents DbSelect1 As SMAP6.Controls.DbSelect
+        Public WithEvents DbSelect1 As SMAP6.Controls.DbSelect
         Friend WithEvents btnOK As System.Windows.Forms.Button
         Friend WithEvents btnCancel As System.Windows.Forms.Button
 
