@@ -151,17 +151,16 @@ Namespace Base
 
         ''' <summary>
         ''' Takes the SMAP folder from the licence client and reads SMAPINIFile.sac from it. A value
-        ''' missing from the file keeps its default. With bCheckWrite the SMAP folder must be
+        ''' missing from the file (or no file) gets its default. With bCheckWrite the SMAP folder must be
         ''' writable.
         ''' </summary>
         Public Shared Function LoadSettings(lic As LicenseClient, Optional bCheckWrite As Boolean = False, Optional lm As LogMan = Nothing) As LOAD_SETTINGS_RESULT
-            If lm Is Nothing Then lm = New EmptyLogMan
             If lic Is Nothing Then Return LOAD_SETTINGS_RESULT.ERR_LICENSE
             Dim folder As String
             Try
                 folder = lic.SMAPFolder
             Catch ex As Exception
-                lm.Log(ex)
+                SharedLogBase.LogTo(lm, ex, LogMan.LOG_MODE.ALL)
                 Return LOAD_SETTINGS_RESULT.DLLError
             End Try
             If String.IsNullOrWhiteSpace(folder) OrElse Not FileServer.DirectoryExists(folder) Then
@@ -175,25 +174,16 @@ Namespace Base
             Try
                 ReadIni(IniFilePath)
             Catch ex As Exception
-                lm.Log(ex)
+                SharedLogBase.LogTo(lm, ex, LogMan.LOG_MODE.ALL)
                 Return LOAD_SETTINGS_RESULT.ERR_LOADING
             End Try
             If bCheckWrite AndAlso Not CanWrite(SMAPFolder) Then Return LOAD_SETTINGS_RESULT.ERR_WRITE_PERMISSION
             Return LOAD_SETTINGS_RESULT.NoError
         End Function
 
-        ''' <summary>
-        ''' Settings an OEM installation gives through the machine key (values SMAPFolder,
-        ''' DBServer, DBName) take the place of the loaded ones.
-        ''' </summary>
+        ''' <summary>The settings the installation saved (its SMAP folder), before any licence is asked for.</summary>
         Public Shared Sub LoadOEMSettings()
-            Dim key As Microsoft.Win32.RegistryKey = RegServer.OpenMachineKey(False)
-            If key Is Nothing Then Return
-            Using key
-                SMAPFolder = CStr(key.GetValue("OEM_SMAPFolder", SMAPFolder))
-                DBServer = CStr(key.GetValue("OEM_DBServer", DBServer))
-                DBName = CStr(key.GetValue("OEM_DBName", DBName))
-            End Using
+            LoadSettings(New LicenseClient)
         End Sub
 
         ''' <summary>Writes every value into SMAPINIFile.sac of the SMAP folder.</summary>
