@@ -7,18 +7,10 @@ Imports SMAP6.Document
 Public Class DefCharSetTests
     Implements IDisposable
 
-    Private ReadOnly deployed As String = IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "merklng.xml")
-    Private ReadOnly copied As Boolean
-
-    Public Sub New()
-        If Not IO.File.Exists(deployed) Then
-            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "merklng.xml"), deployed)
-            copied = True
-        End If
-    End Sub
+    Private ReadOnly copied As Boolean = Parts.DeployMerkLng()
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If copied Then IO.File.Delete(deployed)
+        If copied Then Parts.RemoveMerkLng()
     End Sub
 
     <Fact>

@@ -1,0 +1,124 @@
+Imports AlleVia.Common
+Imports AlleVia.Common.Streams
+Imports SMAP6.Base
+Imports SMAP6.Base.DB
+Imports SMAP6.Document
+Imports SMAP6.GUIDS
+
+' Settings, the CAD client and the property caches are shared, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>J3+J2, J1+J4, J11, J9: a standard-part family in the database (SQL Server stand-in).</summary>
+Public Class CategoryTests
+    Implements IClassFixture(Of SqlServerFixture), IDisposable
+
+    Private ReadOnly root As String = IO.Path.Combine(IO.Path.GetTempPath(), "smap6-cat-" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly mother As String
+    Private ReadOnly copied As Boolean = Parts.DeployMerkLng()
+
+    Public Sub New(ByVal server As SqlServerFixture)
+        Settings.DBName = "Cat" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Administrative.DBInfo.SetNewDBInfo(Nothing, Nothing, Executive.DBType.SqlServer, Nothing, Nothing)
+        DBCreator.ConnectDB(Settings.DBServer, Settings.DBName, Settings.DBServerUser, Settings.DBServerPwd, Nothing, Settings.eTargetPlatform.Classic, False)
+        DBCache.UseDB = True
+        Settings.StandardFolder = IO.Path.Combine(root, "std")
+        Settings.GenFolder = IO.Path.Combine(root, "gen")
+        Settings.WorkingFolder = IO.Path.Combine(root, "work")
+        IO.Directory.CreateDirectory(IO.Path.Combine(Settings.StandardFolder, "Nuts"))
+        mother = IO.Path.Combine(Settings.StandardFolder, "Nuts", "nuts.par")
+        Parts.NewNutFile(mother)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If copied Then Parts.RemoveMerkLng()
+        Try
+            IO.Directory.Delete(root, True)
+        Catch ex As IO.IOException
+        End Try
+    End Sub
+
+    Private Function Import() As Category
+        Dim cat As New Category
+        Dim abort As Boolean
+        Assert.True(cat.ReadSmapInfo(mother, abort))
+        Assert.False(abort)
+        cat.Synchronize()
+        Return cat
+    End Function
+
+    Private Shared Function ValueOf(ByVal d As DBDocument, ByVal name As String) As String
+        For Each pv As PropValTwin In d.Properties
+            If pv.Name = name Then Return pv.strVal
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub ImportsAFamilyIntoItsCategory()
+        Dim cat As Category = Import()
+        Assert.True(cat.ID > 0)
+        Assert.Equal(2, cat.Count)
+        For Each e As DictionaryEntry In cat
+            Dim d As StdDocument = CType(e.Value, StdDocument)
+            Assert.True(d.ID > 0)
+            Assert.True(d.IsInDB)
+        Next
+        Assert.Equal(cat.ID, DBCat.GetCatID_byGUIDver(cat.GUIDCat, cat.Version))
+    End Sub
+
+    <Fact>
+    Public Sub ReadsTheFamilyBackWithItsValues()
+        Dim cat As Category = Import()
+        Dim back As New Category
+        back.DB_Load(cat.ID)
+        Assert.Equal("Fasteners\Nuts", back.Branch)
+        Assert.Equal("ISO 4032", back.Specification)
+        Assert.Equal(2, back.Count)
+        Dim names As New List(Of String)
+        For Each e As DictionaryEntry In back
+            Dim d As New StdDocument(CType(e.Value, StdDocument).ID)
+            names.Add(d.PartName & "=" & ValueOf(d, "Size"))
+            Assert.Equal(cat.ID, d.ID_Cat)
+        Next
+        names.Sort()
+        Assert.Equal({"Hexagon nut M10=M10", "Hexagon nut M12=M12"}, names.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub CategoryReportListsTheCategory()
+        Dim cat As Category = Import()
+        Dim cats As New CatDict
+        cats.DB_Load()
+        Dim rep As New TableReportCat
+        rep.DataSource = cats
+        Assert.Equal(1, rep.Data.Rows.Count)
+        Assert.Equal("Fasteners\Nuts", rep.Data.Rows(0)("Branch"))
+        Assert.Equal(cat.GUIDCat, rep.Data.Rows(0)("aGUID"))
+    End Sub
+
+    <Fact>
+    Public Sub GuidDatabaseKeepsAssignedGuids()
+        Using dg As New DataGuide(GUID_AUTHORITY.DB, New MSSQLGuidDBClient(Settings.DBServer, "", Settings.DBServerUser, Settings.DBServerPwd))
+            Dim si As SMAPInfo = Parts.NutInfo()
+            Dim log As New MemoryLogMan
+            Assert.False(dg.AssignGUIDs(si, log)) 'new GUIDs are reported
+            Assert.Equal(5, log.Count)
+            Dim guidCat As String = si.stream.SH.guidCat, guidChar As String = si.pm.guidProp(0), guidPart As String = si.ms.SD(0).guidPart
+            Assert.False(Streams.Guids.IsEmptyGuid(guidCat))
+            Assert.False(Streams.Guids.IsEmptyGuid(guidChar))
+            Assert.False(Streams.Guids.IsEmptyGuid(guidPart))
+
+            Dim again As SMAPInfo = Parts.NutInfo()
+            dg.AssignGUIDs(again, New MemoryLogMan)
+            Assert.Equal(guidCat, again.stream.SH.guidCat)
+            Assert.Equal(guidChar, again.pm.guidProp(0))
+            Assert.True(dg.AssignGUIDs(si, New MemoryLogMan))
+            Assert.Equal(guidPart, si.ms.SD(0).guidPart)
+
+            Dim custom As String = Streams.Guids.EMPTY_GUID, custom2 As String = Streams.Guids.EMPTY_GUID
+            dg.AssignCustomGUID("Finish", custom)
+            dg.AssignCustomGUID("Finish", custom2)
+            Assert.Equal(custom, custom2)
+        End Using
+    End Sub
+End Class
