@@ -19,7 +19,7 @@ Namespace Controls
         Protected WithEvents btnLevelUp As SMAP6.Base.Controls.ToolTip.Button
         Protected WithEvents btnLevelTop As SMAP6.Base.Controls.ToolTip.Button
         Protected WithEvents paVisual As System.Windows.Forms.Panel
-        Protected WithEvents lvLevel As System.Windows.Forms.ListView
+        Protected WithEvents lvLevel As SMAP6.Controls.LevelListView
         Protected WithEvents imView As System.Windows.Forms.ImageList
         Protected WithEvents imSigns As System.Windows.Forms.ImageList
         Protected WithEvents imBackground As System.Windows.Forms.ImageList
@@ -36,7 +36,7 @@ Namespace Controls
             Me.btnLevelUp = New SMAP6.Base.Controls.ToolTip.Button()
             Me.btnLevelTop = New SMAP6.Base.Controls.ToolTip.Button()
             Me.paVisual = New System.Windows.Forms.Panel()
-            Me.lvLevel = New System.Windows.Forms.ListView()
+            Me.lvLevel = New SMAP6.Controls.LevelListView()
             Me.imView = New System.Windows.Forms.ImageList(Me.components)
             Me.imSigns = New System.Windows.Forms.ImageList(Me.components)
             Me.imBackground = New System.Windows.Forms.ImageList(Me.components)

@@ -188,3 +188,14 @@ Namespace Controls
         End Sub
     End Class
 End Namespace
+
+Namespace Controls
+    ''' <summary>The picture list of a navigation level; EditLabel renames the selected node.</summary>
+    Public Class LevelListView
+        Inherits ListView
+
+        Public Sub EditLabel()
+            If LabelEdit AndAlso SelectedItems.Count > 0 Then SelectedItems(0).BeginEdit()
+        End Sub
+    End Class
+End Namespace
