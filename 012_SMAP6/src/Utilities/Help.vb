@@ -25,7 +25,11 @@ Namespace Utilities
             Dim paths As String() = TopicPaths(topic)
             For Each path As String In paths
                 If FileServer.FileExists(path) Then
-                    Process.Start(FileServer.GetLocalPath(path))
+                    Try
+                        Process.Start(FileServer.GetLocalPath(path))
+                    Catch ex As Exception
+                        SharedLogBase.Log(ex)
+                    End Try
                     Return
                 End If
             Next

@@ -21,7 +21,7 @@ Namespace Utilities
         Public Sub Register_SMART(ByVal files As Collection, ByVal bOnlyGUIDs As Boolean, ByVal ddbPath As String)
             SmartInstallerResultOK = True
             NumericProgress(Text, files.Count, True)
-            AddResult(ddbPath)
+            If Not String.IsNullOrEmpty(ddbPath) Then AddResult(ddbPath)
             Show()
             Dim i As Integer = 0
             For Each mp As Multipar In files
