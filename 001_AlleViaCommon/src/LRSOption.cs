@@ -32,6 +32,7 @@ namespace AlleVia.Common
 
         NotLRSable = No,
         NoLRS = No,
+        False = No,
         Fix = No,
         Style = No,
         Constant = No,
