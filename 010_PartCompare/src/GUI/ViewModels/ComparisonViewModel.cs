@@ -436,7 +436,7 @@ namespace PartCompare.GUI.ViewModels
                     {
                         //The document opened in place and from the same time opened as a stand alone. Warn the user and set the 3D viewer null wittout sending error
 
-                        MessageBox.Show(Resources.InPlaceActivatedMsgInfo, text, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                        MessageBox.Show(string.Format(Resources.InPlaceActivatedMsgInfo, newPath), text, MessageBoxButtons.OK, MessageBoxIcon.Information);
                         DocumentManager.UnloadSolidEdgeDocument(newPath);
                         oldPath = "";
                         return oldPath;
@@ -516,7 +516,7 @@ namespace PartCompare.GUI.ViewModels
 
                     if (newDoc is Application.Documents.SEAssembly && !(newDoc as Application.Documents.SEAssembly).IsAssemblyContainsAllFiles())
                     {
-                        MessageBox.Show(Resources.AssemblyContainsNotAllParts, text,
+                        MessageBox.Show(string.Format(Resources.AssemblyContainsNotAllParts, newDoc.FullName), text,
                             MessageBoxButtons.OK, MessageBoxIcon.Warning);
                     }
 
@@ -552,7 +552,7 @@ namespace PartCompare.GUI.ViewModels
             catch (Exception ex)
             {
                 Logger.Error(ex);
-                MessageBox.Show(Resources.DocumentLoadError, text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                MessageBox.Show(string.Format(Resources.DocumentLoadError, ex.Message), text, MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
             finally
             {
@@ -705,7 +705,7 @@ namespace PartCompare.GUI.ViewModels
                 catch (Exception ex)
                 {
                     Logger.Error(ex);
-                    MessageBox.Show(Resources.DocumentLoadError, string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    MessageBox.Show(string.Format(Resources.DocumentLoadError, ex.Message), string.Empty, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 return result;
             }

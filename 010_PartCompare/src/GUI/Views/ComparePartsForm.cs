@@ -478,7 +478,7 @@ namespace PartCompare.GUI.Views
             Model.ReferenceDocument.FamilyMember?.Name == Model.WorkingDocument.FamilyMember?.Name &&
             (!Model.ReferenceDocument.FamilyMember.IsEmpty || !Model.WorkingDocument.FamilyMember.IsEmpty))
          {
-            MessageBox.Show(Resources.SelectedIdenticalFamilyMembersError, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+            MessageBox.Show(string.Format(Resources.SelectedIdenticalFamilyMembersError, Model.WorkingDocument.FamilyMember.Name, Path.GetFileName(Model.WorkingDocument.Model)), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             return true;
          }
 
@@ -955,7 +955,7 @@ namespace PartCompare.GUI.Views
          catch (Exception ex)
          {
             Logger.Error(ex);
-            MessageBox.Show(string.Format(Resources.ReportSavingErrorMessageTemplate, ex.Message), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+            MessageBox.Show(string.Format(Resources.ReportSavingErrorMessageTemplate, ex.Message, string.Empty), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
          }
          finally
          {

@@ -111,11 +111,11 @@ namespace PartCompare.GUI.Views
                     Logger.Error(e);
                     if (this.InvokeRequired)
                     {
-                        this.Invoke(new Action(() => MessageBox.Show(Resources.ComparisonServiceErrorMessageTemplate, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)));
+                        this.Invoke(new Action(() => MessageBox.Show(string.Format(Resources.ComparisonServiceErrorMessageTemplate, e.Message), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)));
                     }
                     else
                     {
-                        MessageBox.Show(Resources.ComparisonServiceErrorMessageTemplate, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show(string.Format(Resources.ComparisonServiceErrorMessageTemplate, e.Message), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
                     }
                 }
 
@@ -178,7 +178,7 @@ namespace PartCompare.GUI.Views
             // Cancels only after the user confirms; the dialog then closes with Cancel at once.
             if (MessageBox.Show(Resources.TaskCancelConfirmation, this.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
             {
-                _cts.Cancel();
+                _cts?.Cancel();
                 _bw.CancelAsync();
                 DialogResult = DialogResult.Cancel;
                 Logger.Info("Model Comparison was canceled by the User.");

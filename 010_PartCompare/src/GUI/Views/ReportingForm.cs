@@ -213,7 +213,7 @@ namespace PartCompare.GUI.Views
                 var result = await BridgeCQRS.Send(saveRequest);
                 if (result)
                 {
-                    MessageBox.Show(Resources.ReportSavedSuccessfully, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    MessageBox.Show(string.Format(Resources.ReportSavedSuccessfully, path), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 else
                 {
@@ -243,7 +243,7 @@ namespace PartCompare.GUI.Views
             catch (Exception ex)
             {
                 Logger.Error(ex);
-                MessageBox.Show(Resources.ReportSavingErrorMessageTemplate, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+                MessageBox.Show(string.Format(Resources.ReportSavingErrorMessageTemplate, ex.Message, path), this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
             finally
             {
