@@ -12,7 +12,8 @@ Imports SMAP6.GUIDS
 Public Class CategoryTests
     Implements IClassFixture(Of SqlServerFixture), IDisposable
 
-    Private ReadOnly root As String = IO.Path.Combine(IO.Path.GetTempPath(), "smap6-cat-" & Guid.NewGuid.ToString("N"))
+    ' the project's paths are Windows paths (MONO_IOMAP maps them)
+    Private ReadOnly root As String = (IO.Path.GetTempPath() & "smap6-cat-" & Guid.NewGuid.ToString("N")).Replace("/"c, "\"c)
     Private ReadOnly mother As String
     Private ReadOnly copied As Boolean = Parts.DeployMerkLng()
 
@@ -21,11 +22,11 @@ Public Class CategoryTests
         Administrative.DBInfo.SetNewDBInfo(Nothing, Nothing, Executive.DBType.SqlServer, Nothing, Nothing)
         DBCreator.ConnectDB(Settings.DBServer, Settings.DBName, Settings.DBServerUser, Settings.DBServerPwd, Nothing, Settings.eTargetPlatform.Classic, False)
         DBCache.UseDB = True
-        Settings.StandardFolder = IO.Path.Combine(root, "std")
-        Settings.GenFolder = IO.Path.Combine(root, "gen")
-        Settings.WorkingFolder = IO.Path.Combine(root, "work")
-        IO.Directory.CreateDirectory(IO.Path.Combine(Settings.StandardFolder, "Nuts"))
-        mother = IO.Path.Combine(Settings.StandardFolder, "Nuts", "nuts.par")
+        Settings.StandardFolder = root & "\std"
+        Settings.GenFolder = root & "\gen"
+        Settings.WorkingFolder = root & "\work"
+        IO.Directory.CreateDirectory(Settings.StandardFolder & "\Nuts")
+        mother = Settings.StandardFolder & "\Nuts\nuts.par"
         Parts.NewNutFile(mother)
     End Sub
 
@@ -82,6 +83,30 @@ Public Class CategoryTests
         Next
         names.Sort()
         Assert.Equal({"Hexagon nut M10=M10", "Hexagon nut M12=M12"}, names.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesAVariantFromItsMotherFile()
+        Dim cat As Category = Import()
+        Dim id As Integer = -1
+        For Each e As DictionaryEntry In cat
+            If CType(e.Value, StdDocument).VariantID = 1 Then id = CType(e.Value, StdDocument).ID
+        Next
+        Dim d As New StdDocument(id)
+        d.Generate(New MemoryLogMan, False)
+
+        Assert.True(IO.File.Exists(d.FilePath), d.FilePath)
+        Dim si As New SMAPInfo
+        si.Read(d.FilePath)
+        Assert.Equal(STREAM_TYPE.SINGLESTREAM, si.nStreamType)
+        Assert.Equal("Hexagon nut M12", si.ss.LD(Language.English).strPartName)
+        Assert.Equal("M12", si.pm.GetItem(0, 0, Language.English).strVal())
+        Dim pm As New PropMan
+        pm.ReadFile(d.FilePath)
+        Assert.Equal("1.0", pm.Custom(Singleton(Of LRS).Instance("strVersion", "#<strVersion>")))
+        Dim back As New StdDocument(id)
+        Assert.Equal(STATUS.docstat_generated, back.StatusID)
+        Assert.Equal(d.FilePath, back.FilePath)
     End Sub
 
     <Fact>

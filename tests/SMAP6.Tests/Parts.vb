@@ -51,7 +51,7 @@ Friend Module Parts
         Next
         si.gs = New GenStream()
         For i As Integer = 0 To 1
-            si.gs.gds.Vars.Rows.Add(i, "m", 8.0 + 2 * i, "mm")
+            si.gs.gds.Vars.Rows.Add(i, "PhysicalProperties_Accuracy", 0.9 + 0.05 * i, "") 'a variable every part of the CAD stand-in has
         Next
         Return si
     End Function

@@ -461,7 +461,7 @@ Namespace Document
 				Dim sif As SMAPInfo
 				' For a multi-variant stream only the chosen variant's single stream is separated
 				' out. A failed lookup surfaces as GenSMAPInfoCreationException.
-				If si.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.SINGLESTREAM Then
+				If si.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
 					Try
 						Dim ss As Streams.SingleStream = si.ms(idVariant)
 						genf.Advance("SS[" & idVariant & "]")

@@ -40,6 +40,7 @@ namespace SolidEdge.StandIn
         public bool DisplayAlerts { get; set; } = true;
         public bool Visible { get; set; }
         public bool ScreenUpdating { get; set; } = true;
+        public bool DelayCompute { get; set; }
         public int hWnd => 0;
         public string RegistryPath => @"Software\Unigraphics Solutions\Solid Edge\Version " + InstallData.MajorVersion;
         public Documents Documents => _documents;
