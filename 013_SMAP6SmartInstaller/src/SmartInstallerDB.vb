@@ -95,7 +95,7 @@ Public Class SmartInstallerDB
                 Return _HasInvalidPart
             End Get
             Set(ByVal Value As Boolean)
-                _HasInvalidPart = False
+                _HasInvalidPart = Value
             End Set
         End Property
         Public Property HasAllPartsGenerated() As Boolean
@@ -103,7 +103,7 @@ Public Class SmartInstallerDB
                 Return _HasAllPartsGenerated
             End Get
             Set(ByVal Value As Boolean)
-                _HasAllPartsGenerated = False
+                _HasAllPartsGenerated = Value
             End Set
         End Property
         Public Property Installed() As Boolean

@@ -35,7 +35,7 @@ Public Class frmMain
     ''' Saves the layout under the same "SmartInstaller" key the constructor loads it from.
     ''' </summary>
     Private Sub frmMain_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        oDB.Dispose()
+        If oDB IsNot Nothing Then oDB.Dispose()
         oDB = Nothing
         FormSet.SaveSet(Me, "SmartInstaller")
         Settings.SaveSettings()

@@ -1,0 +1,111 @@
+Imports SMAP6.SmartInstaller
+Imports C1.Win.C1FlexGrid
+
+''' <summary>
+''' SmartInstallerDB and the install dialog on a delivery and an installed database of the SQL
+''' Server stand-in.
+''' </summary>
+Public Class SmartInstallerTests
+    Implements IClassFixture(Of SqlServerFixture), IDisposable
+
+    Private ReadOnly m_Delivery As Delivery
+
+    Public Sub New(ByVal server As SqlServerFixture)
+        m_Delivery = New Delivery(server.Server)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Delivery.Delete()
+    End Sub
+
+    Private Function NewDB() As SmartInstallerDB
+        Return New SmartInstallerDB(New List(Of String) From {m_Delivery.MdfPath}, SMAP6.Base.Settings.DBServer, "xse220_" & SMAP6.Base.Settings.DBName, "sa", "smap")
+    End Function
+
+    <Fact>
+    Public Sub SmartInstallerDB_ReadsTheCategoriesAndDocumentsOfBothSides()
+        Dim oDB As SmartInstallerDB = NewDB()
+        Try
+            Assert.Equal(Delivery.V2.ToInteger, oDB.DeliveredVersion.ToInteger)
+            Assert.Equal(3, oDB.AllDocsCount)
+            Dim bolts As SmartInstallerDB.Category = oDB.Categories("Fasteners\Bolts")
+            Dim pins As SmartInstallerDB.Category = oDB.Categories("Pins")
+            Assert.True(bolts.Delivered And bolts.Installed And bolts.ForUpdate And bolts.HasInvalidPart)
+            Assert.True(pins.Delivered)
+            Assert.False(pins.Installed Or pins.HasInvalidPart)
+
+            bolts.LoadDocs(False)
+            Dim m8 As SmartInstallerDB.Document = bolts.Documents(Delivery.GuidOf("Bolt M8"))
+            Assert.True(m8.Delivered And m8.Installed And Not m8.Invalid)
+            Assert.Equal("bolts.par", m8.Multiparname)
+            Assert.Equal(Delivery.V1.ToInteger, m8.VersionInstalled)
+            Assert.Equal("Dimensions", CType(m8.Changes(1), SmartInstallerDB.Change).Description)
+            Dim m10 As SmartInstallerDB.Document = bolts.Documents(Delivery.GuidOf("Bolt M10"))
+            Assert.True(m10.Delivered And Not m10.Installed)
+            Dim old As SmartInstallerDB.Document = bolts.Documents(Delivery.GuidOf("Old Bolt"))
+            Assert.True(old.Installed And old.Invalid And old.Remove)
+        Finally
+            oDB.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>The dialog as the calling tool shows it, on the test's databases.</summary>
+    Private Function NewForm() As frmMain
+        Dim frm As New frmMain(False, "")
+        frm.DBServer = SMAP6.Base.Settings.DBServer
+        frm.DBName = "xse220_" & SMAP6.Base.Settings.DBName
+        frm.DBUser = "sa"
+        frm.DBPwd = "smap"
+        frm.DeliveryDBPaths = New List(Of String) From {m_Delivery.MdfPath}
+        frm.Show()
+        Return frm
+    End Function
+
+    Private Shared Function Node(ByVal frm As frmMain, ByVal ParamArray path As String()) As Windows.Forms.TreeNode
+        Dim n As Windows.Forms.TreeNode = frm.tvwCats.Nodes(0)
+        For Each p As String In path
+            n = n.Nodes.Cast(Of Windows.Forms.TreeNode).First(Function(c) c.Text = p)
+        Next
+        Return n
+    End Function
+
+    <Fact>
+    Public Sub Install_OfOneCategoryAddsItsPartsAndRemovesTheWithdrawnOne()
+        Using frm As frmMain = NewForm()
+            Assert.Equal(New AlleVia.Common.SmapVersion(Delivery.V2.ToInteger).ToString, frm.lblVer.Text)
+            frm.tvwCats.SelectedNode = Node(frm, "Fasteners", "Bolts")
+            Assert.Equal({"Bolt M10", "Bolt M8", "Old Bolt"}, Enumerable.Range(1, frm.flxDocs.Rows.Count - 1).Select(Function(r) CStr(frm.flxDocs(r, frm.flxDocs.Cols("Partname").Index))).OrderBy(Function(s) s).ToArray)
+            frm.UpdateAndAddToolStripMenuItem.PerformClick()
+            frm.btnInstall.PerformClick()
+            Assert.Equal(Windows.Forms.DialogResult.OK, frm.DialogResult)
+        End Using
+        Dim parts As Dictionary(Of String, Integer) = Delivery.Installed()
+        Assert.Equal({"Bolt M10", "Bolt M8"}, parts.Keys.OrderBy(Function(s) s).ToArray)
+        Assert.Equal(Delivery.V2.ToInteger, parts("Bolt M8"))
+    End Sub
+
+    <Fact>
+    Public Sub Install_TakesThePartTicksOverTheCategoryAction()
+        Using frm As frmMain = NewForm()
+            frm.tvwCats.SelectedNode = Node(frm, "Pins")
+            frm.UpdateAndAddToolStripMenuItem.PerformClick()
+            frm.tvwCats.SelectedNode = Node(frm, "Fasteners", "Bolts")
+            Dim grid As C1FlexGrid = frm.flxDocs
+            Dim m8 As Integer = grid.FindRow("Bolt M8", 1, grid.Cols("Partname").Index, True)
+            Assert.True(grid.StartEditing(m8, grid.Cols("Remove").Index))
+            Assert.Equal(CheckEnum.Checked, grid.GetCellCheck(m8, grid.Cols("Remove").Index))
+            frm.btnInstall.PerformClick()
+        End Using
+        Assert.Equal({"Pin 6"}, Delivery.Installed().Keys.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub Cancel_ClosesWithoutChange()
+        Using frm As frmMain = NewForm()
+            frm.UpdateAndAddToolStripMenuItem.PerformClick()
+            frm.btnCancel.PerformClick()
+            Assert.False(frm.Visible)
+        End Using
+        Assert.Equal({"Bolt M8", "Old Bolt"}, Delivery.Installed().Keys.OrderBy(Function(s) s).ToArray)
+    End Sub
+End Class
