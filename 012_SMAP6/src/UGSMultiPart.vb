@@ -28,8 +28,8 @@ Public Class UGSMultiPart : Inherits SMAP6.Document.Category
     Public Overrides Sub Delete(id As Integer)
         ' The GUID entry is removed first, because the document must still be in the base
         ' collection to read its GUID.
-        If DocbyID.ContainsKey(id) Then
-            DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(CType(DocbyID.Item(id), SMAP6.Base.I_Document).GUIDVer.GUID))
+        If DocbyID.ContainsKey(id.ToString) Then
+            DocByGuid.Remove(AlleVia.Common.Streams.Guids.GuidFromString(CType(DocbyID.Item(id.ToString), SMAP6.Base.I_Document).GUIDVer.GUID))
         End If
 
         MyBase.Delete(id)

@@ -63,6 +63,7 @@ Public Class CategoryTests
             Dim d As StdDocument = CType(e.Value, StdDocument)
             Assert.True(d.ID > 0)
             Assert.True(d.IsInDB)
+            Assert.Same(d, cat(d.ID)) 're-keyed under the id the database gave it
         Next
         Assert.Equal(cat.ID, DBCat.GetCatID_byGUIDver(cat.GUIDCat, cat.Version))
     End Sub

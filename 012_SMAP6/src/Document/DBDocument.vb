@@ -425,6 +425,7 @@ Namespace Document
                 End If
             Next
             DA = Nothing
+            Return True
         End Function
         Function DB_ReadAllLinks(DA As I_SMAPDocArray, Optional bForceRead As Boolean = False) As Boolean Implements I_SMAPDocument.DB_ReadAllLinks
             ' Membership is checked by ID, so a different instance with the same ID is not added.
@@ -435,6 +436,7 @@ Namespace Document
                     DB_ReadAllLinks(d, DA, bForceRead)
                 End If
             Next
+            Return True
         End Function
         Protected Function DB_ReadAllLinks(W As DBDocument, DA As I_SMAPDocArray, Optional bForceRead As Boolean = False) As Boolean
             If W.DB_ReadMainLinks(DA, bForceRead) = -1 Then Return False
@@ -443,6 +445,7 @@ Namespace Document
                     DB_ReadAllLinks(d, DA, bForceRead)
                 End If
             Next
+            Return True
         End Function
         Overloads Function DB_ReadMainReferences(Optional bForceRead As Boolean = False) As Integer Implements I_SMAPDocument.DB_ReadMainReferences
             Return DB_ReadMainReferences(GetNewArray, bForceRead)

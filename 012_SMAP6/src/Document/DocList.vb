@@ -107,8 +107,8 @@ Namespace Document
         Overridable Sub OnDocIDChanged(ByVal oldId As Integer)
             Dim doc As I_Document
 
-            If DocbyID.Contains(oldId) Then
-                doc = CType(DocbyID(oldId), I_Document)
+            If DocbyID.Contains(oldId.ToString) Then
+                doc = CType(DocbyID(oldId.ToString), I_Document)
                 Delete(oldId)
                 Add(doc)
             End If

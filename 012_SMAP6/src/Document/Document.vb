@@ -108,7 +108,8 @@ Namespace Document
             Private ve As IDictionaryEnumerator
             Public Sub New(ByVal aowner As DocArray)
                 owner = aowner
-                ve = owner.DocbyID.GetEnumerator()
+                ' A copy is walked, so a document re-keyed while it is visited (OnDocIDChanged) does not end the walk.
+                ve = New Hashtable(owner.DocbyID).GetEnumerator()
             End Sub
             Public ReadOnly Property Current() As Object Implements IEnumerator.Current
                 Get
