@@ -1995,7 +1995,7 @@ Public Class PFCOM
         Catch ex As System.Exception
             Return TC_RESULT.NO_STREAM
         End Try
-        If info.nStreamType <> STREAM_TYPE.Part Then
+        If info.nStreamType <> STREAM_TYPE.SINGLESTREAM Then
             Return TC_RESULT.NO_STREAM
         End If
         Dim docID As Integer
@@ -2017,9 +2017,9 @@ Public Class PFCOM
         Try
             Dim pm As New SMAP6.Document.PropMan
             SMAP6.Base.Cad.CadServer.CADMan.ReadAllProps(pm, locPrt, True, True)
-            ItemID = pm.Cad(CAD_ID.PartNumber)
-            RevID = pm.Cad(CAD_ID.PartRevision)
-            ItemName = pm.Cad(CAD_ID.PartName)
+            ItemID = pm.Cad(CAD_ID.strDocumentNumber)
+            RevID = pm.Cad(CAD_ID.strRevisionNumber)
+            ItemName = pm.Cad(CAD_ID.strDescription)
         Catch ex As System.Exception
             Dim DebugErrorMsg As String = "PFCOM:Exception [" & ex.ToString & "]"
             SMAP6.Base.ErrorLog.DefaultLog(DebugErrorMsg, SMAP6.Base.ErrorLog.LogType.Debug)
@@ -2054,9 +2054,9 @@ Public Class PFCOM
             Dim st As New AlleVia.Common.Streams.SMAPInfo
             st.Read(SMAP6.Base.FileServer.DownloadForRead(FullFilePath), True, True, False)
             Select Case st.nStreamType
-                Case AlleVia.Common.Streams.STREAM_TYPE.Part
+                Case AlleVia.Common.Streams.STREAM_TYPE.SINGLESTREAM
                     Return SP_RESULT.GENERATED_PART
-                Case AlleVia.Common.Streams.STREAM_TYPE.MultiPart
+                Case AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM
                     Return SP_RESULT.MULTI_PART
             End Select
         Catch ex As System.Exception
