@@ -630,10 +630,13 @@ Namespace Document
                     Return CStr(Me("VNC"))
                 End Get
             End Property
-            Public ReadOnly Property LangDesc As String
+            Public Property LangDesc As String
                 Get
                     Return CStr(Me("LangDesc"))
                 End Get
+                Set(value As String)
+                    Me("LangDesc") = value
+                End Set
             End Property
             Public ReadOnly Property Version As Integer
                 Get
