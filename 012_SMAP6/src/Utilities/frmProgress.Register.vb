@@ -71,7 +71,7 @@ Namespace Utilities
                 AddResult(String.Format(Singleton(Of LRS).Instance("strSINoSmapInfo", "{0}: not registered, the file holds no SMAPINFO stream."), mp.Name))
                 Return False
             Catch ex As Exception
-                AddResult(String.Format("{0}: {1}", mp.Name, ex.Message))
+                AddResult(String.Format(Singleton(Of LRS).Instance("strSIError", "{0}: not registered, {1}"), mp.Name, ex.Message))
                 Return False
             End Try
             AddResult(String.Format(Singleton(Of LRS).Instance("strSIRegistered", "{0}: {1} parts registered in {2}."), mp.Name, nDocs, cat.Branch))
