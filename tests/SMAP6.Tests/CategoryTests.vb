@@ -69,6 +69,36 @@ Public Class CategoryTests
     End Sub
 
     <Fact>
+    Public Sub ImportingAgainKeepsTheRecords()
+        Dim first As Category = Import()
+        Dim ids As New List(Of Integer)
+        For Each e As DictionaryEntry In first
+            ids.Add(CType(e.Value, StdDocument).ID)
+        Next
+        Dim second As Category = Import()
+        Assert.Equal(first.ID, second.ID)
+        For Each e As DictionaryEntry In second
+            Assert.Contains(CType(e.Value, StdDocument).ID, ids)
+        Next
+        Dim back As New Category
+        back.DB_Load(first.ID)
+        Assert.Equal(2, back.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FileWithoutStreamOrOutsideTheStandardFolderIsRefused()
+        Dim plain As String = Settings.StandardFolder & "\Nuts\plain.par"
+        Parts.NewPartFile(plain)
+        Dim abort As Boolean
+        Assert.Throws(Of StreamReadException)(Function() New Category().ReadSmapInfo(plain, abort))
+
+        Dim outside As String = root & "\nuts.par"
+        Parts.NewNutFile(outside)
+        Assert.False(New Category().ReadSmapInfo(outside, abort))
+        Assert.True(abort)
+    End Sub
+
+    <Fact>
     Public Sub ReadsTheFamilyBackWithItsValues()
         Dim cat As Category = Import()
         Dim back As New Category

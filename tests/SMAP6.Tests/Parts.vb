@@ -56,9 +56,17 @@ Friend Module Parts
         Return si
     End Function
 
-    ''' <summary>The nut family as a mother part file: a part of the CAD stand-in with the stream and a title.</summary>
+    ''' <summary>The nut family as a mother part file: a part of the CAD stand-in with the stream, its GUIDs set as an edited file has them.</summary>
     Public Sub NewNutFile(ByVal path As String)
         NewPartFile(path)
-        NutInfo().Write(path)
+        Dim si As SMAPInfo = NutInfo()
+        si.stream.SH.guidCat = Streams.Guids.GuidToString(Guid.NewGuid)
+        For i As Integer = 0 To si.pm.nPropSum - 1
+            si.pm.setGuidProp(i, Streams.Guids.GuidToString(Guid.NewGuid))
+        Next
+        For i As Integer = 0 To si.ms.nPartCount - 1
+            si.ms.SD(i).guidPart = Streams.Guids.GuidToString(Guid.NewGuid)
+        Next
+        si.Write(path)
     End Sub
 End Module
