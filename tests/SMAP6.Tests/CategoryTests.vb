@@ -99,6 +99,31 @@ Public Class CategoryTests
     End Sub
 
     <Fact>
+    Public Sub RegistersAPartWithItsFileProperties()
+        Dim path As String = root & "\bracket.par"
+        Parts.NewPartFile(path)
+        Dim pm As New PropMan
+        pm.Std(FILE_ID.strTitle) = "Bracket"
+        pm.WriteFile(path, True)
+
+        Dim d As New DBDocument(path)
+        d.Synchronize()
+        Assert.True(d.ID > 0)
+        Assert.True(d.IsInDB)
+        Assert.Equal("Bracket", New StdDocument(d.ID).Properties(FILE_ID.strTitle).StrVal)
+
+        pm.Std(FILE_ID.strTitle) = "Bracket, long"
+        pm.WriteFile(path, True)
+        Dim again As New DBDocument(path)
+        again.Synchronize()
+        Assert.Equal(d.ID, again.ID)
+        Assert.Equal("Bracket, long", New StdDocument(d.ID).Properties(FILE_ID.strTitle).StrVal)
+
+        Assert.True(again.DB_Delete())
+        Assert.False(again.IsInDB)
+    End Sub
+
+    <Fact>
     Public Sub ReadsTheFamilyBackWithItsValues()
         Dim cat As Category = Import()
         Dim back As New Category
