@@ -474,6 +474,10 @@ namespace AlleVia.Common.Streams
                     }
                 }
             }
+            catch (StreamNotFoundException) when (!bIgnoreErrors)
+            {
+                throw;
+            }
             catch (Exception ex2)
             {
                 if (bIgnoreErrors) Log(ex2);

@@ -102,7 +102,7 @@ Public Class RegisterTests
 
         Assert.Equal({"Bolt M10", "Bolt M8", "Nut M8"}, PartsInDB())
         Dim report As String = IO.File.ReadAllText(log)
-        Assert.True(report.Contains(plain & ": not registered, "), report)
+        Assert.True(report.Contains(plain & ": not registered, the file holds no SMAPINFO stream."), report)
         Assert.True(report.Contains(bolts & ": 2 parts registered in Fasteners\Bolts"), report)
         Assert.True(report.Contains(nuts & ": 1 parts registered in Fasteners\Nuts"), report)
     End Sub

@@ -90,7 +90,7 @@ Public Class CategoryTests
         Dim plain As String = Settings.StandardFolder & "\Nuts\plain.par"
         Parts.NewPartFile(plain)
         Dim abort As Boolean
-        Assert.Throws(Of StreamReadException)(Function() New Category().ReadSmapInfo(plain, abort))
+        Assert.Throws(Of NoSmapStreamException)(Function() New Category().ReadSmapInfo(plain, abort))
 
         Dim outside As String = root & "\nuts.par"
         Parts.NewNutFile(outside)
