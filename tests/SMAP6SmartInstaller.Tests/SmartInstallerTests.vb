@@ -5,6 +5,7 @@ Imports C1.Win.C1FlexGrid
 ''' SmartInstallerDB and the install dialog on a delivery and an installed database of the SQL
 ''' Server stand-in.
 ''' </summary>
+<Collection("Settings")>
 Public Class SmartInstallerTests
     Implements IClassFixture(Of SqlServerFixture), IDisposable
 
