@@ -1,11 +1,12 @@
+Imports System.Reflection
 Imports SMAP6.SmartInstaller
 Imports C1.Win.C1FlexGrid
 
 ''' <summary>
-''' SmartInstallerDB and the install dialog on a delivery and an installed database of the SQL
-''' Server stand-in.
+''' SmartInstallerDB, the install dialog and Updater on a delivery and an installed database of
+''' the SQL Server stand-in. Here every licence is refused, so Updater.Update stops at its licence
+''' check; the install behind the check is called directly.
 ''' </summary>
-<Collection("Settings")>
 Public Class SmartInstallerTests
     Implements IClassFixture(Of SqlServerFixture), IDisposable
 
@@ -100,6 +101,22 @@ Public Class SmartInstallerTests
         Assert.Equal({"Pin 6"}, Delivery.Installed().Keys.ToArray)
     End Sub
 
+    <Fact(Skip:="the SQL Server stand-in does not yet bind an unqualified ORDER BY name to the select-list column (QueryDocs)")>
+    Public Sub Find_SelectsTheFirstPartFoundAndFindNextTheOther()
+        Using frm As frmMain = NewForm()
+            frm.findManager.Controls.Find("txtQuery", True)(0).Text = "bolt m"
+            Dim btnFind As Windows.Forms.Button = frm.findManager.Controls.Find("btnFind", True)(0)
+            Dim grid As C1FlexGrid = frm.flxDocs
+            Dim found As New List(Of String)
+            For i As Integer = 1 To 2
+                btnFind.PerformClick()
+                Assert.Equal("Bolts", frm.tvwCats.SelectedNode.Text)
+                found.Add(CStr(grid(grid.Row, grid.Cols("Partname").Index)))
+            Next
+            Assert.Equal({"Bolt M10", "Bolt M8"}, found.OrderBy(Function(s) s).ToArray)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Cancel_ClosesWithoutChange()
         Using frm As frmMain = NewForm()
@@ -108,5 +125,36 @@ Public Class SmartInstallerTests
             Assert.False(frm.Visible)
         End Using
         Assert.Equal({"Bolt M8", "Old Bolt"}, Delivery.Installed().Keys.OrderBy(Function(s) s).ToArray)
+    End Sub
+
+    Private Shared Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args As Object()) As Object
+        Return GetType(Updater).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+    End Function
+
+    <Fact>
+    Public Sub AddAndUpdateAll_WithoutLicenceChangesNothing()
+        Dim upd As New Updater(New List(Of String) From {m_Delivery.MdfPath})
+        Assert.False(upd.AddAndUpdateAll())
+        Assert.Equal({"Bolt M8", "Old Bolt"}, Delivery.Installed().Keys.OrderBy(Function(s) s).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub Install_BehindTheLicenceCheckAddsAndUpdatesEveryDeliveredCategory()
+        Dim upd As New Updater(New List(Of String) From {m_Delivery.MdfPath}, "xse220_" & SMAP6.Base.Settings.DBName)
+        Assert.True(CBool(CallPrivate(upd, "CheckDDBContent")))
+        Dim oDB As SmartInstallerDB = NewDB()
+        Try
+            ' as Update sets them for AddAndUpdateAll
+            For Each cat As SmartInstallerDB.Category In oDB.Categories.Values
+                cat.SetByUser = True
+                cat.InstallationType = SmartInstallerDB.CatToInstal.UpdateAdd
+            Next
+            Assert.True(CBool(CallPrivate(upd, "Instalation", oDB)))
+        Finally
+            oDB.Dispose()
+        End Try
+        Dim parts As Dictionary(Of String, Integer) = Delivery.Installed()
+        Assert.Equal({"Bolt M10", "Bolt M8", "Pin 6"}, parts.Keys.OrderBy(Function(s) s).ToArray)
+        Assert.Equal(Delivery.V2.ToInteger, parts("Bolt M8"))
     End Sub
 End Class
