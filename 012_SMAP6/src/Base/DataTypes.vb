@@ -6,7 +6,6 @@ Namespace Base
     Public Enum STATUS
         Unknown = 0
         GENERATED = 1
-        NOT_GENERATED = 2
         New_document = 3
         InWork = 4
         Reviewed = 5
@@ -23,6 +22,7 @@ Namespace Base
         'names of other versions
         Status_unknown = Unknown
         Doc_unkwown = Unknown
+        NOT_GENERATED = Unknown 'a document whose file was never made (or is gone, see DBDocument.DB_Update)
         docstat_generated = GENERATED
         SD_NEW = New_document
     End Enum
