@@ -453,6 +453,7 @@ Public Class PFCOM
             Dim l As SMAP6.Base.Licensing.LicenseClient = de.Value
             l.ReleaseLicense()
         Next
+        catalogLics.Clear()
     End Sub
 #End Region 'Generation routines
 
@@ -764,13 +765,13 @@ Public Class PFCOM
                     Try
                         SMAP6.Base.FileServer.CreateDir(_GenFolder)
                     Catch ex As Exception
-                        ret = ret + 2 * 1024 * 1024 * 2
+                        ret = ret + 8 * 1024 * 1024
                     End Try
                 End If
             End If
             SMAP6.Base.Settings.GenFolder = _GenFolder
         Else
-            ret = ret + 2 * 1024 * 1024 * 2
+            ret = ret + 8 * 1024 * 1024
         End If
         If Len(_CategoryDescriptionFolder) <> 0 Then
             If Not SMAP6.Base.FileServer.DirectoryExists(_CategoryDescriptionFolder) Then
@@ -1625,10 +1626,15 @@ Public Class PFCOM
         If m_DBNameChanged Then
             Try
                 SetupDBInfo()
+                m_LastErr = 0
+                m_LastErrStr = ""
             Catch ex As SMAP6.Base.DB.DBCannotConnectException
                 If wrapperIsSmapX Then
                     SMAP6.Base.DBCreator.ConnectDB(_DBServer, _DBName, _DBServerUser, _DBServerPwd, SMAP6.Document.Cache.StdProperties, Nothing, False)
                     SetupDBInfo()
+                Else
+                    m_LastErr = 2
+                    m_LastErrStr = ex.Message
                 End If
             Catch ex As System.Exception
                 Dim DebugErrorMsg As String = "PFCOM:Exception [" & ex.ToString & "]"
