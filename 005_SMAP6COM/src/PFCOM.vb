@@ -771,7 +771,7 @@ Public Class PFCOM
             End If
             SMAP6.Base.Settings.GenFolder = _GenFolder
         Else
-            ret = ret + 8 * 1024 * 1024
+            ret = ret + 2 * 1024 * 1024 * 2
         End If
         If Len(_CategoryDescriptionFolder) <> 0 Then
             If Not SMAP6.Base.FileServer.DirectoryExists(_CategoryDescriptionFolder) Then
