@@ -29,9 +29,11 @@ Friend Class Delivery
         Dim standIn As Type = GetType(SolidEdge.StandIn.Application) 'loads the stand-in, so CreateObject finds it
         IO.Directory.CreateDirectory(Folder)
         ' Registration reads the default characteristics from merklng.xml next to the program (here
-        ' the test host), as an installation puts it; it stays there for the other tests.
+        ' the test host), as an installation puts it, once per process: they are read at once, since
+        ' other test assemblies put the file there and take it away again.
         Dim merkLng As String = IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "merklng.xml")
         If Not IO.File.Exists(merkLng) Then IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "merklng.xml"), merkLng)
+        Assert.NotNull(DefCharSet.merk)
         ' Delivery databases are opened with Integrated Security: NTLM_USER_FILE names the login.
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("NTLM_USER_FILE")) Then
             Dim users As String = IO.Path.Combine(IO.Path.GetTempPath, "smap6si_ntlm_users")
