@@ -362,11 +362,36 @@ namespace SqlServerStandIn
             }
             Concatenation(t, parameters);
             Top(t);
+            OrderBy(t);
             if (t.Count > 0 && t[0].Is("UPDATE"))
             {
                 t = UpdateFrom(t);
             }
             return t;
+        }
+
+        /// <summary>SQL Server binds an unqualified ORDER BY name to the select-list column of that name; SQLite calls it ambiguous.</summary>
+        private static void OrderBy(List<Tok> t)
+        {
+            int from = t.Count > 0 && t[0].Is("SELECT") ? Find(t, 1, "FROM") : -1;
+            int order = from < 0 ? -1 : Find(t, from, "ORDER");
+            for (int i = order < 0 ? t.Count : order + 2; i < t.Count; i++)
+            {
+                if (t[i].Kind != TK.Word || t[i - 1].IsOp(".") || (i + 1 < t.Count && t[i + 1].IsOp(".")))
+                {
+                    continue;
+                }
+                for (int j = 3; j < from; j++)
+                {
+                    if (t[j].IsName && t[j - 1].IsOp(".") && (t[j + 1].IsOp(",") || j + 1 == from)
+                        && string.Equals(t[j].Text, t[i].Text, StringComparison.OrdinalIgnoreCase))
+                    {
+                        t.InsertRange(i, new[] { t[j - 2], t[j - 1] });
+                        i += 2;
+                        break;
+                    }
+                }
+            }
         }
 
         private static int TopLevelComma(List<Tok> t, int from, int end)

@@ -101,7 +101,7 @@ Public Class SmartInstallerTests
         Assert.Equal({"Pin 6"}, Delivery.Installed().Keys.ToArray)
     End Sub
 
-    <Fact(Skip:="the SQL Server stand-in does not yet bind an unqualified ORDER BY name to the select-list column (QueryDocs)")>
+    <Fact>
     Public Sub Find_SelectsTheFirstPartFoundAndFindNextTheOther()
         Using frm As frmMain = NewForm()
             frm.findManager.Controls.Find("txtQuery", True)(0).Text = "bolt m"
