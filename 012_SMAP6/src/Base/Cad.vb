@@ -564,20 +564,30 @@ Namespace Base.Cad
             asm.Occurrences.AddByFilename(FileServer.GetLocalPath(path))
         End Sub
 
-        ''' <summary>Fills the document's links (I_LinkHolder) with the files the assembly uses.</summary>
-        Public Sub rvmGetMainLinks(ByVal doc As I_LinkHolder, ByVal bAll As Boolean, ByVal bAbsolute As Boolean, ByVal coll As Collection)
-            Dim holder As Object = doc
-            WithDocument(CStr(holder.FilePath), False, Function(d)
-                                                           doc.Links.Clear()
-                                                           For Each occ As Object In d.Occurrences
-                                                               Dim f As String = CStr(occ.OccurrenceFileName)
-                                                               If coll IsNot Nothing AndAlso Not coll.Contains(f) Then coll.Add(f, f)
-                                                               Dim l As I_Document = doc.Links.getNew
-                                                               l.FilePath = If(bAbsolute, f, FileServer.GetFileName(f))
-                                                               doc.Links.Add(l)
-                                                           Next
-                                                           Return True
-                                                       End Function)
+        ''' <summary>
+        ''' Fills the document's links (I_LinkHolder) with the files the assembly uses. Without
+        ''' bAbsolute a file missing at its stored path is looked for in the assembly's folder. A
+        ''' file coll already holds is linked as that document, others are added to coll.
+        ''' </summary>
+        Public Sub rvmGetMainLinks(ByVal doc As I_LinkHolder, ByVal bAll As Boolean, ByVal bAbsolute As Boolean, ByVal coll As I_DocArray)
+            Dim path As String = CStr(CType(doc, Object).FilePath)
+            WithDocument(path, False, Function(d)
+                                          doc.Links.Clear()
+                                          For Each occ As Object In d.Occurrences
+                                              Dim f As String = CStr(occ.OccurrenceFileName)
+                                              If Not bAbsolute AndAlso Not FileServer.FileExists(f) Then f = FileServer.BuildPath(FileServer.GetParentFolderName(path), FileServer.GetFileName(f))
+                                              Dim l As I_Document
+                                              If coll IsNot Nothing AndAlso coll.Contains(f) Then
+                                                  l = coll.Item(f)
+                                              Else
+                                                  l = doc.Links.getNew
+                                                  l.FilePath = f
+                                                  If coll IsNot Nothing Then coll.Add(l)
+                                              End If
+                                              doc.Links.Add(l)
+                                          Next
+                                          Return True
+                                      End Function)
         End Sub
 
         ''' <summary>Nothing to start: the links are written through the CAD itself.</summary>
