@@ -52,7 +52,8 @@ namespace AlleVia.Common.Streams
             SCREW = 2,
             BOLT_SCREW = 3,
             WASHER = 128,
-            NUT = 256
+            NUT = 256,
+            GENERIC = 512
         }
         protected class BCStreamVer55 : StreamVersionInfo
         {

@@ -141,7 +141,7 @@ Public Class EditReport
         ' The material at load time is kept so that Write calls the CAD server only when the
         ' material has actually changed.
         Try
-            strMaterial = pm.Cad(CAD_ID.material)
+            strMaterial = pm.Cad(CAD_ID.strMaterial)
         Catch ex As Exception
         End Try
 
@@ -168,9 +168,9 @@ Public Class EditReport
 
             Case STREAM_TYPE.EMPTY
                 ss = Nothing
-            Case STREAM_TYPE.SINGLE_STREAM
+            Case STREAM_TYPE.SINGLESTREAM
                 ss = si.ss
-            Case STREAM_TYPE.MULTI_STREAM
+            Case STREAM_TYPE.MULTISTREAM
                 If nVariant >= si.ms.nPartCount Then nVariant = 0
                 ' A variant index beyond the part count falls back to variant 0. For example, with
                 ' nPartCount 3 a requested variant 5 reads variant 0.
@@ -308,7 +308,7 @@ Public Class EditReport
 
 
         Try
-            Dim mat As String = pm.Cad(CAD_ID.material)
+            Dim mat As String = pm.Cad(CAD_ID.strMaterial)
             ' The CAD connection is opened only for a changed material. Any failure here is
             ' ignored and does not stop the stream writes.
             If mat.Equals(strMaterial) = False Then
@@ -387,9 +387,9 @@ Public Class EditReport
     ''' <remarks></remarks>
     Public Sub LoadFileProps()
         For Each pvt As PropValTwin In pm
-            If (pvt.SmapTyp = PROP_CLASS.CUSTOMSTRING And Document.Document.IsReportableProp(pvt.Name)) Or _
-                pvt.SmapTyp = PROP_CLASS.FILESTRING Or _
-                pvt.SmapTyp = PROP_CLASS.FILESTRING_NUMBER Then
+            If (pvt.SmapTyp = PROP_CLASS.CUSTOM And Document.Document.IsReportableProp(pvt.Name)) Or _
+                pvt.SmapTyp = PROP_CLASS.STANDARD Or _
+                pvt.SmapTyp = PROP_CLASS.CAD Then
                 data.FileProps.AddFilePropsRow(pvt.Id_prop, CType(pvt.SmapTyp, Integer), pvt.Name, pvt.strVal, 0)
             End If
         Next
@@ -408,11 +408,11 @@ Public Class EditReport
 
         For Each r As EditDataSet.FilePropsRow In data.FileProps
                 Select Case CType(r._nPropClass, PROP_CLASS)
-                    Case PROP_CLASS.FILESTRING
+                    Case PROP_CLASS.STANDARD
                         pm.Item(r._idProp).StrVal = r.strValue
-                    Case PROP_CLASS.FILESTRING_NUMBER
+                    Case PROP_CLASS.CAD
                         pm.Item(r._idProp).StrVal = r.strValue
-                    Case PROP_CLASS.CUSTOMSTRING
+                    Case PROP_CLASS.CUSTOM
                         pm.Custom(r.strName) = r.strValue
                 End Select
         Next
@@ -429,7 +429,7 @@ Public Class EditReport
             ' Quotes are doubled for the DataTable filter syntax, so O'Ring becomes 'O''Ring'. A
             ' value is copied only for exactly one match; zero or several matches leave the row
             ' unchanged.
-            rCMatch = data.Chars.Select("strName='" & Replace(r.strName, "'", "''") & "' AND _nPropClass=" & PROP_CLASS.VARIABLE)
+            rCMatch = data.Chars.Select("strName='" & Replace(r.strName, "'", "''") & "' AND _nPropClass=" & PROP_CLASS.SMAPVAR)
             If rCMatch.Length = 1 Then r.strValue = rCMatch(0).strValueVariable
         Next
 
@@ -438,9 +438,18 @@ Public Class EditReport
 #End Region
 
 #Region " PartType "
+    ''' <summary>
+    ''' Id for a new file property row: one below the smallest id in the table, and below 0, so it
+    ''' never meets the (also negative) ids of custom properties read from the file.
+    ''' </summary>
+    Public Function NewFilePropID() As Integer
+        Dim m As Object = data.FileProps.Compute("MIN(_idProp)", "")
+        Return Math.Min(If(IsDBNull(m), 0, CInt(m)), 0) - 1
+    End Function
+
     Private Function PTRow() As EditDataSet.FilePropsRow
         Dim r() As EditDataSet.FilePropsRow
-        r = data.FileProps.Select("_nPropClass = " & PROP_CLASS.CUSTOMSTRING & _
+        r = data.FileProps.Select("_nPropClass = " & PROP_CLASS.CUSTOM & _
                                     " AND strName='PartType'")
 
 
@@ -474,10 +483,9 @@ Public Class EditReport
             If rpt Is Nothing Then
                 Dim r As EditDataSet.FilePropsRow = data.FileProps.NewFilePropsRow
 
-                r._nPropClass = PROP_CLASS.CUSTOMSTRING
-                ' A new row takes the negated row count as id and the row count as sort key. With
-                ' 5 rows, that is id -5 and sort 5.
-                r._idProp = -data.FileProps.Rows.Count
+                r._nPropClass = PROP_CLASS.CUSTOM
+                ' A new row takes an id below every id in the table and the row count as sort key.
+                r._idProp = NewFilePropID()
                 r._nSort = data.FileProps.Rows.Count
                 r.strName = "PartType"
                 r.strValue = value
@@ -689,7 +697,7 @@ Public Class EditReport
     Public Sub AddChar(ByVal value As I_SMAPProperty)
 
         Select Case value.SmapType
-            Case PROP_CLASS.VARIABLE, PROP_CLASS.CHANGEABLE_CONST, PROP_CLASS.CONST_TEXT
+            Case PROP_CLASS.SMAPVAR, PROP_CLASS.SMAPVECT, PROP_CLASS.SMAP
 
                 With ipm.NewTypeRow(ipm.nPropSum)
 
@@ -703,8 +711,8 @@ Public Class EditReport
                     .guidProp = value.GUIDProp
                     ' Changeable constants take multiple text values; variables and constant texts
                     ' take a single value.
-                    .nMultiValClass = CType(IIf(value.SmapType = PROP_CLASS.CHANGEABLE_CONST, _
-                        MULTI_VAL_CLASS.MULTI_TEXT, MULTI_VAL_CLASS.SINGLE), Short)
+                    .nMultiValClass = CType(IIf(value.SmapType = PROP_CLASS.SMAPVECT, _
+                        MULTI_VAL_CLASS.VECTOR, MULTI_VAL_CLASS.NO_MULTI), Short)
                     .nFlags = value.Flags
                     .strDesc = value.Label
 
@@ -810,7 +818,7 @@ Public Class EditReport
             Dim smapInfo As New SMAPInfo
             ' A new single stream starts at version 1.00 with priority 1, and has the part file
             ' name set for every supported language.
-            smapInfo.nStreamType = STREAM_TYPE.SINGLE_STREAM
+            smapInfo.nStreamType = STREAM_TYPE.SINGLESTREAM
             ss = smapInfo.ss
 
             With ss
@@ -857,7 +865,7 @@ Public Class EditReport
     ''' Liest alle Werte aus der Datei und fügt sie in das DataSet ein
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub LoadBC(Optional ByVal bcc As BCStream.BC_CLASS = BCStream.BC_CLASS.INVALID)
+    Public Sub LoadBC(Optional ByVal bcc As BCStream.BC_CLASS = BCStream.BC_CLASS.EMPTY)
 
         data.BC.Clear()
 
@@ -868,8 +876,8 @@ Public Class EditReport
 
         colBCItems = New Collection
 
-        ' INVALID, the default, means the stream's own BC class is used.
-        If bcc = BCStream.BC_CLASS.INVALID Then bcc = bc.bcClass
+        ' EMPTY, the default, means the stream's own BC class is used.
+        If bcc = BCStream.BC_CLASS.EMPTY Then bcc = bc.bcClass
 
         For Each bca As BCStream.BC_ATTR In BCStream.ClassAttrs(bcc)
             Dim bci As BCStream.BCItem = bc.GetItem(bca, nVariant)
@@ -914,8 +922,8 @@ Public Class EditReport
             bc.SetItem(pi)
         Next
 
-        ' A BC class of INVALID drops the stream, so Write deletes it from the file.
-        If bc.bcClass = BCStream.BC_CLASS.INVALID Then bc = Nothing
+        ' A BC class of EMPTY drops the stream, so Write deletes it from the file.
+        If bc.bcClass = BCStream.BC_CLASS.EMPTY Then bc = Nothing
     End Sub
 
 #End Region

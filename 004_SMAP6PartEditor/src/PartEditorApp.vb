@@ -145,10 +145,11 @@ Public Class PartEditorApp
                     .Read(strPath, nVariant, props)
 
                     'reset guidPart if new part comes from elink or cadtool
-                    If bNewPart AndAlso .ss IsNot Nothing Then .ss.SD.guidPart = Guids.EMPTY_GUID
+                    If bNewPart AndAlso .ss IsNot Nothing Then .ss.SD.guidPart = AlleVia.Common.Streams.Guids.EMPTY_GUID
 
                     .SetMode(em, pt)
                     .ptype = pt
+                    m_EditMode = em
 
                     ' *** fill the dialog with the relevant tabs *** 
                     .ClearControls()
@@ -222,7 +223,8 @@ Public Class PartEditorApp
                 em = EDIT_MODE.EDIT_NONGEN
                 ' Generated documents are edited through their source file, with the
                 ' document's variant and properties.
-                If Edit(doc.SourceFP, em, doc.iVariant, pt, Nothing, 1, False, CType(-1, UNIT), doc.Properties) = EDIT_RESULT.VAL_CHANGE Then
+                Dim r As EDIT_RESULT = Edit(doc.SourceFP, em, doc.iVariant, pt, Nothing, 1, False, CType(-1, UNIT), doc.Properties)
+                If r = EDIT_RESULT.VAL_CHANGE Then
                     Try
                         doc.DB_Update_PropVals()
                         doc.DB_Write_PropVals()
@@ -232,9 +234,8 @@ Public Class PartEditorApp
                         Return EDIT_RESULT.FAILED
                     End Try
                 End If
-                ' Any result other than VAL_CHANGE leaves with the default EDIT_RESULT value,
-                ' and the properties are not written back.
-                Exit Function
+                ' Any other result is passed on, and the properties are not written back.
+                Return r
             End If
 
             ' 20150528 not sure if needed
@@ -245,11 +246,12 @@ Public Class PartEditorApp
             End If
 
             Dim d As EDIT_RESULT = Edit(doc.FilePath, em, 0, pt, Nothing, 1, False, CType(-1, UNIT), Nothing)
-            ' Negative results are treated as no change.
-            If d <= -1 Then Return EDIT_RESULT.NO_CHANGE
+            ' Negative results (no change, failed) are passed on.
+            If d <= -1 Then Return d
 
-            ' 20120727 always parse for version 5 parts
-            If doc.StatusID = STATUS.ADDED_TO_LIBRARY Or (pt And PART_TYPE.SMAP) <> 0 Then
+            ' 20120727 always parse for version 5 parts (every part type holds the SMAP bit, so a
+            ' SMAP part is told by the type itself)
+            If doc.StatusID = STATUS.ADDED_TO_LIBRARY Or pt = PART_TYPE.SMAP Then
                 d = EDIT_RESULT.NEW_CAT
             End If
 

@@ -79,7 +79,7 @@ Public Class ctrEditBC
             ' Selects the combo entries that match the stored code. Any code that does not fit the
             ' class layout, or that fails to resolve, leaves the combos empty.
             Select Case BCStream.AllClasses(cmbBCType.SelectedIndex)
-                Case BCStream.BC_CLASS.BC_SCREWS
+                Case BCStream.BC_CLASS.SCREW
                     Dim s As String() = er.PartType.Split(".")
                     If s.Length = 4 AndAlso s(0) = "11" Then
                         Try
@@ -96,7 +96,7 @@ Public Class ctrEditBC
                         cmbPT2.SelectedIndex = -1
                         cmbPT3.SelectedIndex = -1
                     End If
-                Case BCStream.BC_CLASS.BC_WASHERS
+                Case BCStream.BC_CLASS.WASHER
                     Dim s As String() = er.PartType.Split(".")
                     If s.Length = 4 AndAlso s(0) = "12" Then
                         Try
@@ -113,7 +113,7 @@ Public Class ctrEditBC
                         cmbPT2.SelectedIndex = -1
                         cmbPT3.SelectedIndex = -1
                     End If
-                Case BCStream.BC_CLASS.BC_NUTS
+                Case BCStream.BC_CLASS.NUT
                     ' Nut codes have no third segment.
                     cmbPT3.SelectedIndex = -1
                     Dim s As String() = er.PartType.Split(".")
@@ -130,7 +130,7 @@ Public Class ctrEditBC
                         cmbPT2.SelectedIndex = -1
                     End If
                 ' The generic class shows the single combo, filled from top code "14".
-                Case BCStream.BC_CLASS.BC_GENERIC
+                Case BCStream.BC_CLASS.GENERIC
                     Dim s As String = StdCodeHelper.GetNodeText(er.PartType, False)
                     If Not s Is Nothing AndAlso cmbPartType.Items.Contains(s) Then
                         cmbPartType.SelectedItem = s
@@ -209,13 +209,13 @@ Public Class ctrEditBC
         If chkBC.Checked Then
             If er.bc Is Nothing Then
                 er.bc = New BCStream
-                er.LoadBC(BCStream.BC_CLASS.BC_SCREWS)
+                er.LoadBC(BCStream.BC_CLASS.SCREW)
                 bBCSelecting = True
                 ' The combo moves to the first class without the change prompt, which also records
                 ' nBCPrevSel.
                 cmbBCType.SelectedIndex = 0
                 bBCSelecting = False
-                UpdatePTView(BCStream.BC_CLASS.BC_SCREWS)
+                UpdatePTView(BCStream.BC_CLASS.SCREW)
                 LoadHelp(True)
             End If
         Else
@@ -296,7 +296,7 @@ Public Class ctrEditBC
 
     Private Sub UpdatePTView(bcc As BCStream.BC_CLASS)
         Select Case bcc
-            Case BCStream.BC_CLASS.BC_SCREWS, BCStream.BC_CLASS.BC_WASHERS, BCStream.BC_CLASS.BC_BOLTS
+            Case BCStream.BC_CLASS.SCREW, BCStream.BC_CLASS.WASHER, BCStream.BC_CLASS.BOLT
                 tlpPartType.Visible = True
                 cmbPartType.Visible = False
                 cmbPT3.Enabled = True
@@ -341,7 +341,7 @@ Public Class ctrEditBC
                     cmbPT3.SelectedIndex = 0
                 End If
 
-            Case BCStream.BC_CLASS.BC_NUTS
+            Case BCStream.BC_CLASS.NUT
                 tlpPartType.Visible = True
                 cmbPartType.Visible = False
                 cmbPT3.Enabled = False
@@ -376,7 +376,7 @@ Public Class ctrEditBC
                     cmbPT2.SelectedIndex = 0
                 End If
 
-            Case BCStream.BC_CLASS.BC_GENERIC
+            Case BCStream.BC_CLASS.GENERIC
                 tlpPartType.Visible = False
                 cmbPartType.Visible = True
                 htPartTypes = StdCodeHelper.GetPartTypesByTopCode("14", False, Singleton(Of LRS).Instance.Language)
@@ -453,16 +453,16 @@ Public Class ctrEditBC
             Dim s As String = ""
 
             Select Case BCStream.AllClasses(cmbBCType.SelectedIndex)
-                Case BCStream.BC_CLASS.BC_SCREWS, BCStream.BC_CLASS.BC_BOLTS
+                Case BCStream.BC_CLASS.SCREW, BCStream.BC_CLASS.BOLT
                     If cmbPT1.SelectedIndex < 0 Or cmbPT2.SelectedIndex < 0 Or cmbPT3.SelectedIndex < 0 Then Exit Sub
                     ' Gives four dot-separated segments, e.g. 11.p1.p2.p3. UpdateView splits the
                     ' code on "." and expects exactly four parts with "11" first, so the two must
                     ' keep the same layout.
                     s = "11." & GetSelCode(1) & "." & GetSelCode(2) & "." & GetSelCode(3)
-                Case BCStream.BC_CLASS.BC_WASHERS
+                Case BCStream.BC_CLASS.WASHER
                     If cmbPT1.SelectedIndex < 0 Or cmbPT2.SelectedIndex < 0 Or cmbPT3.SelectedIndex < 0 Then Exit Sub
                     s = "12." & GetSelCode(1) & "." & GetSelCode(2) & "." & GetSelCode(3)
-                Case BCStream.BC_CLASS.BC_NUTS
+                Case BCStream.BC_CLASS.NUT
                     If cmbPT1.SelectedIndex < 0 Or cmbPT2.SelectedIndex < 0 Then Exit Sub
                     ' Nut codes have only three segments (13.p1.p2), matching the Length = 3 check
                     ' in UpdateView.

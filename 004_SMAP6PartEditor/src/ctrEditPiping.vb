@@ -20,7 +20,7 @@ Public Class ctrEditPiping
     lblPartType.Text = Singleton(Of LRS).Instance("strPartType", "#<strPartType>") & ":"
     btnShowHelp.ToolTipText = Singleton(Of LRS).Instance("bpaShowInfo", "#<bpaShowInfo>")
     Try
-      htPartTypes = StdCodeHelper.GetPartTypesByCatalog(CATALOG_ID.catPipingSpecialComponents, True, Singleton(Of LRS).Instance.Language)
+      htPartTypes = StdCodeHelper.GetPartTypesByCatalog(CATALOG_ID.PLANT, True, Singleton(Of LRS).Instance.Language)
     Catch ex As Exception
     End Try
     Dim de As DictionaryEntry

@@ -51,9 +51,9 @@ Public Class ctrEditStreamHeader
             With er.ss
                 txtPartName.Text = .LD.strPartName
                 txtFileName.Text = .LD.strPartFileName
-                ' nPriority is 1-based and the list holds 10 entries. Values outside 1 to 10 make
-                ' SelectedIndex throw.
-                cmbPriority.SelectedIndex = .SD.nPriority - 1
+                ' nPriority is 1-based and the list holds 10 entries. Values outside 1 to 10 (0 is
+                ' no priority) select nothing.
+                cmbPriority.SelectedIndex = If(.SD.nPriority >= 1 AndAlso .SD.nPriority <= 10, .SD.nPriority - 1, -1)
                 txtVersion.Text = .SH.strPartVersion
                 dtpDate.Value = .SH.dtPartDate
                 Try
@@ -212,8 +212,7 @@ Public Class ctrEditStreamHeader
                         ' GUIDs must be assigned before the loop below, because that loop looks
                         ' properties up by guidProp(i).
                         Try
-                            SharedLogBase.lm = New Base.EmptyLogMan(False)
-                            DataGuide.dg.AssignGUIDs(.si, SharedLogBase.lm, True)
+                            DataGuide.dg.AssignGUIDs(.si, New Base.EmptyLogMan(False), True)
                         Catch exc As Exception
                             RaiseEvent WantFocus()
                             lm.Log(exc, LogMan.LOG_MODE.FORM Or LogMan.LOG_MODE.ADD Or LogMan.LOG_MODE.OK)
@@ -284,10 +283,9 @@ Public Class ctrEditStreamHeader
                 ElseIf Not .Check Then
                     RaiseEvent WantFocus()
                     res = False
-                ElseIf ((em >= EDIT_MODE.EDIT_ALL) And (lang = MainLang)) OrElse ((em >= EDIT_MODE.EDIT_ORIG_NORM) And (Guids.IsEmptyGuid(.SD.guidPart))) Then
+                ElseIf ((em >= EDIT_MODE.EDIT_ALL) And (lang = MainLang)) OrElse ((em >= EDIT_MODE.EDIT_ORIG_NORM) And (AlleVia.Common.Streams.Guids.IsEmptyGuid(.SD.guidPart))) Then
                     Try
-                        SharedLogBase.lm = New Base.EmptyLogMan(False)
-                        DataGuide.dg.AssignGUIDs(.si, SharedLogBase.lm, True)
+                        DataGuide.dg.AssignGUIDs(.si, New Base.EmptyLogMan(False), True)
                     Catch exc As Exception
                         RaiseEvent WantFocus()
                         lm.Log(exc, LogMan.LOG_MODE.FORM Or LogMan.LOG_MODE.ADD Or LogMan.LOG_MODE.OK)

@@ -18,7 +18,7 @@ Public Class ctrFrameDesign
             ' If this fails, htPartTypes stays Nothing. The loop below then throws, and the outer
             ' Try leaves the list empty.
             Try
-                htPartTypes = StdCodeHelper.GetPartTypesByCatalog(CATALOG_ID.FRAME_DESIGN, True, Singleton(Of LRS).Instance.Language)
+                htPartTypes = StdCodeHelper.GetPartTypesByCatalog(CATALOG_ID.PROFILES, True, Singleton(Of LRS).Instance.Language)
             Catch ex As Exception
             End Try
 
@@ -64,7 +64,7 @@ Public Class ctrFrameDesign
             Dim sText As String = StdCodeHelper.GetNodeText(er.PartType, True)
             ' A stored part type is shown only if its text is in the list and it belongs to the
             ' frame design catalog.
-            If sText IsNot Nothing AndAlso cmbPartType.Items.Contains(sText) AndAlso StdCodeHelper.GetCatalogFromPartType(er.PartType) = CATALOG_ID.FRAME_DESIGN Then
+            If sText IsNot Nothing AndAlso cmbPartType.Items.Contains(sText) AndAlso StdCodeHelper.GetCatalogFromPartType(er.PartType) = CATALOG_ID.PROFILES Then
                 cmbPartType.SelectedItem = sText
                 chkEnabled.Checked = True
             Else

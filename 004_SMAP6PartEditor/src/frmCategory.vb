@@ -11,7 +11,7 @@ Partial Class frmCategory
     Private repCat As TableReportCat
     Private colCatPath As Collection
     Private colCatSpec As Collection
-    Private guidCat As String = Guids.EMPTY_GUID
+    Private guidCat As String = AlleVia.Common.Streams.Guids.EMPTY_GUID
     Private nCatalogID As CATALOG_ID
     Private id_cat As Integer
     Private nPartVer As Integer
@@ -122,7 +122,7 @@ Partial Class frmCategory
             Loop While bNameExists
 
             'Kategorie erzeugen
-            Dim n As New CatNode(sNewNodeName, "", -1, Guids.EMPTY_GUID, 0, 0, 0)
+            Dim n As New CatNode(sNewNodeName, "", -1, AlleVia.Common.Streams.Guids.EMPTY_GUID, 0, 0, 0)
             ' ID -1 marks a node that is not in the database.
             n.Tag = "my"
             n.ForeColor = Color.Green

@@ -412,7 +412,7 @@ Friend Class frmMain
 
     Private Sub fxgFileProps_FilePropSelected(ByVal nPropClass As PROP_CLASS) Handles fxgFileProps.FilePropSelected
         ' Only custom properties can be deleted from the file grid.
-        Dim bEnable As Boolean = em >= EDIT_MODE.EDIT_SMAP_NOCHAR And nPropClass = PROP_CLASS.pcCustomProperty
+        Dim bEnable As Boolean = em >= EDIT_MODE.EDIT_SMAP_NOCHAR And nPropClass = PROP_CLASS.CUSTOM
         mnuDeleteCustom.Enabled = bEnable
         tlbDeleteCustom.Enabled = bEnable
     End Sub

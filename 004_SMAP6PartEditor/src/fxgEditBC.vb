@@ -113,7 +113,7 @@ Public Class fxgEditBC
                 Case "strUnit"
                     ' Weather units get no list and skip the count check, so editing is never
                     ' cancelled for them.
-                    If pi.nUnitClass = UNIT_CLASS.usWeather Then
+                    If pi.nUnitClass = UNIT_CLASS.TEXT Then
                         Cols("strUnit").ComboList = ""
                         Exit Sub
                     End If
@@ -122,7 +122,7 @@ Public Class fxgEditBC
                     ' cancelled.
                     If UnitMan.AllUnits(pi.nUnitClass).Count < 2 Then e.Cancel = True
                 Case "strValue"
-                    If pi.nUnitClass = UNIT_CLASS.usBoolean Then
+                    If pi.nUnitClass = UNIT_CLASS.BOOL Then
                         ' FlexGrid splits the combo list on "|".
                         Cols("strValue").ComboList = Singleton(Of LRS).Instance("strTrue", "#<strTrue>") & "|" & Singleton(Of LRS).Instance("strFalse", "#<strFalse>")
                     Else

@@ -29,21 +29,21 @@ Public Class fxgEditCharacteristics : Inherits fxgEditFileProps
 		Dim strKey As String
 		For Each de In adr
 			p = de.Value
-			If p.SmapType = PROP_CLASS.CONST_VALUE Or p.SmapType = PROP_CLASS.INTERVAL_VALUE Or p.SmapType = PROP_CLASS.VARIABLE_VALUE Then
+			If p.SmapType = PROP_CLASS.SMAP Or p.SmapType = PROP_CLASS.SMAPINT Or p.SmapType = PROP_CLASS.SMAPVAR Then
 				p.Lang = Core.DbLanguage
 				strKey = p.Name
 				If Not strKey.EndsWith("_dia") Then
                     Select Case p.SmapType
-                        Case PROP_CLASS.CONST_VALUE
+                        Case PROP_CLASS.SMAP
                             ' The key carries the unit class and the Interval/Variable tag, so one
                             ' name with different types gets separate entries. On a duplicate key
                             ' the first property wins.
                             strKey &= " (" & UnitMan.UnitClassToString(p.UnitClass) & ")"
 
-                        Case PROP_CLASS.INTERVAL_VALUE
+                        Case PROP_CLASS.SMAPINT
                             strKey &= " (" & UnitMan.UnitClassToString(p.UnitClass) & ", " & Singleton(Of LRS).Instance("strInterval", "Interval") & ")"
 
-                        Case PROP_CLASS.VARIABLE_VALUE
+                        Case PROP_CLASS.SMAPVAR
                             strKey &= " (" & UnitMan.UnitClassToString(p.UnitClass) & ", " & Singleton(Of LRS).Instance("strVariable", "Variable") & ")"
                     End Select
                     If Not slDefChars.Contains(strKey) Then slDefChars.Add(strKey, p)
@@ -256,7 +256,7 @@ Public Class fxgEditCharacteristics : Inherits fxgEditFileProps
                     If UnitMan.AllUnits(pi.nUnitClass).Count < 2 Then e.Cancel = True
 
                 Case "strValueVariable"
-                    If pi.nUnitClass = UNIT_CLASS.BOOLEAN Then
+                    If pi.nUnitClass = UNIT_CLASS.BOOL Then
                         Cols("strValueVariable").ComboList = Singleton(Of LRS).Instance("strTrue", "#<strTrue>") & "|" & Singleton(Of LRS).Instance("strFalse", "#<strFalse>")
                     ElseIf CStr(Rows(e.Row).Item("strName")) = Singleton(Of LRS).Instance("strMaterial", "Material") Then
                         ' Leading "|" keeps the material combo editable.
@@ -301,13 +301,13 @@ Public Class fxgEditCharacteristics : Inherits fxgEditFileProps
                             er.ipm.setName(l, pi.iProp, p.Name, False)
                         Next
                         Select Case p.SmapType
-                            Case PROP_CLASS.CONST_VALUE
+                            Case PROP_CLASS.SMAP
                                 pi.strVariable = ""
-                                pi.nMultiValClass = MULTI_VAL_CLASS.CONST
-                            Case PROP_CLASS.VARIABLE_VALUE
+                                pi.nMultiValClass = MULTI_VAL_CLASS.NO_MULTI
+                            Case PROP_CLASS.SMAPVAR
                                 pi.strVariable = "?"
-                                pi.nMultiValClass = MULTI_VAL_CLASS.CONST
-                            Case PROP_CLASS.INTERVAL_VALUE
+                                pi.nMultiValClass = MULTI_VAL_CLASS.NO_MULTI
+                            Case PROP_CLASS.SMAPINT
                                 pi.strVariable = ""
                                 pi.nMultiValClass = MULTI_VAL_CLASS.INTERVAL
                         End Select
@@ -315,9 +315,9 @@ Public Class fxgEditCharacteristics : Inherits fxgEditFileProps
                             pi.nUnitClass = p.UnitClass
                             ' A changed unit class restarts at MM, or at GRAD for a degree row
                             ' with an empty unit cell.
-                            pi.nUnit = UNIT.MM
+                            pi.nUnit = UNIT.MM_UNIT
                             Try
-                                If pi.nUnitClass = UNIT_CLASS.DEGREE AndAlso CStr(Rows(e.Row).Item("strUnit")) = "" Then pi.nUnit = UNIT.GRAD
+                                If pi.nUnitClass = UNIT_CLASS.ANGLE AndAlso CStr(Rows(e.Row).Item("strUnit")) = "" Then pi.nUnit = UNIT.DEG_UNIT
                             Catch exx As Exception
                             End Try
                         End If
@@ -370,7 +370,7 @@ Public Class fxgEditCharacteristics : Inherits fxgEditFileProps
                 End Try
             End If
             ' A date with value 0 is set to now.
-            If pi.nType = VAR_TYPE.SMAP_DATE AndAlso pi.numVal(0) = 0.0 Then pi.setVal(Date.Now.ToOADate, 0)
+            If pi.nType = VAR_TYPE.DAT AndAlso pi.numVal(0) = 0.0 Then pi.setVal(Date.Now.ToOADate, 0)
             Try
                 er.LoadCharItem(pi, False)
                 Refresh()
@@ -412,6 +412,18 @@ Public Enum EDIT_MODE
     EDIT_FILEPROPS = 10
     EDIT_SMAP_NOCHAR = 15
     EDIT_ALL = 20
+    ' Names the report and the controls compare with, each at the mode that grants its rights.
+    FILE_PROPS = EDIT_NONGEN
+    ALW = EDIT_NONGEN
+    Tuning = EDIT_NONGEN
+    CORRECT = EDIT_NONGEN
+    EM_MODIFY = EDIT_NONGEN
+    MODIFY = EDIT_NONGEN
+    FILE = EDIT_FILEPROPS
+    STREAMS = EDIT_SMAP_NOCHAR
+    EDIT_ORIG_NORM = EDIT_SMAP_NOCHAR
+    CATALOG = EDIT_ALL
+    EDIT_VIS_NAV_ONLY = EDIT_ALL
 End Enum
 
 Public Interface I_EditControl

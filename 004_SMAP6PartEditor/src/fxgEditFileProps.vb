@@ -167,7 +167,7 @@ Public Class fxgEditFileProps
     Try
       If Me.Cols(e.Col).Name = "strName" Then
         Dim propClass As PROP_CLASS = CType(Me.Rows(e.Row).Item("_nPropClass"), PROP_CLASS)
-        If propClass = PROP_CLASS.CRS OrElse propClass = PROP_CLASS.SRS Then
+        If propClass = PROP_CLASS.CAD OrElse propClass = PROP_CLASS.STANDARD Then
           e.Cancel = True
         End If
       End If
@@ -195,7 +195,7 @@ Public Class fxgEditFileProps
             Try
               Dim strMaterial As String = CStr(Me.Rows(e.Row).Item(e.Col))
               ' Only a Density row of the ADD class is updated, and only the first match.
-              Dim ds As EditDataSet.FilePropsRow() = er.data.FileProps.Select("strName='" & Singleton(Of LRS).Instance("strMaterialDensity", "Density") & "' AND _nPropClass=" & PROP_CLASS.ADD)
+              Dim ds As EditDataSet.FilePropsRow() = er.data.FileProps.Select("strName='" & Singleton(Of LRS).Instance("strMaterialDensity", "Density") & "' AND _nPropClass=" & PROP_CLASS.CUSTOM)
               If ds.Length > 0 Then
                 ' The unit flag comes from whether the current density text ends in kg/m^3, so the
                 ' new value keeps the same unit. If nothing is returned, the old density stays.
@@ -231,17 +231,15 @@ Public Class fxgEditFileProps
   Public Sub AddCustom()
     Try
       Dim fpr As EditDataSet.FilePropsRow = er.data.FileProps.NewFilePropsRow
-      fpr._nPropClass = PROP_CLASS.ADD
-      ' The first custom row starts at the current row count and later rows count up from there.
-      ' With 5 rows the first new row gets id -5 and sort 5, and the next gets -6 and 6. New rows
-      ' therefore sort last, and each has a distinct negative id. An empty table gives the first
-      ' row id 0.
+      fpr._nPropClass = PROP_CLASS.CUSTOM
+      ' The first custom row sorts at the current row count and later rows count up from there,
+      ' so new rows sort last. Each gets a negative id below every id in the table.
       If Me.nMaxSort < 0 Then
         nMaxSort = er.data.FileProps.Rows.Count
       Else
         nMaxSort += 1
       End If
-      fpr._idProp = -nMaxSort
+      fpr._idProp = er.NewFilePropID()
       fpr._nSort = nMaxSort
       fpr.strName = ""
       fpr.strValue = ""
