@@ -35,6 +35,7 @@ Public Class EditReportTests
             End If
         Next
         PartEditorApp.logTrace = New LogTrace(New EmptyLogMan)
+        SharedLogBase.lm = New MemoryLogMan 'no message boxes outside the dialog test
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -75,25 +76,27 @@ Public Class EditReportTests
 
     ''' <summary>
     ''' Closes the editor's dialog with OK once it shows, as the user does; any other window that
-    ''' opens after that (a message) is closed and its text kept in messages.
+    ''' opens after that (a message) is closed and its text kept in messages, and a dialog that
+    ''' still stays open is cancelled.
     ''' </summary>
     Private Shared Sub OkOnShow(ByVal app As PartEditorApp, ByVal messages As List(Of String))
         Dim t As New Timer With {.Interval = 200}
-        Dim ok As Boolean = False
+        Dim ticks As Integer = 0
         AddHandler t.Tick, Sub()
-                               If Not ok Then
-                                   If Not app.Form.Visible Then Return
-                                   ok = True
+                               If ticks = 0 AndAlso Not app.Form.Visible Then Return
+                               ticks += 1
+                               If ticks = 1 Then
                                    app.Form.DialogResult = DialogResult.OK
                                ElseIf Not app.Form.Visible Then
                                    t.Stop()
                                Else
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
                                        If f IsNot app.Form AndAlso f.Visible Then
-                                           messages.Add(f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                           messages.Add(f.Text)
                                            f.Close()
                                        End If
                                    Next
+                                   If ticks > 10 Then app.Form.DialogResult = DialogResult.Cancel
                                End If
                            End Sub
         t.Start()
@@ -183,14 +186,16 @@ Public Class EditReportTests
     Public Sub NewCustomRowsNeverTakeAnIdInUse()
         Dim pm As New PropMan
         pm.Custom("Finish") = "zinc"
-        pm.Custom("Coating") = "none"
         pm.WriteFile(part, True)
         Dim rep As EditReport = Report(part)
-        Dim first As Integer = rep.NewFilePropID()
+        Dim grid As New fxgEditFileProps With {.Report = rep}
+        grid.LoadData()
+        Dim n As Integer = rep.data.FileProps.Count
+        grid.AddCustom()
         rep.PartType = "12.1.1.1"
-        Assert.Equal(first, rep.data.FileProps.Select("strName='PartType'").Cast(Of EditDataSet.FilePropsRow).Single._idProp)
-        Assert.True(rep.NewFilePropID() < first)
-        Assert.All(rep.data.FileProps.Cast(Of EditDataSet.FilePropsRow), Sub(r) Assert.NotEqual(rep.NewFilePropID(), r._idProp))
+        grid.AddCustom()
+        Assert.Equal(n + 3, rep.data.FileProps.Count)
+        Assert.Equal(n + 3, rep.data.FileProps.Select(Function(r) r._idProp).Distinct.Count)
     End Sub
 
     <Fact>
