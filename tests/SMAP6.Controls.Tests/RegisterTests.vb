@@ -7,6 +7,8 @@ Imports SMAP6.Document
 Imports SMAP6.Utilities
 Imports SMAP6.Utilities.SMARTINSTALLER
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Delivery files registered into the installed database on the SQL Server stand-in, and the
 ''' category tree of that database. Part files are made through the CAD stand-in.
