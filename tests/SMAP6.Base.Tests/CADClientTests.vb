@@ -41,6 +41,17 @@ Public Class CADClientTests
     End Sub
 
     <Fact>
+    Public Sub MaterialListIsOfferedAndAMaterialIsWrittenToThePart()
+        Assert.Contains("Steel", cad.GetMaterialList(True))
+        Assert.Equal("2700 kg/m^3", cad.GetMaterialValue("Aluminum", IM_HEADERS.DENS, True))
+        cad.g_SetMaterial("Aluminum", part, True)
+
+        Dim back As New PropList
+        Assert.True(cad.ReadAllProps(back, part, True, True))
+        Assert.Equal("Aluminum", back.Value(Core.PropCadStart + CAD_ID.strMaterial))
+    End Sub
+
+    <Fact>
     Public Sub ValueInTheFileIsKeptWithoutOverwrite()
         Dim pm As New PropList
         pm.NewStd(FILE_ID.strAuthor, "first")

@@ -104,6 +104,11 @@ namespace SolidEdge.StandIn
             return Path.GetFileName(FileName);
         }
 
+        public MatTable GetMaterialTable()
+        {
+            return new MatTable();
+        }
+
         public void Quit()
         {
             foreach (var doc in _documents.List.ToList())

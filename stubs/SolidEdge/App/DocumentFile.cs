@@ -175,6 +175,7 @@ namespace SolidEdge.StandIn
             data.PropertySets.Add(Set("DocumentSummaryInformation", "Category", "Company", "Manager"));
             data.PropertySets.Add(Set("ProjectInformation", "Document Number", "Revision", "Project Name"));
             data.PropertySets.Add(Set("MechanicalModeling", "Material"));
+            data.PropertySets.Add(Set("ExtendedSummaryInformation", "Status", "CreationLocale"));
             data.PropertySets.Add(Set("Custom"));
             data.PropertySets[0].Properties[2].Set(Environment.UserName);
             data.Units.AddRange(new[]
