@@ -14,8 +14,8 @@ namespace SEholeTxt
     partial class DBUtils
     {
         // Copies the template to newFile and opens it; a file made earlier in this run is opened
-        // again as it is. Returns "1" when newFile existed before the run, "" when the workbook is
-        // open, and anything else (with Message set) on an error.
+        // again as it is. Returns "1" (with Message set) when newFile existed before the run, "" when
+        // the workbook is open, and anything else (with Message set) on an error.
         static string OpenSEExcelTemplate(ref string template, ref string newFile, out Workbook wb)
         {
             wb = null;
@@ -24,7 +24,10 @@ namespace SEholeTxt
                 if (!ProcessedFiles.Contains(newFile))
                 {
                     if (File.Exists(newFile))
+                    {
+                        Message = "The file :\t" + newFile + " existed even before starting migration!";
                         return "1";
+                    }
                     File.Copy(template, newFile);
                     ProcessedFiles.Add(newFile);
                 }

@@ -113,5 +113,20 @@ namespace SEholeTxt.Tests
 
             Assert.Equal(before, File.ReadAllBytes(target));
         }
+
+        [Fact]
+        public void HolePassTellsOfATargetThatExistedBefore()
+        {
+            var clearance = new HSSFWorkbook();
+            Put(clearance.CreateSheet("ISO Metric"), 1, "M");
+            Save(clearance, Path.Combine(input, "clearance.xls"));
+            File.Copy(Path.Combine(output, "ANSI Metric.xlsx"), Path.Combine(output, "INV_ISO Metric.xlsx"));
+            var console = Console.Out;
+            var log = new StringWriter();
+            Console.SetOut(log);
+            try { Run(); } finally { Console.SetOut(console); }
+
+            Assert.Contains("INV_ISO Metric.xlsx", log.ToString());
+        }
     }
 }
