@@ -35,6 +35,42 @@ namespace PartCompare.Tests
         }
 
         [Fact]
+        public async Task GetDocumentProperties_GivesAnAssemblysCenterOfGravity()
+        {
+            using (var cad = new Cad())
+            {
+                var assembly = cad.Assembly("assembly", cad.Part("block", new[] { 0.1, 0, 0, 0.3, 0.1, 0.1 }));
+
+                var properties = await Properties(cad, assembly, DocumentType.AssemblyDocument);
+
+                Assert.StartsWith("(200.000 mm, 50.000 mm, 50.000 mm)", properties.Single(x => x.Group == AppConstants.CenterOfGravity).Value);
+            }
+        }
+
+        [Fact]
+        public async Task GetDocumentProperties_GivesThePartsMaterialDensityAndMass()
+        {
+            using (var cad = new Cad())
+            {
+                var part = cad.Part("plate", new[] { 0, 0, 0, 0.1, 0.1, 0.1 });
+                var doc = cad.App.Documents.Open(part);
+                cad.App.GetMaterialTable().ApplyMaterialToDoc(doc, "Aluminum");
+                doc.Save();
+                doc.Close(false);
+
+                var properties = await Properties(cad, part, DocumentType.PartDocument);
+
+                Assert.StartsWith("2700", properties.Single(x => x.Name == AppConstants.Density).Value);
+                Assert.StartsWith("2.7", properties.Single(x => x.Name == AppConstants.Mass).Value);
+            }
+        }
+
+        private static Task<DocumentProperties> Properties(Cad cad, string path, DocumentType type)
+        {
+            return BridgeCQRS.Send(new GetDocumentPropertiesRequest { DocumentPath = path, DocumentFactory = cad.Factory(type), ReportOptions = Cad.Settings(path, path, type).ReportOptions });
+        }
+
+        [Fact]
         public async Task ChangeState_RestylesBodiesAndHidesUncheckedVolumes()
         {
             using (var cad = new Cad())

@@ -36,10 +36,10 @@ namespace SolidEdge.StandIn
         public SEPart.Subtracts Subtracts => new Booleans(_document, this, Shape.Subtract);
         public SEPart.Intersects Intersects => new Booleans(_document, this, Shape.Intersect);
 
-        /// <summary>Status 1: the values are computed now from the body and the document's density.</summary>
+        /// <summary>Status 1: the values are computed now from the body and its density: that of the part it was copied from, else the document's.</summary>
         public void GetPhysicalProperties(out int Status, out double Density, out double Accuracy, out double Volume, out double Area, out double Mass, ref Array CenterOfGravity, ref Array CenterOfVolume, ref Array GlobalMomentsOfInertia, ref Array PrincipalMomentsOfInertia, ref Array PrincipalAxes, ref Array RadiiOfGyration, out double RelativeAccuracyAchieved)
         {
-            Density = _document.Density;
+            Density = Data.Density > 0 ? Data.Density : _document.Density;
             Accuracy = _document.Data.Variables.FirstOrDefault(x => x.Name == "PhysicalProperties_Accuracy")?.Value ?? 0.99;
             ComputePhysicalProperties(Density, Accuracy, out Volume, out Area, out Mass, ref CenterOfGravity, ref CenterOfVolume, ref GlobalMomentsOfInertia, ref PrincipalMomentsOfInertia, ref PrincipalAxes, ref RadiiOfGyration, out RelativeAccuracyAchieved, out Status);
         }
@@ -96,7 +96,7 @@ namespace SolidEdge.StandIn
             var bodies = Copies.Of(_document.App, FileName, CoordinateSystem);
             if (MergeIntoSingleBody is bool merge && merge && bodies.Count > 0)
             {
-                bodies = new List<BodyData> { new BodyData { Name = Path.GetFileNameWithoutExtension(FileName), Boxes = bodies.Aggregate(new List<double[]>(), (a, b) => Shape.Union(a, b.Boxes)) } };
+                bodies = new List<BodyData> { new BodyData { Name = Path.GetFileNameWithoutExtension(FileName), Density = bodies[0].Density, Boxes = bodies.Aggregate(new List<double[]>(), (a, b) => Shape.Union(a, b.Boxes)) } };
             }
             Model last = null;
             foreach (var body in bodies)

@@ -204,7 +204,7 @@ namespace PartCompare.Domain.Entities
                     // Only mass, volume, area, centre of gravity and volume, global moments and
                     // radii reach the out variables used below. Density, accuracy, status,
                     // principal moments and axes keep their initial zero values for assemblies.
-                    pp.GetAsmPhysicalPropsRelativeToCoordSystem(coordinateSystem, out outMass, out outVolume, out outArea, ref CofG,
+                    pp.GetAsmPhysicalPropsRelativeToCoordSystem(coordinateSystem, out outMass, out outVolume, out outArea, ref outCenterOfGravity,
                         ref outCenterOfVolume, ref outGlobalMsOfInertia, ref COV, ref MofI, ref PMofI, ref GMofI,
                         ref outRadiiOfGyration, out outFullyUptoDateWrtOccurences, out outAlignedStruct);
                 }
