@@ -30,6 +30,35 @@ namespace PartCompareGUI.Tests
             Assert.Contains(bodies, x => x.Name.EndsWith(AppConstants.CommonVolume) && Math.Abs(SolidEdge.StandIn.Shape.Volume(x.Boxes) - 0.1 * 0.06 * 0.02) < 1e-9);
         }
 
+        [Fact]
+        public async Task ReportPathChosenWithoutExtensionGetsTheReportsOwn()
+        {
+            var model = LoadedModel(Host.OpenPart("report_plate", Plate), Host.OpenPart("report_longer_plate", new[] { 0, 0, 0, 0.12, 0.06, 0.02 }));
+            model.GeometryComparisonResult = await Compare(model);
+            using (var form = new ReportingForm(model))
+            using (var timer = new Timer { Interval = 200 })
+            {
+                form.Show();
+                // Types the name "report" into the save dialog and clicks Save.
+                timer.Tick += (s, e) =>
+                {
+                    var dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Modal)?.Controls.Cast<Control>().ToList();
+                    if (dialog == null) return;
+                    dialog.OfType<ComboBox>().First(x => x.DropDownStyle == ComboBoxStyle.DropDown).Text = "report";
+                    dialog.OfType<Button>().First(x => x.Text == "Save").PerformClick();
+                };
+                timer.Start();
+                foreach (var type in new[] { "Word", "3D PDF" })
+                {
+                    ((ComboBox)form.Controls.Find("cmbReportType", true)[0]).SelectedItem = type;
+                    ((Button)form.Controls.Find("btnSelectReportPath", true)[0]).PerformClick();
+
+                    Assert.Equal("report" + (type == "Word" ? ".docx" : ".pdf"), System.IO.Path.GetFileName(form.Controls.Find("txtReportPath", true)[0].Text));
+                }
+                form.Close();
+            }
+        }
+
         /// <summary>Both documents loaded through the view model, with the controls the compare form gives it.</summary>
         private static ComparisonViewModel LoadedModel(string reference, string working)
         {

@@ -923,7 +923,7 @@ namespace PartCompare.GUI.Properties {
         }
 
         /// <summary>
-        ///   Looks up a localized string similar to 3DPDF report(*.3dpdf)|*.3dpdf.
+        ///   Looks up a localized string similar to 3DPDF report(*.pdf)|*.pdf.
         /// </summary>
         internal static string ReportFilename_3DPDF_Filter {
             get {
@@ -941,7 +941,7 @@ namespace PartCompare.GUI.Properties {
         }
 
         /// <summary>
-        ///   Looks up a localized string similar to Word report(*.doc;*.docx;.*rtf)|*.doc;*.docx;.*rtf.
+        ///   Looks up a localized string similar to Word report(*.docx;*.doc;.*rtf)|*.docx;*.doc;.*rtf.
         /// </summary>
         internal static string ReportFilename_Word_Filter {
             get {
