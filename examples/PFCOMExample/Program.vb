@@ -16,7 +16,7 @@ Module Program
             Console.Error.WriteLine("PFCOMExample <server> <database> <user> <password>")
             Return 1
         End If
-        Dim root As String = (IO.Path.GetTempPath() & "PFCOMExample\" & Now.ToString("yyyyMMddHHmmss")).Replace("/"c, "\"c)
+        Dim root As String = IO.Path.GetTempPath() & "PFCOMExample\" & Now.ToString("yyyyMMddHHmmss")
         Dim smapFolder As String = root & "\SMAP"
         Dim id As Integer = Install(root, smapFolder, args)
 

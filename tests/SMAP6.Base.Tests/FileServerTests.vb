@@ -24,4 +24,9 @@ Public Class FileServerTests
         Assert.True(FileServer.IsValidPath("\\server\share\SMAP\Standard parts", Language.English, err, 0, 0))
         Assert.Equal(String.Empty, err)
     End Sub
+
+    <Fact>
+    Public Sub RepairedPathWrittenWithSlashesKeepsItsRoot()
+        Assert.Equal("/tmp/x/gen/std/cat/f.par", FileServer.GetLocalPath(FileServer.RepairPath("/tmp/x/gen\std\cat\f.par")))
+    End Sub
 End Class

@@ -109,7 +109,7 @@ Namespace Base
             ElseIf path.Length > 1 AndAlso path(1) = ":"c Then
                 root = path.Substring(0, 2) : rest = path.Substring(2)
             End If
-            Return root & String.Join("\", rest.Split("\"c).Select(Function(x) RepairName(x)).ToArray)
+            Return root & String.Join("\", rest.Split({"\"c, "/"c}).Select(Function(x) RepairName(x)).ToArray)
         End Function
 
         Public Shared Function GetTempDirectory() As String
