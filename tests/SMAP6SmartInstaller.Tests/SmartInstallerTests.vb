@@ -87,6 +87,18 @@ Public Class SmartInstallerTests
     End Sub
 
     <Fact>
+    Public Sub Install_TakesADeliveryNamedWithSlashesWhileTheStandardFolderHasABackslash()
+        SMAP6.Base.Settings.StandardFolder = m_Delivery.Folder & "\Standard"
+        Using frm As frmMain = NewForm(), t As New Windows.Forms.Timer With {.Interval = 500, .Enabled = True}
+            ' closes the message a refused file shows
+            AddHandler t.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(f) f.Modal).ToList.ForEach(Sub(f) f.Close())
+            frm.UpdateAndAddToolStripMenuItem.PerformClick()
+            frm.btnInstall.PerformClick()
+        End Using
+        Assert.Equal({"Bolt M10", "Bolt M8", "Pin 6"}, Delivery.Installed().Keys.OrderBy(Function(s) s).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub Install_TakesThePartTicksOverTheCategoryAction()
         Using frm As frmMain = NewForm()
             frm.tvwCats.SelectedNode = Node(frm, "Pins")

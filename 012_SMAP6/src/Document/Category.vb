@@ -274,7 +274,7 @@ Partial Public Class Category
         If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
             ' A multi-part file is only accepted from inside the standard folder, unless
             ' CheckStandardFolder is off.
-            If CheckStandardFolder AndAlso Not Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) Then Abort = True
+            If CheckStandardFolder AndAlso Not Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.StandardFolder), StringComparison.InvariantCultureIgnoreCase) Then Abort = True
             If Not Abort Then ProcessMP(tSIdoc, Path)
         Else
             ' ReadSinglePar skips every path check for a single part.
