@@ -165,6 +165,29 @@ Public Class EditReportTests
     End Sub
 
     <Fact>
+    Public Sub DatabaseCharacteristicComesWithItsName()
+        Dim rep As EditReport = Report(part)
+        NewStream(rep)
+        Dim l As New SMAPPropDef With {.Name = "l", .SmapType = PROP_CLASS.SMAPVAR, .UnitClass = UNIT_CLASS.LENGTH, .Variable = "#", .CustomUnit = "#", .Label = "", .GUIDProp = Guid.NewGuid.ToString("B").ToUpper}
+        rep.AddChar(l) 'as LoadCharsFromDB does for each characteristic of a database category
+        Assert.Equal("l", rep.ipm.strName(Core.DbLanguage, 0))
+    End Sub
+
+    <Fact>
+    Public Sub NewPartUnderAnInstallationsLanguagesPassesTheCheck()
+        ' SMAPINIFile.sac as an installation saves it, with the languages of a new installation
+        IO.File.WriteAllLines(IO.Path.Combine(root, Settings.INI_FILE_NAME), {"[SMAP]", "DBServer=" & Settings.DBServer, "DBServerUser=sa", "DBServerPwd=smap", "DBName=" & Settings.DBName})
+        Settings.LoadSettings(New Licensing.LicenseClient With {.SMAPFolder = root})
+        Dim rep As EditReport = Report(part)
+        NewStream(rep)
+        For Each lang As Language In Settings.SupportedLanguages 'as choosing a category does (frmCategory)
+            rep.ss.LH(lang).strCatPath = "Fasteners\Bolts"
+        Next
+        rep.ss.LD(Language.English).strPartName = "Hexagon bolt M8x40"
+        Assert.True(rep.ss.Check())
+    End Sub
+
+    <Fact>
     Public Sub FileModesWriteOnlyTheFileProperties()
         Dim rep As EditReport = Report(part)
         FileProp(rep, PropMan.StdName(FILE_ID.strTitle)).strValue = "Washer"

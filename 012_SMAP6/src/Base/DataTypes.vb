@@ -4,27 +4,27 @@ Imports AlleVia.Common.Streams
 Namespace Base
     ''' <summary>Document status. The names of older versions stand beside the current ones.</summary>
     Public Enum STATUS
-        Unknown = 0
+        NOT_GENERATED = 0 'a variant whose file is not made yet (Category registers multi-part variants so)
         GENERATED = 1
-        New_document = 3
-        InWork = 4
-        Reviewed = 5
-        Approved = 6
-        Obsolete = 7
-        Implicitly_under_change = 8
-        MANAGED = 9
-        NOT_MANAGED = 10
-        ADDED_TO_LIBRARY = 11
-        ADDED_TO_CATALOG = 12
-        NotExists = 13
-        docstat_missing = 14
-        docstat_edit = 15
-        'names of other versions
+        docstat_missing = 2
+        docstat_edit = 3
+        InWork = 4 'reviews 4 to 59 are numbered from here (Settings.ReviewAliases)
+        Unknown = 60
+        Obsolete = 100
+        New_document = 101
+        ADDED_TO_LIBRARY = 102
+        NotExists = 255
+        'names of other versions; StatusResolver names the distinct values above in this order
         Status_unknown = Unknown
         Doc_unkwown = Unknown
-        NOT_GENERATED = Unknown 'a document whose file was never made (or is gone, see DBDocument.DB_Update)
         docstat_generated = GENERATED
+        Approved = GENERATED
+        Reviewed = InWork
+        Implicitly_under_change = docstat_edit
         SD_NEW = New_document
+        ADDED_TO_CATALOG = ADDED_TO_LIBRARY
+        MANAGED = ADDED_TO_LIBRARY
+        NOT_MANAGED = New_document
     End Enum
 
     ''' <summary>The attributes of a document row (not its properties).</summary>

@@ -116,8 +116,8 @@ Namespace Base
     End Interface
 
     Public Interface I_PropertyLang
+        Inherits I_MultiLang
         Function HasLang(ByVal id_lang As Language) As Boolean
-        Property Lang As Language
         Sub AddLangName(ByVal cName As String, ByVal id_lang As Language)
         Function GetLangName(ByVal id_lang As Language) As String
     End Interface

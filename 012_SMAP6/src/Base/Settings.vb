@@ -128,7 +128,7 @@ Namespace Base
         Public Shared ContentTypeDocIXT As String = "SESP-Document"
         ' languages
         Public Shared DefaultLanguage As Language = Language.English
-        Public Shared SupportedLanguages As New List(Of Language)(LRS.Languages)
+        Public Shared SupportedLanguages As New List(Of Language)({DefaultLanguage})
         ''' <summary>Status names shown instead of the review states, 1-based.</summary>
         Public Shared ReviewAliases As New Collection
         Public Shared QuickSearchInfo As New QSearchInfo

@@ -14,7 +14,7 @@ Public Class StatusResolver
     Shared Private bInitOK As Boolean
     Shared Private lrsNone As String = Singleton(Of LRS).Instance("strNone", "#<strNone>")
     ''' <summary>
-    ''' Entry n names the n-th STATUS value in Enum.GetValues order, skipping -1. An empty entry
+    ''' Entry n names the n-th distinct STATUS value in Enum.GetValues order, skipping -1. An empty entry
     ''' leaves that status with no names, so this array must stay aligned with the enum.
     ''' </summary>
     Shared Private lrStStr() As String = { _
@@ -91,7 +91,7 @@ Public Class StatusResolver
         Dim stats() As SMAP6.Base.STATUS = CType(System.Enum.GetValues(GetType(STATUS)), STATUS())
         Dim i As Integer = 0
         For aa As Integer = 0 To stats.Length - 1
-            If stats(aa) <> -1 Then
+            If stats(aa) <> -1 AndAlso Not StatusStr.Contains(CStr(stats(aa))) Then
                 StatusStr.Add(CStr(stats(aa)), New StatusML(i))
                 i += 1
             End If
