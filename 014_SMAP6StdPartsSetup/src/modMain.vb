@@ -91,6 +91,7 @@ Module modMain
 
                         Dim fm As New frmMain(strStdPartsFolder)
                         fm.ShowDialog()
+                        fm.Dispose()
                     End If
 
                 Else
