@@ -92,7 +92,7 @@ namespace AlleVia.Common
 
                     // Data.Add throws if a key is already present; the catch then skips the
                     // remaining entries.
-                    exception.Data.Add("Exception address", String.Format("0x{0:X}", record.ExceptionAddress));
+                    exception.Data.Add("Exception address", String.Format("0x{0}", record.ExceptionAddress.ToString("X")));
                     exception.Data.Add("Faulting module", sb.ToString());
 
                     if (record.ExceptionCode == (uint)ExceptionCode.EXCEPTION_ACCESS_VIOLATION)
@@ -100,7 +100,9 @@ namespace AlleVia.Common
                         var details = "<unknown>";
                         // For access violations, entry 0 is the operation kind (0 read, 1 write, 8
                         // DEP) and entry 1 is the accessed address.
-                        switch (record.ExceptionInformation[0])
+                        // Entries are pointer-sized and start after NumberParameters, aligned to pointer size.
+                        var infoOffset = Marshal.OffsetOf(typeof(EXCEPTION_RECORD), "NumberParameters").ToInt32() + IntPtr.Size;
+                        switch (Marshal.ReadIntPtr(pointers.ExceptionRecord, infoOffset).ToInt64())
                         {
                             case 0:
                                 details = "Reading from inaccessible address.";
@@ -114,7 +116,7 @@ namespace AlleVia.Common
                         }
 
                         exception.Data.Add("Operation", details);
-                        exception.Data.Add("Operation address", String.Format("0x{0:X}", record.ExceptionInformation[1]));
+                        exception.Data.Add("Operation address", String.Format("0x{0}", Marshal.ReadIntPtr(pointers.ExceptionRecord, infoOffset + IntPtr.Size).ToString("X")));
                     }
                 }
             }
