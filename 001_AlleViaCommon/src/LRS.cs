@@ -717,7 +717,7 @@ namespace AlleVia.Common
 			string name = enumType.Name;
 			// Converts an underlying numeric value to the enum, so the key uses the member name
 			// and not the number.
-			string sv = Convert.ChangeType(value, enumType).ToString();
+			string sv = Enum.ToObject(enumType, value).ToString();
 			return this[ns, name + "." + sv, NOTFOUND + sv];
 		}
 		public string GetEnum(Type enumType, object value)
@@ -869,7 +869,7 @@ namespace AlleVia.Common
 		private void LoadToolTip(Control ctrl, ToolTip tt, LRSItem li)
 		{
 			string ttt = tt.GetToolTip(ctrl);
-			if (ttt != "") tt.SetToolTip(ctrl, GetStrCoded(li, TOOLTIP, ttt));
+			if (ttt != "") tt.SetToolTip(ctrl, GetStrCoded(li, TOOLTIP, ttt, null));
 		}
 
 		private void LoadHelp(HelpProvider hp, string controlname, string ns)
@@ -970,13 +970,12 @@ namespace AlleVia.Common
 				languages = _items[(int)lng];
 			LRSNamespaceItem result;
 			// A namespace is read from its provider only once per language. On that first load,
-			// its recipe is set to the default, which replaces any recipe that AddProvider gave
-			// it.
+			// it gets the default recipe if it has no recipe yet.
 			if (!languages.TryGetValue(ns, out result))
 			{
 				result = new LRSNamespaceItem(ns);
 				languages[ns] = result;
-				_recipes[ns] = _defaultRecipe;
+				if (!_recipes.ContainsKey(ns)) _recipes[ns] = _defaultRecipe;
 
 				// A namespace with no provider stays as an empty item, so lookups return the
 				// defaults.

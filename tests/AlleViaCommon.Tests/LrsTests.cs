@@ -55,10 +55,12 @@ namespace AlleViaCommon.Tests
             public readonly Label lblTitle = new Label { Name = "lblTitle", Text = "Title" };
             public readonly Button btnOK = new Button { Name = "btnOK", Text = "OK" };
             public readonly Label lblOther = new Label { Name = "lblOther", Text = "Other" };
+            public readonly ToolTip tip = new ToolTip();
 
             public FrmTest(IContainer components)
             {
                 Controls.AddRange(new Control[] { lblTitle, btnOK, lblOther });
+                tip.SetToolTip(lblTitle, "Title tip");
                 LangRes lr = new LangRes(components);
                 lr.BeginInit();
                 lr.Namespace = "TestForms";
@@ -68,6 +70,7 @@ namespace AlleViaCommon.Tests
                 lr.SetLRSable(lblTitle, LRSOption.LRSizableAndTranslatable);
                 lr.SetLRSable(btnOK, LRSOption.NoLRS);
                 lr.SetLRSable(lblOther, LRSOption.NotLRSable);
+                lr.SetLRSable(tip, LRSOption.Yes);
                 lr.EndInit();
             }
         }
@@ -77,12 +80,14 @@ namespace AlleViaCommon.Tests
         {
             Provide("TestForms",
                 "<Item><ID>FrmTest.lblTitle</ID><EN>Part title</EN></Item>" +
+                "<Item><ID>FrmTest.lblTitle#ToolTip</ID><EN>Part title tip</EN></Item>" +
                 "<Item><ID>FrmTest.btnOK</ID><EN>Accept</EN></Item>" +
                 "<Item><ID>FrmTest.lblOther</ID><EN>Changed</EN></Item>");
             using (Container components = new Container())
             using (FrmTest frm = new FrmTest(components))
             {
                 Assert.Equal("Part title", frm.lblTitle.Text);
+                Assert.Equal("Part title tip", frm.tip.GetToolTip(frm.lblTitle));
                 Assert.Equal("OK", frm.btnOK.Text);
                 Assert.Equal("Other", frm.lblOther.Text);
             }
