@@ -189,8 +189,10 @@ namespace AlleVia.Common.Loader
                 Type[] types= loadedAssembly.GetExportedTypes();
                 foreach (Type type in types)
                 {
-                    // Every exported type that implements IPluginDescriptor is instantiated
-                    // through its parameterless constructor, even when it is not a T.
+                    // Every exported concrete type that implements IPluginDescriptor and has a
+                    // public parameterless constructor is instantiated, even when it is not a T.
+                    if (type.IsAbstract || (!type.IsValueType && type.GetConstructor(Type.EmptyTypes) == null))
+                        continue;
                     Type[] intfs = type.GetInterfaces();
                     foreach (Type intf in intfs)
                         if (intf == typeof(IPluginDescriptor))
