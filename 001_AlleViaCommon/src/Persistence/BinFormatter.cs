@@ -330,6 +330,7 @@ namespace AlleVia.Common.Persistence
                     }
                     return list;
                 case SerializeMode.KeyedList:
+                case SerializeMode.MemberTable:
                     IDictionary dict = (IDictionary)cssi.CreateInstance();
                     cnt = xr.ReadInt32();
                     for (int i = 0; i < cnt; i++)
