@@ -204,6 +204,8 @@ namespace AlleVia.Common.Persistence
             {
                 _settingsManager.Reload();
 
+                var baseline = new Dictionary<string, string>(_loadedValues);
+
                 foreach (var pair in pairs)
                 {
                     var key = pair.Key;
@@ -219,9 +221,15 @@ namespace AlleVia.Common.Persistence
                     {
                         var e = new SettingValueConflictEventArgs(key, filteredValue, loadedValue, value);
                         SaveConflict?.Invoke(this, e);
-                        // Cancelling returns before the save, so earlier pairs in this batch are
-                        // already assigned in memory but not saved by this call.
-                        if (e.Cancel) return false;
+                        // Cancelling returns before the save, and the baseline goes back to
+                        // what it was before this batch, whose earlier pairs are not saved.
+                        if (e.Cancel)
+                        {
+                            _loadedValues.Clear();
+                            foreach (var saved in baseline)
+                                _loadedValues.Add(saved.Key, saved.Value);
+                            return false;
+                        }
                         if (e.Handled) value = e.Value;
                     }
 
