@@ -147,11 +147,21 @@ namespace AlleVia.Common.Persistence.Serialization
             for (int i = 0; i < orderedItems.Count; i++)
                 itemsTypes.Add(orderedItemTypes != null ? orderedItemTypes[i] : orderedItems[i].GetType());
 
+            object[] itemValues = orderedItems.Cast<object>().ToArray();
+
+            // An eighth item that is already a one-item rest tuple is unwrapped, since MakeTuple8
+            // wraps its eighth item in a one-item tuple itself.
+            if (itemsTypes.Count == 8 && itemValues[7] != null && itemsTypes[7].IsGenericType && itemsTypes[7].GetGenericTypeDefinition() == typeof(Tuple<>))
+            {
+                itemsTypes[7] = itemsTypes[7].GetGenericArguments()[0];
+                itemValues[7] = itemValues[7].GetType().GetProperty("Item1").GetValue(itemValues[7], null);
+            }
+
             // The method is chosen by name from the item count, so 1 to 8 items map to MakeTuple1
             // to MakeTuple8; any other count yields null and the next line throws.
             MethodInfo makeTupleX = classType.GetMethod("MakeTuple" + itemsTypes.Count, BindingFlags.Static | BindingFlags.NonPublic);
             MethodInfo makeTupleXGeneric = makeTupleX.MakeGenericMethod(itemsTypes.ToArray());
-            object tupleObj = makeTupleXGeneric.Invoke(null, new object[] { orderedItems.Cast<object>().ToArray() });
+            object tupleObj = makeTupleXGeneric.Invoke(null, new object[] { itemValues });
 
             return tupleObj;
         }
