@@ -230,25 +230,10 @@ namespace AlleVia.Common.Persistence
 				}
 				else
 				{
-					// Special handling for StringCollection
-					string SettingsType = setProp.PropertyType.ToString();
-					// This branch expects the value element to hold a serialized string array. Any
-					// other content throws and falls back to the default. Only StringCollection
-					// properties get a real value; other types get an empty string.
-					string InnerXMLValue = xmlFile.SelectSingleNode("//setting[@name='" + setProp.Name + "']").FirstChild.InnerXml;
-
-					System.Xml.Serialization.XmlSerializer xmlSer = new System.Xml.Serialization.XmlSerializer(typeof(string[]));
-					string[] stringArray = (string[])xmlSer.Deserialize(new System.Xml.XmlTextReader(InnerXMLValue,
-							System.Xml.XmlNodeType.Element, null));
-					switch (SettingsType)
-					{ 
-						case "System.Collections.Specialized.StringCollection":
-							System.Collections.Specialized.StringCollection returnStringCollection = new System.Collections.Specialized.StringCollection();
-							returnStringCollection.AddRange(stringArray);
-							return returnStringCollection;
-						default:
-							return "";
-					}
+					// This branch returns the serialized XML held in the value element; the
+					// framework deserializes it into the property type. A missing setting throws
+					// and falls back to the default.
+					return xmlFile.SelectSingleNode("//setting[@name='" + setProp.Name + "']").FirstChild.InnerXml;
 				}
 			}
 			catch (Exception)
@@ -308,7 +293,7 @@ namespace AlleVia.Common.Persistence
 					if (setProp.PropertyValue != null)
 					{
 						nullAttributeNode.Value = "false";
-						node.InnerText = setProp.PropertyValue.ToString();
+						node.InnerText = setProp.SerializedValue.ToString();
 					}
 					else
 					{
@@ -321,7 +306,7 @@ namespace AlleVia.Common.Persistence
 				{
 					// Serialized XML strings begin with a utf-16 declaration, which cannot appear
 					// inside an element, so it is removed.
-					node.InnerXml = setProp.SerializedValue.ToString().Replace(
+					node.FirstChild.InnerXml = setProp.SerializedValue.ToString().Replace(
 				   "<?xml version=\"1.0\" encoding=\"utf-16\"?>", "");
 				}
 			}
