@@ -200,9 +200,9 @@ namespace AlleVia.Common.Persistence
 									stream.Position = 0;
 									drdInstance.BinDeser(stream.ToArray());
 								}
-								// Steps past the content so the caller continues after this
-								// element.
-								xr.Read();
+								// Leaves the reader on the end tag so the caller continues after
+								// this element.
+								if (xr.NodeType != XmlNodeType.EndElement) xr.Read();
 							}
 							return value;
 						}
