@@ -16,9 +16,9 @@ namespace AlleVia.Common.Threading
         [SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes")]
         public InstanceLock(string instanceHash)
         {
-            // Ownership is granted only if this call creates the mutex. If another process already
-            // created it, this process does not own it.
-            instanceMutex = new Mutex(true, instanceHash);
+            // Ownership is not requested at creation; it is acquired below only if no other process
+            // holds the mutex.
+            instanceMutex = new Mutex(false, instanceHash);
 
             // Pokud je hlavní instance již spuštěna, FirstInstance je false
             FirstInstance = instanceMutex.WaitOne(TimeSpan.Zero, true);
