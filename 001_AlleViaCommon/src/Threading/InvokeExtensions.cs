@@ -158,15 +158,17 @@ namespace AlleVia.Common.Threading
         /// </summary>
         public static TResult SafeInvoke<T, TResult>(this T target, Func<TResult> method) where T : System.ComponentModel.ISynchronizeInvoke
         {
+            bool started = false;
+            Func<TResult> run = () => { started = true; return method.Invoke(); };
             try
             {
                 if (target != null && target.InvokeRequired)
-                    return (TResult)target.Invoke(method, null);
+                    return (TResult)target.Invoke(run, null);
                 else
-                    return method.Invoke();
+                    return run.Invoke();
             }
-            catch (ObjectDisposedException) { }
-            catch (InvalidOperationException) { }
+            catch (ObjectDisposedException) { if (started) throw; }
+            catch (InvalidOperationException) { if (started) throw; }
             // Reached only after a caught exception; returns default(TResult).
             return default(TResult);
         }
@@ -176,15 +178,17 @@ namespace AlleVia.Common.Threading
         /// </summary>
         public static TResult SafeInvoke<T, TParam, TResult>(this T target, Func<TParam, TResult> method, TParam param) where T : System.ComponentModel.ISynchronizeInvoke
         {
+            bool started = false;
+            Func<TParam, TResult> run = p => { started = true; return method.Invoke(p); };
             try
             {
                 if (target != null && target.InvokeRequired)
-                    return (TResult)target.Invoke(method, new object[] { param });
+                    return (TResult)target.Invoke(run, new object[] { param });
                 else
-                    return method.Invoke(param);
+                    return run.Invoke(param);
             }
-            catch (ObjectDisposedException) { }
-            catch (InvalidOperationException) { }
+            catch (ObjectDisposedException) { if (started) throw; }
+            catch (InvalidOperationException) { if (started) throw; }
             return default(TResult);
         }
     }
