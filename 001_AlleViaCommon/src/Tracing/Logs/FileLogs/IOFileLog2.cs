@@ -194,7 +194,8 @@ namespace AlleVia.Common.Tracing.Logs.FileLogs
 
         private void InputQueueConsumerWorker()
         {
-            Thread.CurrentThread.Name = "IOFileLog consumer worker";
+            if (Thread.CurrentThread.Name == null)
+                Thread.CurrentThread.Name = "IOFileLog consumer worker";
 
             try
             {
@@ -213,6 +214,12 @@ namespace AlleVia.Common.Tracing.Logs.FileLogs
             catch (Exception ex)
             {
                 //always swallow exceptions to prevent process from crashing:
+                inputQueue.CompleteAdding();
+                lock (fileLock)
+                {
+                    try { currentLogFileStreamWriter?.Dispose(); } catch { }
+                    currentLogFileStreamWriter = null;
+                }
                 LogFileLogError($"Processing input queue messages failed with exception '{ex}'.");
             }
             finally
@@ -292,13 +299,16 @@ namespace AlleVia.Common.Tracing.Logs.FileLogs
 
         public void Flush()
         {
-            if (currentLogFileStreamWriter != null)
+            lock (fileLock)
             {
-                // StreamWriter.Flush moves the char buffer into the FileStream; BaseStream.Flush
-                // then pushes the FileStream buffer to the OS.
-                currentLogFileStreamWriter.Flush(); //first writer buffer to stream
-                currentLogFileStreamWriter.BaseStream.Flush();
-            }  
+                if (currentLogFileStreamWriter != null)
+                {
+                    // StreamWriter.Flush moves the char buffer into the FileStream; BaseStream.Flush
+                    // then pushes the FileStream buffer to the OS.
+                    currentLogFileStreamWriter.Flush(); //first writer buffer to stream
+                    currentLogFileStreamWriter.BaseStream.Flush();
+                }
+            }
         }
 
         /// <summary>
