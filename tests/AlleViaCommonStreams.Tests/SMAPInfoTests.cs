@@ -114,7 +114,7 @@ namespace AlleViaCommonStreams.Tests
 			SMAPInfo si = NewPart();
 			si.StreamVersion = new System.Version(10, 0);
 			si.ss.LD(Language.English).strPartFolder = "";
-			Assert.Equal(Path.Combine("Bolts", "bolt_v2.1.par"), si.ss.LD(Language.English).strPartPath(true));
+			Assert.Equal(Path.Combine("Bolts", "bolt_v2.001.par"), si.ss.LD(Language.English).strPartPath(true));
 		}
 	}
 }

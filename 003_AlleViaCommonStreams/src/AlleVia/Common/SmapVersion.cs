@@ -54,10 +54,10 @@ namespace AlleVia.Common
             if (maj >= int.MaxValue / Pow10(6)) throw new ArgumentException("major>2100");
             if (min >= 1000) throw new ArgumentException("minor>999");
 
-            // Example: (5, 5) packs to 5005000 but prints as "5.5", because the minor digits stay
-            // unpadded here.
+            // Example: (5, 5) packs to 5005000 and prints as "5.005", matching FromString; (1, 0)
+            // prints "1.0".
             m_int = maj * Pow10(6) + min*Pow10(3);
-            m_str = maj + "." + min;
+            m_str = maj + "." + (min == 0 ? "0" : min.ToString("000"));
 
          }
         public SmapVersion(int maj, int min, int rev)
@@ -183,7 +183,7 @@ namespace AlleVia.Common
 		}
 		public Version ToVersion() 
 		{
-            return new Version(m_str);
+            return Revision > 0 ? new Version(Major, Minor, Revision) : new Version(Major, Minor);
 		}
 
 		/// <summary>
