@@ -371,7 +371,7 @@ namespace AlleVia.Common.Streams
         {
             // The text slot is cleared before parsing. Parsing only refills it when the result
             // format is NUMSTR, so a numeric entry never keeps stale text from an earlier value.
-            setVal("");
+            setVal("", iVal);
             // для строкового. для числового обновится ниже
             if (iVal == 0)
             {
@@ -398,7 +398,7 @@ namespace AlleVia.Common.Streams
                         // the "unit known" branch with the corrected class. Each retry changes the
                         // unit class or unit, so the loop stops once UnitMan stops reporting a
                         // mismatch.
-                        setDisplayValue(value);
+                        setDisplayValue(value, 0);
                         return;
                     }
 
@@ -406,10 +406,9 @@ namespace AlleVia.Common.Streams
                     {
                         // Не угадали единицу измерения -> повтор
                         nUnit = e.uWant;
-                        // Same retry as above, for a wrong unit within the right class. It is
-                        // called without an index, so it re-enters the top-level dispatch on
-                        // nMultiValClass.
-                        setDisplayValue(value);
+                        // Same retry as above, for a wrong unit within the right class. It keeps
+                        // index 0, so only this value is parsed again.
+                        setDisplayValue(value, 0);
                         return;
                     }
                 }
@@ -607,8 +606,8 @@ namespace AlleVia.Common.Streams
         {
             UNIT_CLASS uc = nUnitClass; UNIT u = nUnit; VAL_FORMAT vf = nValFormat();
             // This flag makes the interval branch rethrow instead of silently accepting a single
-            // value, so the vector form still gets its turn. If the final single-value parse
-            // throws, the flag is left set.
+            // value, so the vector form still gets its turn. The flag is cleared before the
+            // final single-value parse.
             bDetectingMultiVal = true;
             try
             {
@@ -626,6 +625,7 @@ namespace AlleVia.Common.Streams
                 catch (Exception)
                 {
                     nUnitClass = uc; nUnit = u; setValFormat(vf);
+                    bDetectingMultiVal = false;
                     nMultiValClass = MULTI_VAL_CLASS.NO_MULTI;
                     // This last attempt is outside any catch, so a parse error here reaches the
                     // caller of setDisplayValue.
@@ -1255,16 +1255,16 @@ namespace AlleVia.Common.Streams
         /// <returns>PropItem.</returns>
         public PropItem Clone()
         {
-            // The element arrays are assigned by reference, not copied, so the clone and the
-            // source share the same array instances for interval and vector data.
+            // The element arrays are copied, so the clone and the source do not share interval
+            // or vector data.
             var result = new PropItem(m_iProp, m_iPart, m_nLangID);
             {
                 var withBlock = result;
                 withBlock.m_bIsDefault = m_bIsDefault;
                 withBlock.m_guidProp = m_guidProp;
-                withBlock.m_multiNumVal = m_multiNumVal;
-                withBlock.m_multiStrVal = m_multiStrVal;
-                withBlock.m_multiValFormat = m_multiValFormat;
+                withBlock.m_multiNumVal = m_multiNumVal == null ? null : (double[])m_multiNumVal.Clone();
+                withBlock.m_multiStrVal = m_multiStrVal == null ? null : (string[])m_multiStrVal.Clone();
+                withBlock.m_multiValFormat = m_multiValFormat == null ? null : (VAL_FORMAT[])m_multiValFormat.Clone();
                 withBlock.m_nMultiValClass = m_nMultiValClass;
                 withBlock.m_numVal = m_numVal;
                 withBlock.m_nUnit = m_nUnit;

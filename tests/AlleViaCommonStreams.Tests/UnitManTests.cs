@@ -55,6 +55,15 @@ namespace AlleViaCommonStreams.Tests
 		}
 
 		[Fact]
+		public void IntervalBoundsKeepTheirText()
+		{
+			PropItem pi = new PropItem(0);
+			pi.nMultiValClass = MULTI_VAL_CLASS.INTERVAL;
+			pi.setDisplayValue("(1 1/2 in ; 2 1/2 in)");
+			Assert.Equal("1 1/2 in ~ 2 1/2 in", pi.strDisplayValue());
+		}
+
+		[Fact]
 		public void SmallValuesRoundToSignificantDigits()
 		{
 			Assert.Equal(0.0123457, UnitMan.SmartRound(0.0123456789));
