@@ -1056,7 +1056,7 @@ namespace AlleVia.Common.Streams
 				// swapping '.' for the separator.
 				string path = StreamHeader.GetNodeParent(si.stream.SH.strVisNavCat).Replace('.', SMAPInfo.CATEGORY_SEPARATOR);
 				string end = strEndCat;
-				if (end.Length == 0)
+				if (end.Length == 0 && si.ids.LangInfo.FindByiLangID((int)SMAPInfo.DefaultLanguage) != null)
 					end = SMAPInfo.GetLastCat(si.ids.LangInfo.FindByiLangID((int)SMAPInfo.DefaultLanguage).strCatPath);
 				if (end.Length > 0)
 				{
