@@ -642,7 +642,7 @@ namespace AlleVia.Common.Streams
                     sm.Access(ref this.ss.SH.m_dtPartDate);
                     byte bUseParamConfig = 0;
                     sm.Access(ref bUseParamConfig);
-                    strPartFileExtension = Path.GetExtension(strStreamFilePath);
+                    strPartFileExtension = Path.GetExtension(strStreamFilePath).TrimStart('.');
                     break;
                 case STREAM_TYPE.MULTISTREAM:
                     sm.Skip(18, false);
