@@ -166,7 +166,7 @@ namespace AlleVia.Common.Streams
 			{
 				return;
 			}
-			this.stream.Read(ref strVariable, this.CharSet == CHAR_SET.CS_ANSI);
+			this.ChkRet(this.stream.Read(ref strVariable, this.CharSet == CHAR_SET.CS_ANSI));
 		}
 
 		public override void Access(ref string strFixed, int nBytes)
