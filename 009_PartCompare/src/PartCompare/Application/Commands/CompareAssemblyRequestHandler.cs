@@ -416,6 +416,9 @@ namespace PartCompare.Application.Commands
 
             try
             {
+                if (refIndexes == null || modIndexes == null)
+                    return AppConstants.NA;
+
                 var coalescedRefBody = this.Union(workplaceConstructions, refIndexes.Item1);
                 var coalescedModBody = this.Union(workplaceConstructions, modIndexes.Item1);
 
@@ -476,8 +479,8 @@ namespace PartCompare.Application.Commands
             {
                 // Copy features and coordinate systems are removed even on failure, so the next
                 // pair starts from a clean workplace.
-                refIndexes.Item2.Delete();
-                modIndexes.Item2.Delete();
+                refIndexes?.Item2.Delete();
+                modIndexes?.Item2.Delete();
 
                 refMatrixCoordSys.Delete();
                 modMatrixCoordSys.Delete();
@@ -629,7 +632,7 @@ namespace PartCompare.Application.Commands
                                                                 CopyColors: Type.Missing);
 
             object status = string.Empty;//Warning. Local variable might not be initialized before accessing.
-            // Returns null on a failed copy. The caller then fails on Item1.
+            // Returns null on a failed copy. The caller then reports the pair as not compared.
             if (copyShape.GetStatusEx(out status) != FeatureStatusConstants.igFeatureOK)
                 return null;
 
