@@ -289,7 +289,7 @@ namespace PartCompare.Application.Documents
 
             // Any document whose path begins with the temporary folder is closed without saving,
             // whatever its pin count.
-            var docs = _app.Documents.OfType<SolidEdgeDocument>().Where(x => x.FullName.StartsWith(tmpDirectory));
+            var docs = _app.Documents.OfType<SolidEdgeDocument>().Where(x => x.FullName.StartsWith(tmpDirectory)).ToList();
 
             if (docs.Any())
             {
