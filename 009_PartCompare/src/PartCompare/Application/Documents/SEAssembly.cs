@@ -575,9 +575,8 @@ namespace PartCompare.Application.Documents
             // exception.
             if (_document.Occurrences.Count == 0)
             {
-                // The core must exist here, because Commit dereferences it without a null check; a
-                // geometry or model access has to happen first so that GetCore has built it.
-                var occurrence = _document.Occurrences.AddByFilename(_core.FullName);
+                // GetCore builds the core here if no geometry or model access has built it yet.
+                var occurrence = _document.Occurrences.AddByFilename(GetCore().FullName);
 
                 occurrence.Name = AppConstants.CombinedModelsName;
                 _document.UpdateDocument();
