@@ -79,18 +79,6 @@ namespace PartCompare.Application.Identity
         }
 
         /// <summary>
-        /// Converts double to string.
-        /// </summary>
-        /// <param name="val"></param>
-        /// <returns></returns>
-        private string DoubleToString(object val)
-        {
-            // Six-digit scientific notation rounds away small noise, e.g. 0.12345678 becomes
-            // "1.234568E-001", so nearly equal coordinates share a string.
-            return ((double)val).ToString("E6");
-        }
-
-        /// <summary>
         /// Returns boolean value if is equal to another BoxInfo instance or not.
         /// </summary>
         /// <param name="other"></param>
@@ -148,9 +136,9 @@ namespace PartCompare.Application.Identity
         /// <returns></returns>
         public override int GetHashCode()
         {
-            // The hash uses E6 rounding while Equals uses a tolerance, so two boxes can be equal
-            // yet hash differently when a value straddles a rounding boundary.
-            return string.Join(":", _range.Select(x => DoubleToString(x))).GetHashCode();
+            // Equals uses a tolerance, which no rounding of the coordinates can follow, so every
+            // box shares one hash and hashed collections fall back to Equals.
+            return _range.Length.GetHashCode();
         }
     }
 }
