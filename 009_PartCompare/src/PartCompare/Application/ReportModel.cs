@@ -74,7 +74,7 @@ namespace PartCompare.Application
             // Result.Legend and its added, common and translated volume styles must be non-null,
             // because their colors are read directly.
             Legend = new ReportColorLegendModel(Result.Legend);
-            AssemblyCompare = new AssemblyPartsCompareModel(Result.AssemblyCompare);
+            AssemblyCompare = new AssemblyPartsCompareModel(Result.AssemblyCompare ?? new Dictionary<string, string>());
         }
 
         public ReportModel(
