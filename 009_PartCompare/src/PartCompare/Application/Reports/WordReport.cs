@@ -397,8 +397,8 @@ namespace PartCompare.Application.Reports
         }
 
         /// <summary>
-        /// Word is quit only when the template copy exists and was deleted, so a second call finds
-        /// no file and does nothing.
+        /// Word is quit only when the template copy exists, and the copy is deleted after that, so a
+        /// second call finds no file and does nothing.
         /// </summary>
         private void CleanUp()
         {
@@ -406,10 +406,11 @@ namespace PartCompare.Application.Reports
             {
                 try
                 {
-                    System.IO.File.Delete(_templateFilePath);
-                    // The pause gives Word time after the file delete before quitting.
-                    Thread.Sleep(2000);
                     wordApp?.Quit(false);
+                    wordApp = null;
+                    // The pause gives Word time to release the file after quitting before the delete.
+                    Thread.Sleep(2000);
+                    System.IO.File.Delete(_templateFilePath);
                 }
                 catch (Exception ex)
                 {
