@@ -434,6 +434,11 @@ namespace PartCompare.GUI.Views
 
       void ClearComparisonResult()
       {
+         if (Model.GeometryComparisonResult == null)
+         {
+            return;
+         }
+
          DocumentManager.UnloadSolidEdgeDocument(Model.GeometryComparisonResult.ResultModel);
          // The empty path makes the result viewer load nothing, which clears it. This method is
          // also passed to LoadPart as the callback for load problems.
