@@ -84,10 +84,9 @@ namespace InstallDBCommon
         /// </summary>
         public const string STD_PARTS_DB_UPDATE_DOC_FILEPATH = "UPDATE documents SET filePath = (select path from paths) + '' + filePath from documents";
         /// <summary>
-        /// Unlike the filePath version, this has no "#" exclusion, so a "#" marker also gets the
-        /// root put in front of it.
+        /// Same as filePath, but rows whose sourcefilepath is "#" are left untouched, as at install.
         /// </summary>
-        public const string STD_PARTS_DB_UPDATE_DOC_SRCFILEPATH = "UPDATE documents SET sourcefilepath = (select path from paths) + '' + sourcefilepath from documents";
+        public const string STD_PARTS_DB_UPDATE_DOC_SRCFILEPATH = "UPDATE documents SET sourcefilepath = (select path from paths) + '' + sourcefilepath from documents where sourcefilepath not in ('#')";
 
         public const string SQLITE_GET_ALL_DB_TABLES = "SELECT name FROM sqlite_master WHERE type='table'";
 

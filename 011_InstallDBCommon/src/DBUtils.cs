@@ -522,7 +522,7 @@ namespace InstallDBCommon
 
                                 LoggerUtils.WriteInConsoleWithAppHeader(Singleton<LRS>.Instance["dblFinalizingSrcFilePaths", "#Finalizing ... updating documenats source file paths."]);
 
-                                command.CommandText = @"UPDATE documents SET sourcefilepath = (select path from paths) + '' + sourcefilepath from documents";
+                                command.CommandText = @"UPDATE documents SET sourcefilepath = (select path from paths) + '' + sourcefilepath from documents where sourcefilepath not in ('#')";
                                 command.ExecuteNonQuery();
                             }
 

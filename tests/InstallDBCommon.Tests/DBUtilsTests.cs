@@ -95,6 +95,7 @@ INSERT INTO paths VALUES ('C:\Install', '-1', -1)");
             Assert.Equal(new[] { "1", "2" }, Column("SELECT id_cat FROM Categories ORDER BY id_cat"));
             Assert.Equal(new[] { root + @"Bolts\b1.par", root + @"Nuts\n1.par" }, Column("SELECT filepath FROM Documents ORDER BY id_doc"));
             Assert.Equal(root + @"Bolts\b1.src", Column("SELECT sourcefilepath FROM Documents WHERE id_doc = 1").Single());
+            Assert.Equal("#", Column("SELECT sourcefilepath FROM Documents WHERE id_doc = 2").Single());
             Assert.Equal(new[] { "1:2", "1:3", "2:2" }, Column("SELECT CONVERT(NVARCHAR(10), id_doc) + ':' + CONVERT(NVARCHAR(10), id_lang) FROM lngDoc ORDER BY id_doc, id_lang"));
             Assert.Equal(new[] { "M8" }, Column("SELECT strval FROM prop_vals"));
             Assert.Equal(new[] { "{A1}" }, Column("SELECT aguid FROM bc"));
