@@ -8,7 +8,7 @@ Imports SMAP6.GUIDS
 ' Settings, the CAD client and the property caches are shared, so the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>J3+J2, J1+J4, J11, J9: a standard-part family in the database (SQL Server stand-in).</summary>
+''' <summary>A standard-part family in the database (SQL Server stand-in).</summary>
 Public Class CategoryTests
     Implements IClassFixture(Of SqlServerFixture), IDisposable
 

@@ -3,7 +3,7 @@ Imports AlleVia.Common.Streams
 Imports SMAP6.Base
 Imports SMAP6.Document
 
-''' <summary>J10: the default characteristics of merklng.xml, which DefCharSet reads next to the program (here the test host).</summary>
+''' <summary>The default characteristics of merklng.xml, which DefCharSet reads next to the program (here the test host).</summary>
 Public Class DefCharSetTests
     Implements IDisposable
 

@@ -3,7 +3,7 @@ Imports SMAP6.Base
 Imports SMAP6.Base.Cad
 Imports SMAP6.Document
 
-''' <summary>J6: file properties of a part through PropMan and the CAD stand-in.</summary>
+''' <summary>File properties of a part through PropMan and the CAD stand-in.</summary>
 Public Class PropManTests
     Implements IDisposable
 
