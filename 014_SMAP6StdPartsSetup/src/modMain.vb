@@ -270,22 +270,22 @@ Module modMain
         If FileServer.IsURL(_SMAPFolder) Then
             'Maße des Root checken
             If Len(_SMAPFolder) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                lRet = lRet + 16384
+                lRet = lRet + TW_SMAP_FOLDER_LONG_PATH_ERROR
             End If
             'Generelle Prüfung
             If _TargetPlatform = Settings.eTargetPlatform.TDCE2 Then
                 If FileServer.IsURL(_SMAPFolder) = True Then
                     If FileServer.IsValidURL(_SMAPFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                        lRet = lRet + 32768
+                        lRet = lRet + TW_SMAP_FOLDER_INVALID_CHARS_ERROR
                     End If
                 Else
                     If FileServer.IsValidPath(_SMAPFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                        lRet = lRet + 32768
+                        lRet = lRet + TW_SMAP_FOLDER_INVALID_CHARS_ERROR
                     End If
                 End If
             Else
                 If FileServer.IsValidPath(_SMAPFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                    lRet = lRet + 32768
+                    lRet = lRet + TW_SMAP_FOLDER_INVALID_CHARS_ERROR
                 End If
             End If
         End If
@@ -305,12 +305,12 @@ Module modMain
 
                     ' Flag 2 is set only when folders may not be created. The other folders are
                     ' silently left missing in that case.
-                    lRet = lRet + 2
+                    lRet = lRet + TW_SMAP_FOLDER_ERROR
                 End If
 
             Else
                 If FileServer.IsValidPath(_SMAPFolder) = False Then
-                    lRet = lRet + 2
+                    lRet = lRet + TW_SMAP_FOLDER_ERROR
                 End If
             End If
         End If
@@ -344,9 +344,9 @@ Module modMain
                 ' The not-connected exception is raised with an empty message, so it ends up as 4.
                 ' Only exceptions that carry text give 1048576, and the text stays in errDBText.
                 If errDBText = String.Empty Then
-                    lRet = lRet + 4
+                    lRet = lRet + TW_DB_DS_ERROR
                 Else
-                    lRet = lRet + 1048576
+                    lRet = lRet + TW_DB_DS_ACCESS_ERROR
                 End If
 
         End Select
@@ -362,12 +362,12 @@ Module modMain
                 Dim bError As Boolean = False
                 'Maße des Root checken
                 If Len(_StandardFolder) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                    lRet = lRet + 262144
+                    lRet = lRet + TW_STD_FOLDER_LONG_PATH_ERROR
                     bError = True
                 End If
                 'Generelle Prüfung
                 If FileServer.IsValidURL(_StandardFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                    lRet = lRet + 524288
+                    lRet = lRet + TW_STD_FOLDER_INVALID_CHARS_ERROR
                     bError = True
                 End If
                 If bError Then
@@ -382,20 +382,20 @@ Module modMain
                     Try
                         Call FileServer.CreateDir(_StandardFolder)
                     Catch ex As Exception
-                        lRet = lRet + 128
+                        lRet = lRet + TW_STD_FOLDER_ERROR
                     End Try
 
                 End If
             Else
                 If FileServer.IsValidPath(_StandardFolder) = False Then
-                    lRet = lRet + 128
+                    lRet = lRet + TW_STD_FOLDER_ERROR
                 End If
             End If
             Settings.StandardFolder = _StandardFolder
 
         Else
             'leeres Verzeichnis ist nicht erlaubt
-            lRet = lRet + 128
+            lRet = lRet + TW_STD_FOLDER_ERROR
         End If
 
         Select Case _TargetPlatform
@@ -419,13 +419,13 @@ Module modMain
                 Dim bError As Boolean = False
                 'Maße des Root checken
                 If Len(_GenFolder) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                    lRet = lRet + 2097152
+                    lRet = lRet + TW_GEN_FOLDER_LONG_PATH_ERROR
                     bError = True
                 End If
 
                 'Generelle Prüfung
                 If FileServer.IsValidURL(_GenFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                    lRet = lRet + 4194304
+                    lRet = lRet + TW_GEN_FOLDER_INVALID_CHARS_ERROR
                     bError = True
                 End If
 
@@ -440,7 +440,7 @@ Module modMain
                     Try
                         Call FileServer.CreateDir(_GenFolder)
                     Catch ex As Exception
-                        lRet = lRet + 8388608
+                        lRet = lRet + TW_GEN_FOLDER_ERROR
                     End Try
 
                 End If
@@ -448,7 +448,7 @@ Module modMain
             Settings.GenFolder = _GenFolder
         Else
             'leeres Verzeichnis ist nicht erlaubt
-            lRet = lRet + 8388608
+            lRet = lRet + TW_GEN_FOLDER_ERROR
         End If
 
         'SMC-207: IXT12 Manage Connection
@@ -459,14 +459,14 @@ Module modMain
                     Dim bError As Boolean = False
                     'Maße des Root checken
                     If Len(_GenFolderMng) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                        lRet = lRet + 2097152
+                        lRet = lRet + TW_GEN_FOLDER_LONG_PATH_ERROR
                         bError = True
                     End If
 
                     'Generelle Prüfung
 
                     If FileServer.IsValidURL(_GenFolderMng.Replace(" ", ""), Core.DbLanguage, strErr, 0, 0) = False Then
-                        lRet = lRet + 4194304
+                        lRet = lRet + TW_GEN_FOLDER_INVALID_CHARS_ERROR
                         bError = True
                     End If
 
@@ -478,7 +478,7 @@ Module modMain
                 Settings.GenFolderManage = _GenFolderMng
             Else
                 'leeres Verzeichnis ist nicht erlaubt
-                lRet = lRet + 8388608
+                lRet = lRet + TW_GEN_FOLDER_ERROR
             End If
         End If
 
@@ -495,14 +495,14 @@ Module modMain
                 Dim bError As Boolean = False
                 'Maße des Root checken
                 If Len(_WorkingFolder) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                    lRet = lRet + 65536
+                    lRet = lRet + TW_WORK_FOLDER_LONG_PATH_ERROR
                     bError = True
                 End If
 
                 'Generelle Prüfung
 
                 If FileServer.IsValidURL(_WorkingFolder, Core.DbLanguage, strErr, 0, 0) = False Then
-                    lRet = lRet + 131072
+                    lRet = lRet + TW_WORK_FOLDER_INVALID_CHARS_ERROR
                     bError = True
                 End If
 
@@ -516,19 +516,19 @@ Module modMain
                     Try
                         Call FileServer.CreateDir(_WorkingFolder)
                     Catch ex As Exception
-                        lRet = lRet + 64
+                        lRet = lRet + TW_WORK_FOLDER_ERROR
                     End Try
 
                 End If
             Else
                 If FileServer.IsValidPath(_WorkingFolder) = False Then
-                    lRet = lRet + 64
+                    lRet = lRet + TW_WORK_FOLDER_ERROR
                 End If
             End If
             Settings.WorkingFolder = _WorkingFolder
         Else
             'leeres Verzeichnis ist nicht erlaubt
-            lRet = lRet + 64
+            lRet = lRet + TW_WORK_FOLDER_ERROR
         End If
 
         'SMC-207: IXT12 Manage Connection
@@ -539,14 +539,14 @@ Module modMain
                     Dim bError As Boolean = False
                     'Maße des Root checken
                     If Len(_WorkingFolderMng) > FileServer.URL_MAX_ROOT_LENGTH(_TargetPlatform) Then
-                        lRet = lRet + 65536
+                        lRet = lRet + TW_WORK_FOLDER_LONG_PATH_ERROR
                         bError = True
                     End If
 
                     'Generelle Prüfung
 
                     If FileServer.IsValidURL(_WorkingFolderMng.Replace(" ", ""), Core.DbLanguage, strErr, 0, 0) = False Then
-                        lRet = lRet + 131072
+                        lRet = lRet + TW_WORK_FOLDER_INVALID_CHARS_ERROR
                         bError = True
                     End If
 
@@ -557,7 +557,7 @@ Module modMain
                 End If
                 Settings.WorkingFolderManage = _WorkingFolderMng
             Else
-                lRet = lRet + 64
+                lRet = lRet + TW_WORK_FOLDER_ERROR
             End If
         End If
 
@@ -743,7 +743,7 @@ Module modMain
             End Select
 
         Catch ex As Exception
-            lRet = lRet + 4096
+            lRet = lRet + TW_DIFFERENT_FOLDERS_ERROR
         End Try
 
 
@@ -756,10 +756,10 @@ Module modMain
 
         Try
             If Not Settings.SaveSettings Then
-                lRet = lRet + 16
+                lRet = lRet + TW_REGISTRY_ERROR
             End If
         Catch ex As Exception
-            lRet = lRet + 16
+            lRet = lRet + TW_REGISTRY_ERROR
         End Try
 
         If lRet > 0 Then
