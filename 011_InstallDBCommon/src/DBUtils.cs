@@ -168,7 +168,7 @@ namespace InstallDBCommon
 
                 using (var command = new SqlCommand("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES where TABLE_CATALOG = @catalog", connection))
                 {
-                    command.CommandTimeout = 500;
+                    command.CommandTimeout = Constants.COMMAND_TIMEOUT;
                     // The null check only guards against a null database name; the production
                     // tables are found through the catalog that the connection has open.
                     command.Parameters.AddWithValue("@catalog", (object)sqlServerDbName ?? DBNull.Value);
@@ -195,7 +195,7 @@ namespace InstallDBCommon
                         {
                             using (SqlBulkCopy bulkCopyToInstallDb = new SqlBulkCopy(installDbConn, SqlBulkCopyOptions.KeepIdentity | SqlBulkCopyOptions.TableLock))
                             {
-                                bulkCopyToInstallDb.BulkCopyTimeout = 500;
+                                bulkCopyToInstallDb.BulkCopyTimeout = Constants.COMMAND_TIMEOUT;
                                 bulkCopyToInstallDb.DestinationTableName = table;
                                 bulkCopyToInstallDb.WriteToServer(dr);
                             }
@@ -212,7 +212,7 @@ namespace InstallDBCommon
                         hqInstallConn.Open();
                         using (var installCommand = new SqlCommand("UPDATE documents SET filePath = RIGHT(filePath, LEN(filePath) - (select LEN(path) + 1 from paths)) from documents", hqInstallConn))
                         {
-                            installCommand.CommandTimeout = 500;
+                            installCommand.CommandTimeout = Constants.COMMAND_TIMEOUT;
                             installCommand.ExecuteNonQuery();
 
                             // Rows whose sourcefilepath is '#' are left as they are, because
@@ -247,7 +247,7 @@ namespace InstallDBCommon
                         {
                             using (SqlBulkCopy bulkCopyToInstallDb = new SqlBulkCopy(installDbConn, SqlBulkCopyOptions.KeepIdentity | SqlBulkCopyOptions.TableLock))
                             {
-                                bulkCopyToInstallDb.BulkCopyTimeout = 500;
+                                bulkCopyToInstallDb.BulkCopyTimeout = Constants.COMMAND_TIMEOUT;
                                 // The SQLite dbconfig table goes into dbconfig_sqlite so that it
                                 // does not collide with the dbconfig table copied from SQL Server.
                                 bulkCopyToInstallDb.DestinationTableName = table.Equals("dbconfig") ? "dbconfig_sqlite" : table;
@@ -293,7 +293,7 @@ namespace InstallDBCommon
                         // command object and its connection are used.
                         using (var command = new SqlCommand(String.Format("SELECT TABLE_NAME FROM INFORMATION_SCHEMA.TABLES where TABLE_CATALOG = '{0}'", connection.Database), connection))
                         {
-                            command.CommandTimeout = 500;
+                            command.CommandTimeout = Constants.COMMAND_TIMEOUT;
                             command.CommandText = "SELECT COUNT(*) FROM dbo.Documents";
 
                             // Loading is refused when the working database already contains
@@ -338,7 +338,7 @@ namespace InstallDBCommon
 
                             using (var installDbCommand = new SqlCommand("", installDbConn))
                             {
-                                installDbCommand.CommandTimeout = 500;
+                                installDbCommand.CommandTimeout = Constants.COMMAND_TIMEOUT;
 
                                 foreach (var table in tablesOrig)
                                 {
@@ -441,16 +441,16 @@ namespace InstallDBCommon
                                     using (SqlDataReader reader = installDbCommand.ExecuteReader())
                                     using (SqlBulkCopy bulkCopy = new SqlBulkCopy(connection, SqlBulkCopyOptions.KeepIdentity | SqlBulkCopyOptions.TableLock, tx))
                                     {
-                                        bulkCopy.BulkCopyTimeout = 500;
+                                        bulkCopy.BulkCopyTimeout = Constants.COMMAND_TIMEOUT;
                                         // EnableStreaming reads rows from the source reader as
                                         // they are needed rather than buffering the whole table,
                                         // which matters for the large documents and prop_vals
                                         // tables.
                                         bulkCopy.EnableStreaming = true;
-                                        bulkCopy.BatchSize = 10000;
+                                        bulkCopy.BatchSize = Constants.BATCH_SIZE;
                                         // Progress is logged every 10000 rows, matching the batch
                                         // size.
-                                        bulkCopy.NotifyAfter = 10000;
+                                        bulkCopy.NotifyAfter = Constants.BATCH_SIZE;
                                         bulkCopy.SqlRowsCopied += new SqlRowsCopiedEventHandler(BulkCopy_SqlRowsCopied);
 
                                         LoggerUtils.WriteInConsoleWithAppHeader(String.Format(Singleton<LRS>.Instance["dblBulkLoadProcessing", "#Loading '{0}' data table ..."], table));
@@ -803,7 +803,7 @@ namespace InstallDBCommon
 
                 using (SqlCommand command = new SqlCommand(Properties.Resource.CREATE_INSTALL_DB_INDEXES, connection))
                 {
-                    command.CommandTimeout = 500;
+                    command.CommandTimeout = Constants.COMMAND_TIMEOUT;
 
                     if (command == null) { throw new TransformException("localdb: command == null"); }
                     command.ExecuteNonQuery();
