@@ -129,14 +129,14 @@ Partial Public Class Document
             ' This one marker value flags the active CAD document; for it the name and extension
             ' are not derived and keep their previous values.
             If Value <> "@#$%^&\\\\\$%//" Then
-                m_Row(0) = CType(Value, String)
+                m_Row(0) = Value
                 ' FileNameWE and Extension are derived only here; a change through SetFilePathOnly
                 ' or a raw write to column 0 leaves them stale.
                 m_FilenameWE = FileServer.GetFileNameWithoutExtension(Value)
                 Extension = FileServer.GetExtensionName(Value)
                 m_CadActDoc = False
             Else
-                m_Row(0) = CType(Value, String)
+                m_Row(0) = Value
                 m_CadActDoc = True
             End If
         End Set
@@ -287,7 +287,7 @@ Partial Public Class Document
                 Dim i As Integer = CInt(Me.StatusID) - 3
                 ' An index past the alias list is shown as status 60.
                 If i > Settings.ReviewAliases.Count Then
-                    Return StatusResolver.GetStatus(CType(60, STATUS))
+                    Return StatusResolver.GetStatus(STATUS.Unknown)
                 Else
                     Try
                         ' An empty alias falls through to the resolver text for the status itself.
@@ -295,7 +295,7 @@ Partial Public Class Document
                     Catch ex As Exception
                         ' A failed alias lookup shows status 4 text with the index, e.g. "<status
                         ' 4 text> 2".
-                        Return StatusResolver.GetStatus(CType(4, STATUS)) & " " & i
+                        Return StatusResolver.GetStatus(STATUS.InWork) & " " & i
                     End Try
                 End If
             End If
@@ -304,16 +304,16 @@ Partial Public Class Document
             If ID_Cat > 0 Then
                 ' Statuses 0 and 1 are shown as they are; any other status reads 1 when the file
                 ' exists and 255 when it does not, so each call may touch the file system.
-                If StatusID = CType(1, STATUS) Or StatusID = CType(0, STATUS) Then
+                If StatusID = STATUS.GENERATED Or StatusID = STATUS.NOT_GENERATED Then
                     ST = StatusResolver.GetStatus(StatusID)
                 ElseIf FileServer.FileExists(Me.FilePath) Then
-                    ST = StatusResolver.GetStatus(CType(1, STATUS))
+                    ST = StatusResolver.GetStatus(STATUS.GENERATED)
                 Else
-                    ST = StatusResolver.GetStatus(CType(255, STATUS))
+                    ST = StatusResolver.GetStatus(STATUS.NotExists)
                 End If
             Else
                 ' A document without a category (ID_Cat <= 0) always shows status 60.
-                ST = StatusResolver.GetStatus(CType(60, STATUS))
+                ST = StatusResolver.GetStatus(STATUS.Unknown)
             End If
         End If
         Return ST
@@ -426,12 +426,12 @@ Partial Public Class Document
                                 If Not IsDBEmpty(cpi.Label) Then row.Label = cpi.Label
                                 If units Then
                                     Dim UAP As String = ""
-                                    ' No unit is appended for value format 4.
-                                    If PTM.ValFormat <> CType(4, VAL_FORMAT) Then
+                                    ' No unit is appended to a NUMSTR value.
+                                    If PTM.ValFormat <> VAL_FORMAT.NUMSTR Then
                                         If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                             UAP = cpi.CustomUnit
                                         Else
-                                            UAP = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
+                                            UAP = UnitMan.UnitToString(cpi.UnitClass, cpi.Unit)
                                         End If
                                         If UAP <> "" Then
                                             row.StrVal &= " " & UAP
@@ -453,11 +453,11 @@ Partial Public Class Document
                             If Not IsDBEmpty(cpi.Label) Then row.Label = cpi.Label
                             If units Then
                                 Dim UAP As String = ""
-                                If PTM.ValFormat <> CType(4, VAL_FORMAT) Then
+                                If PTM.ValFormat <> VAL_FORMAT.NUMSTR Then
                                     If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                         UAP = cpi.CustomUnit
                                     Else
-                                        UAP = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
+                                        UAP = UnitMan.UnitToString(cpi.UnitClass, cpi.Unit)
                                     End If
                                     If UAP <> "" Then
                                         row.StrVal &= " " & UAP
@@ -515,11 +515,11 @@ Partial Public Class Document
                                     row.bConst = True
                                     row.StrVal = PTM.strValForm
                                 End If
-                                row.UnitClass = UnitMan.UnitClassToString(CType(cpi, I_Property).UnitClass)
+                                row.UnitClass = UnitMan.UnitClassToString(cpi.UnitClass)
                                 If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                     row.Unit = cpi.CustomUnit
                                 Else
-                                    row.Unit = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
+                                    row.Unit = UnitMan.UnitToString(cpi.UnitClass, cpi.Unit)
                                 End If
                             Catch ex As Exception
                             End Try
@@ -543,11 +543,11 @@ Partial Public Class Document
                                 row.bConst = True
                                 row.StrVal = PTM.strValForm
                             End If
-                            row.UnitClass = UnitMan.UnitClassToString(CType(cpi, I_Property).UnitClass)
+                            row.UnitClass = UnitMan.UnitClassToString(cpi.UnitClass)
                             If cpi.UnitClass = UNIT_CLASS.CUSTOM Then
                                 row.Unit = cpi.CustomUnit
                             Else
-                                row.Unit = UnitMan.UnitToString(CType(cpi, I_Property).UnitClass, cpi.Unit)
+                                row.Unit = UnitMan.UnitToString(cpi.UnitClass, cpi.Unit)
                             End If
                         Catch ex As Exception
                         End Try
