@@ -5,8 +5,8 @@ Imports SMAP6.Base
 Namespace Document
     Public Class SMAPValueDef
         Inherits ValueDef
-        Public PropClass As PROP_CLASS = -1
-        Public UnitClass As UNIT_CLASS = -1
+        Public PropClass As PROP_CLASS = PROP_CLASS.EMPTY
+        Public UnitClass As UNIT_CLASS = UNIT_CLASS.EMPTY
         Public Unit As Streams.UNIT
         Public CustomUnit As String = ""
 
@@ -47,11 +47,11 @@ Namespace Document
                 End If
             End Get
             Set(ByVal aString As String)
-                ' Empty text clears both unit fields to -1, so the next DisplayValue assignment
+                ' Empty text clears both unit fields, so the next DisplayValue assignment
                 ' takes its unit from the value text.
                 If aString = "" Then
-                    UnitClass = -1
-                    Unit = -1
+                    UnitClass = UNIT_CLASS.EMPTY
+                    Unit = Streams.UNIT.EMPTY_UNIT
                     Exit Property
                 End If
 
@@ -65,26 +65,26 @@ Namespace Document
                 Try
                     UnitMan.UnitFromString(aString, UnitClass, Unit)
                 Catch ex As InvalidFractionException
-                    Unit = 127
-                    UnitClass = 127
+                    Unit = Streams.UNIT.CUSTOM_UNIT
+                    UnitClass = UNIT_CLASS.CUSTOM
                 End Try
 
-                ' Any parse that leaves Unit at 127, including the caught exception, keeps the raw
+                ' Any parse that leaves Unit at CUSTOM_UNIT, including the caught exception, keeps the raw
                 ' text as CustomUnit. DisplayUnit returns that text when UnitClass is U_CUSTOM.
                 ' Other exceptions from UnitFromString propagate.
-                If Unit = 127 Then CustomUnit = aString
+                If Unit = Streams.UNIT.CUSTOM_UNIT Then CustomUnit = aString
 
             End Set
         End Property
 
         Public Property DisplayValue() As String
             Get
-                ' -1 means no property class and shows as empty text. Classes 10 and 20 are single
-                ' values and 30 is an interval; anything else throws.
+                ' EMPTY means no property class and shows as empty text. SMAP and SMAPVAR are single
+                ' values and SMAPINT is an interval; anything else throws.
                 Select Case PropClass
-                    Case -1
+                    Case PROP_CLASS.EMPTY
                         Return ""
-                    Case 10, 20
+                    Case PROP_CLASS.SMAP, PROP_CLASS.SMAPVAR
                         If VarType = VAR_TYPE.BOOL Then
                             Try
                                 Return Singleton(Of LRS).Instance(BOOL.ToString, "#" & BOOL.ToString)
@@ -99,7 +99,7 @@ Namespace Document
                             End If
 
                         End If
-                    Case 30
+                    Case PROP_CLASS.SMAPINT
                         ' Interval text of three or more characters is returned as stored. Shorter
                         ' text is rebuilt from both bounds, converted to the current unit.
                         If Len(StrVal) >= 3 Then
@@ -115,10 +115,10 @@ Namespace Document
             End Get
             Set(ByVal Value As String)
                 Select Case PropClass
-                    Case 10, 20
+                    Case PROP_CLASS.SMAP, PROP_CLASS.SMAPVAR
                         ' With no unit set, the unit is read from the text itself. Otherwise the
                         ' text is read in the stored unit.
-                        If UnitClass = -1 Or Unit = -1 Then
+                        If UnitClass = UNIT_CLASS.EMPTY Or Unit = Streams.UNIT.EMPTY_UNIT Then
                             objValue = UnitMan.ValueFromString(Value, UnitClass, Unit, ValFormat)
                         Else
                             objValue = UnitMan.ValueFromStringAndUnit(Value, UnitClass, Unit, ValFormat)
@@ -126,7 +126,7 @@ Namespace Document
                         If ValFormat = VAL_FORMAT.COMMON Then
                             StrVal = Value
                         End If
-                    Case 30
+                    Case PROP_CLASS.SMAPINT
                         Dim nV As New SmapInterval(Value)
 
                         If nV.LBound = Double.NaN Or nV.UBound = Double.NaN Then
