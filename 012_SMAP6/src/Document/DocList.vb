@@ -309,7 +309,7 @@ Namespace Document
                                 If units Then
                                     ' These are the same types for which SetPropCols creates the
                                     ' SORT, NUM_ and UN_ columns.
-                                    If PP.SmapTyp = 10 Or PP.SmapTyp = 30 Or PP.SmapTyp = 20 Then
+                                    If PP.SmapTyp = PROP_CLASS.SMAP Or PP.SmapTyp = PROP_CLASS.SMAPINT Or PP.SmapTyp = PROP_CLASS.SMAPVAR Then
                                         ' The UN_ column holds the value without a unit. The
                                         ' display column gets the value with the unit appended.
                                         r("UN_" & CStr(PP.Id_prop)) = PP.strValForm
@@ -319,11 +319,11 @@ Namespace Document
                                                 ' A failed lookup is swallowed. NUM_ then stays
                                                 ' False and the value is written without a unit.
                                                 sprop = DBCache.CatProp(doc.ID_Cat, PP.Id_prop)
-                                                ' When ValFormat is 4, no unit is appended.
-                                                If PP.ValFormat <> 4 Then
-                                                    ' A Unit of 127 takes the property's CustomUnit text
+                                                ' No unit is appended to a NUMSTR value.
+                                                If PP.ValFormat <> VAL_FORMAT.NUMSTR Then
+                                                    ' A custom unit takes the property's CustomUnit text
                                                     ' instead of the UnitMan lookup.
-                                                    If sprop.Unit = 127 Then
+                                                    If sprop.Unit = UNIT.CUSTOM_UNIT Then
                                                         sUnit = sprop.CustomUnit
                                                     Else
                                                         sUnit = UnitMan.UnitToString(sprop.UnitClass, sprop.Unit)
@@ -444,18 +444,18 @@ Namespace Document
                                 Else
                                     .Item(i.ToString).Caption = S.AliasName
                                 End If
-                                If P.SmapType = 30 Or P.SmapType = 20 Or P.SmapType = 10 Then
+                                If P.SmapType = PROP_CLASS.SMAPINT Or P.SmapType = PROP_CLASS.SMAPVAR Or P.SmapType = PROP_CLASS.SMAP Then
                                     .Add("SORT" & CStr(i), GetType(Double)) 'num0
                                     .Add("NUM_" & CStr(i), GetType(Boolean)).DefaultValue = False
                                     ' The second sort value exists only for type 30, matching
                                     ' numVal(1) in Fill.
-                                    If P.SmapType = 30 Then .Add("SORT@" & CStr(i), GetType(Double)) 'num1
+                                    If P.SmapType = PROP_CLASS.SMAPINT Then .Add("SORT@" & CStr(i), GetType(Double)) 'num1
                                     If units Then .Add("UN_" & CStr(i), GetType(String)) 'str bez unita
                                 End If
 
                                 ' Fill writes numVal(0) into this Long sort column like any other
                                 ' SORT column.
-                                If P.SmapType = 500 And P.UnitClass = 2 Then
+                                If P.SmapType = PROP_CLASS.VIRTUAL And P.UnitClass = UNIT_CLASS.DAT Then
                                     .Add("SORT" & CStr(i), GetType(Long)) 'datum
                                 End If
                             End If
@@ -530,7 +530,7 @@ Namespace Document
         ''' </summary>
         Overridable Sub onFilterChanged()
             Clear()
-            DB.DBDoc.ProcessFilter(Filter, CType(Me, I_SMAPDocArray))
+            DB.DBDoc.ProcessFilter(Filter, Me)
             m_FLoaded = True
             onDataChange()
         End Sub
