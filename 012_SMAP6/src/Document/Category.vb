@@ -233,7 +233,7 @@ Partial Public Class Category
         Catch ex As FileDocument.NCFCannotResolveException
             Throw New FileDocument.NCFCannotResolveException
         Catch ex As AlleVia.Common.Streams.StreamNotFoundException
-            Throw New NoSmapStreamException(Path, CStr(ex.ToString))
+            Throw New NoSmapStreamException(Path, ex.ToString)
         Catch ex As AlleVia.Common.MultiLangException
             Throw ex
         Catch ex As Exception
@@ -490,7 +490,7 @@ Partial Public Class Category
         ' Multi-part variants get status 0 and keep their variant index. A single part gets status
         ' 1, variant -1 and source "#". onUGSdocAfterRegistrate relies on status 0 to pass the
         ' variant.
-        std.StatusID = 0
+        std.StatusID = Base.STATUS.NOT_GENERATED
         std.SourceFP = xpath
 
         Dim sPartName As String
@@ -529,7 +529,7 @@ Partial Public Class Category
         std.VariantID = -1
         std.PriorityID = SS.SD.nPriority
         std.GUIDVer = New Base.GUIDVer(SS.SD.guidPart, SS.SH.strPartVersion)
-        std.StatusID = 1
+        std.StatusID = Base.STATUS.GENERATED
         std.SourceFP = "#"
 
         For Each lang As Language In Base.Settings.SupportedLanguages
@@ -569,8 +569,8 @@ Partial Public Class Category
     Private Sub onUGSdocAfterRegistrate(d As DBDocument)
         ' Documents without a GUID are skipped for the piping and BC tables.
         If d.GUIDVer.GUID = AlleVia.Common.Streams.Guids.EMPTY_GUID Then Return
-        If HasPIP Then UGSDBWriter.ReadPipStreamVals(xPIp, d.GUIDVer.GUID, xPIPCSdef, Norma, IIf(d.StatusID = 0, d.VariantID, 0))
-        If HasBC Then UGSDBWriter.ReadBCstream(xBC, IIf(d.StatusID = 0, d.VariantID, 0), d.GUIDVer.GUID, Norma, GUIDVer.GUID)
+        If HasPIP Then UGSDBWriter.ReadPipStreamVals(xPIp, d.GUIDVer.GUID, xPIPCSdef, Norma, IIf(d.StatusID = Base.STATUS.NOT_GENERATED, d.VariantID, 0))
+        If HasBC Then UGSDBWriter.ReadBCstream(xBC, IIf(d.StatusID = Base.STATUS.NOT_GENERATED, d.VariantID, 0), d.GUIDVer.GUID, Norma, GUIDVer.GUID)
         Dim ID_Prop As Integer
         Dim PropValue As String
         ' A HasCustom result of 0 is taken as found, with ID_Prop filled.

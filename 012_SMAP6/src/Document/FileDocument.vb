@@ -572,7 +572,7 @@ Public Class FileDocument
     Public Function CAD_Place(ByVal embed As Boolean, ByVal simplify As Boolean) As Boolean
         If FilePath = "@#$%^&\\\\\$%//" Then Return False
         ' A document with StatusID 0 is never placed.
-        If StatusID = 0 Then Return False
+        If StatusID = STATUS.NOT_GENERATED Then Return False
         CADMan.pf_Place(FilePath, embed, simplify, Settings.SMAPFolder)
         Return True
     End Function

@@ -176,9 +176,9 @@ Namespace Document
 
         Protected Sub LoadFromDB()
             For Each p As PropDef In DBCache.Properties.Values
-                ' Only types below 300 are taken by default. Higher types come from settings or
+                ' Only types below STANDARD (300) are taken by default. Higher types come from settings or
                 ' from SynchronizeDB, which adds them hidden.
-                If p.SmapType < 300 Then
+                If p.SmapType < Streams.PROP_CLASS.STANDARD Then
                     AddPropRow(p)
                 End If
             Next
@@ -233,7 +233,7 @@ Namespace Document
 
         Protected Overloads Sub AddPropRow(ByVal p As PropDef)
             If p IsNot Nothing Then
-                AddPropRow(p, p.SmapType < 300)
+                AddPropRow(p, p.SmapType < Streams.PROP_CLASS.STANDARD)
             End If
         End Sub
 

@@ -80,7 +80,7 @@ Namespace Document
 				DBDoc.onDocUpdated(Me)
 				Exit Sub
 			End If
-			If StatusID = STATUS.docstat_missing Then StatusID = 0
+			If StatusID = STATUS.docstat_missing Then StatusID = STATUS.NOT_GENERATED
 			Dim pm As New PropMan
 			Dim si As SMAPInfo = ReadSMAPInfoFromDB(pm)
 			' The stream is read before renaming because the suffix comes from its part version.
@@ -779,7 +779,7 @@ Namespace Document
 
 					' Class 400 is written as a custom property by name. Other classes are written
 					' by file ID only when the PropMan supports the class.
-					Case 400
+					Case PROP_CLASS.CUSTOM
 						pm.Custom(strName) = strValue
 					Case Else
 						If pm.IsClassSupported(nClass) Then

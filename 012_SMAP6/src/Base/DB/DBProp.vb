@@ -99,7 +99,7 @@ Namespace Base.DB
                 End If
                 For Each r As DataRow In dt.Rows
                     Dim sp As I_SMAPProperty = cpa.getNew()
-                    LoadProperty(CType(sp, I_Property), r)
+                    LoadProperty(sp, r)
                     sp.id_cat = CInt(r("id_cat"))
                     If r("flags") IsNot DBNull.Value Then sp.Flags = CType(CInt(r("flags")), PROP_FLAG)
                     If r("unit") IsNot DBNull.Value Then sp.Unit = CType(CInt(r("unit")), UNIT)
