@@ -229,7 +229,7 @@ Public Class ctrEditBC
                     End If
                 End If
                 er.bc = Nothing
-                er.LoadBC(CType(0, BCStream.BC_CLASS))
+                er.LoadBC(BCStream.BC_CLASS.EMPTY)
                 bBCSelecting = True
                 cmbBCType.SelectedIndex = -1
                 bBCSelecting = False

@@ -53,7 +53,7 @@ Public Class ctrEditStreamHeader
                 txtFileName.Text = .LD.strPartFileName
                 ' nPriority is 1-based and the list holds 10 entries. Values outside 1 to 10 (0 is
                 ' no priority) select nothing.
-                cmbPriority.SelectedIndex = If(.SD.nPriority >= 1 AndAlso .SD.nPriority <= 10, .SD.nPriority - 1, -1)
+                cmbPriority.SelectedIndex = If(.SD.nPriority >= StreamData.MIN_PRIORITY AndAlso .SD.nPriority <= StreamData.MAX_PRIORITY, .SD.nPriority - 1, -1)
                 txtVersion.Text = .SH.strPartVersion
                 dtpDate.Value = .SH.dtPartDate
                 Try
@@ -503,7 +503,7 @@ Public Class ctrEditStreamHeader
         frmCat = New frmCategory(FindForm)
         frmVisNavCat = New frmVisNav(FindForm)
         ' Priorities 1 to 10. If display text is missing, a generic label with the number is used.
-        For i As Integer = 1 To 10
+        For i As Integer = StreamData.MIN_PRIORITY To StreamData.MAX_PRIORITY
             Try
                 cmbPriority.Items.Add(Document.PriorityDisp.PriorityStr(i))
             Catch ex As Exception
@@ -519,7 +519,7 @@ Public Class ctrEditStreamHeader
                 If txtPreviewCode.TextLength > 0 Then
                     ' A non-empty code is validated before it is stored. On failure the stored
                     ' code is restored.
-                    ValidatePathPart(txtPreviewCode.Text, CType(2, Language), 0, 1, True)
+                    ValidatePathPart(txtPreviewCode.Text, Language.English, 0, 1, True)
                 End If
                 er.ss.SH.strPreviewCode = txtPreviewCode.Text
             Catch ex As Exception
