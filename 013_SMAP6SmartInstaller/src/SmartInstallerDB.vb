@@ -236,7 +236,7 @@ Public Class SmartInstallerDB
                     ' match it stays empty.
                     If id_file > 0 Then
                         If FileNames IsNot Nothing Then
-                            Dim expression As String = "id_file= '" & CInt(id_file) & "'"
+                            Dim expression As String = "id_file= '" & id_file & "'"
                             Dim rows As DataRow() = FileNames.Select(expression)
                             If rows.Length > 0 Then
                                 Dim docrow As DataRow = rows.GetValue(0)

@@ -338,7 +338,7 @@ Module modMain
         Select Case CreateDatabases(errDBText, SilentMode)
             Case CreateDBResult.Cancelled
                 lRet = -1
-                Return CType(lRet, Long)
+                Return lRet
 
             Case CreateDBResult.Failed
                 ' The not-connected exception is raised with an empty message, so it ends up as 4.
