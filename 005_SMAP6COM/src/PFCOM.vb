@@ -668,7 +668,6 @@ Public Class PFCOM
         Try
             SMAP6.Base.Settings.DBName = _DBName
             _DBType = "3"
-            Dim ds As New SMAP6.Base.DBCreator
             SMAP6.Base.DBCreator.ConnectDB(_DBServer, _DBName, _DBServerUser, _DBServerPwd, SMAP6.Document.Cache.StdProperties, TargetPlatform, False)
             If UCase(_DBName) <> UCase(LoadedDBName) Then
                 SMAP6.Base.Settings.OldDBName = LoadedDBName
