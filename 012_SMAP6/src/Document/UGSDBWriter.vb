@@ -96,8 +96,7 @@ Public Class UGSDBWriter
 
     Friend Shared Sub ReadBCstream(xBC As BCStream, iVar As Integer, aguid As String, id_norm As Integer, catGUID As String)
         Dim ia As Integer
-        ' Each attribute code defined in BC_ATTR is looked up once for this variant; the Case
-        ' numbers below are those codes.
+        ' Each attribute code defined in BC_ATTR is looked up once for this variant.
         Dim iAttrs() As Integer = [Enum].GetValues(GetType(BCStream.BC_ATTR))
         ' -1 marks an attribute with no row for this variant; REF and REF_RD stay Nothing in that
         ' case.
@@ -125,19 +124,19 @@ Public Class UGSDBWriter
             drow = xBC.bcs.Var.FindByidVariantidAttr(iVar, ia)
             If drow Is Nothing Then Continue For
             Select Case ia
-                Case 32
+                Case BCStream.BC_ATTR.B_HWC
                     os = drow.numVal
-                Case 31
+                Case BCStream.BC_ATTR.B_HWF
                     SN = drow.numVal
-                Case 12
+                Case BCStream.BC_ATTR.BS_CA
                     ns = drow.numVal
-                Case 15
+                Case BCStream.BC_ATTR.BS_HH
                     p_cg = drow.numVal
-                Case 11
+                Case BCStream.BC_ATTR.BS_L
                     IO = drow.numVal
-                Case 10
+                Case BCStream.BC_ATTR.BS_SD
                     Type = drow.numVal
-                Case 14
+                Case BCStream.BC_ATTR.BS_TC
                     ' Decimal commas become points, e.g. "1,5" is stored as "1.5". If this fails,
                     ' the value is read again unchanged.
                     Try
@@ -146,30 +145,30 @@ Public Class UGSDBWriter
                         REF = drow.strVal
                     End Try
 
-                Case 13
+                Case BCStream.BC_ATTR.BS_TX
                     z = drow.numVal
-                Case 204
+                Case BCStream.BC_ATTR.N_FD
                     p_len = drow.numVal
-                Case 201
+                Case BCStream.BC_ATTR.N_T
                     d = drow.numVal
-                Case 202
+                Case BCStream.BC_ATTR.N_TC
                     Try
                         REF_RD = drow.strVal.Replace(","c, "."c)
                     Catch ex As Exception
                         REF_RD = drow.strVal
                     End Try
 
-                Case 203
+                Case BCStream.BC_ATTR.N_WF
                     DN = drow.numVal
-                Case 20
+                Case BCStream.BC_ATTR.S_HD
                     CD = drow.numVal
-                Case 103
+                Case BCStream.BC_ATTR.W_CA
                     pos = drow.numVal
-                Case 100
+                Case BCStream.BC_ATTR.W_ID
                     p_ce = drow.numVal
-                Case 102
+                Case BCStream.BC_ATTR.W_OD
                     pod = drow.numVal
-                Case 101
+                Case BCStream.BC_ATTR.W_T
                     p_ph = drow.numVal
             End Select
         Next ia
