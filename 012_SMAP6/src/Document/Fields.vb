@@ -12,7 +12,7 @@ Namespace Document
         Protected m_NCF As Boolean = False
         Protected m_NCFdisplayPath As String = ""
         ''' <summary>Links read from the file (see Links).</summary>
-        Protected i As I_LinkArray
+        Protected m_Links As I_LinkArray
         Protected m_InterPLinks As I_LinkArray
         Protected m_LinksLoadedAll As Boolean = False
         Protected m_LinksLoadedMain As Boolean = False

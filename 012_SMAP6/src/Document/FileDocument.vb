@@ -408,12 +408,12 @@ Public Class FileDocument
     Public ReadOnly Property Links() As I_LinkArray Implements I_LinkHolder.Links
         Get
             ' Creating the array resets both loaded flags, so the next read goes to the file.
-            If i Is Nothing Then
-                i = GetLinkArray()
+            If m_Links Is Nothing Then
+                m_Links = GetLinkArray()
                 m_LinksLoadedAll = False
                 m_LinksLoadedMain = False
             End If
-            Return i
+            Return m_Links
         End Get
     End Property
 
