@@ -171,10 +171,10 @@ Namespace Document
         Public Overloads Overrides Sub Clear() Implements I_DocArray.Clear
             MyBase.Clear()
         End Sub
-        Public Function Contains1(ByVal ID As Integer) As Boolean
+        Public Function ContainsID(ByVal ID As Integer) As Boolean
         End Function
         Private Overloads Function Contains(ByVal ID As Integer) As Boolean Implements I_DocArray.Contains
-            Return Contains1(ID)
+            Return ContainsID(ID)
         End Function
 
         Public Overloads Sub Delete(ByVal id As Integer) Implements I_DocArray.Delete
