@@ -664,31 +664,28 @@ namespace AlleVia.Common.Streams
         public virtual void setDisplayValueWithUnit(string value, UNIT_CLASS DefaultUnitClass = UNIT_CLASS.EMPTY, UNIT DefaultUnit = UNIT.DEFAULT_UNIT)
         {
             {
-                var withBlock = value;
                 // The split is at the last space, so the value part may itself contain spaces and
                 // the unit is the final word. Without a space the caller's default class and unit
                 // are applied before parsing.
-                int iPos = withBlock.LastIndexOf(' ');
+                int iPos = value.LastIndexOf(' ');
                 // Отделяем единицу измерения, содержащую пробелы
                 if (iPos < 0)
                 {
                     {
-                        var withBlock1 = this;
-                        withBlock1.nUnitClass = DefaultUnitClass;
-                        withBlock1.nUnit = DefaultUnit;
-                        withBlock1.setDisplayValue(value);
+                        nUnitClass = DefaultUnitClass;
+                        nUnit = DefaultUnit;
+                        setDisplayValue(value);
                         return;
                     }
                 }
 
-                string V = withBlock.Substring(0, iPos);
-                string u = withBlock.Substring(iPos + 1);
+                string V = value.Substring(0, iPos);
+                string u = value.Substring(iPos + 1);
                 {
-                    var withBlock2 = this;
                     // The unit is set before the value, so the value is parsed against the unit
                     // that was named.
-                    withBlock2.strUnit = u;
-                    withBlock2.setDisplayValue(V);
+                    strUnit = u;
+                    setDisplayValue(V);
                 }
             }
         }
@@ -1259,23 +1256,22 @@ namespace AlleVia.Common.Streams
             // or vector data.
             var result = new PropItem(m_iProp, m_iPart, m_nLangID);
             {
-                var withBlock = result;
-                withBlock.m_bIsDefault = m_bIsDefault;
-                withBlock.m_guidProp = m_guidProp;
-                withBlock.m_multiNumVal = m_multiNumVal == null ? null : (double[])m_multiNumVal.Clone();
-                withBlock.m_multiStrVal = m_multiStrVal == null ? null : (string[])m_multiStrVal.Clone();
-                withBlock.m_multiValFormat = m_multiValFormat == null ? null : (VAL_FORMAT[])m_multiValFormat.Clone();
-                withBlock.m_nMultiValClass = m_nMultiValClass;
-                withBlock.m_numVal = m_numVal;
-                withBlock.m_nUnit = m_nUnit;
-                withBlock.m_nUnitClass = m_nUnitClass;
-                withBlock.m_nValFormat = m_nValFormat;
-                withBlock.m_strCustomUnit = strCustomUnit;
-                withBlock.m_strName = m_strName;
-                withBlock.m_strVal = m_strVal;
-                withBlock.m_strVariable = m_strVariable;
-                withBlock.m_nFlags = m_nFlags;
-                withBlock.m_strLabel = m_strLabel;
+                result.m_bIsDefault = m_bIsDefault;
+                result.m_guidProp = m_guidProp;
+                result.m_multiNumVal = m_multiNumVal == null ? null : (double[])m_multiNumVal.Clone();
+                result.m_multiStrVal = m_multiStrVal == null ? null : (string[])m_multiStrVal.Clone();
+                result.m_multiValFormat = m_multiValFormat == null ? null : (VAL_FORMAT[])m_multiValFormat.Clone();
+                result.m_nMultiValClass = m_nMultiValClass;
+                result.m_numVal = m_numVal;
+                result.m_nUnit = m_nUnit;
+                result.m_nUnitClass = m_nUnitClass;
+                result.m_nValFormat = m_nValFormat;
+                result.m_strCustomUnit = strCustomUnit;
+                result.m_strName = m_strName;
+                result.m_strVal = m_strVal;
+                result.m_strVariable = m_strVariable;
+                result.m_nFlags = m_nFlags;
+                result.m_strLabel = m_strLabel;
             }
 
             return result;
@@ -1297,37 +1293,35 @@ namespace AlleVia.Common.Streams
         {
             // Every failed rule is logged and validation continues, so a single call reports all
             // problems.
-            bool Result = false;
-            Result = true;
+            bool Result = true;
             {
-                var withBlock = this;
                 // Игнорятся:
                 // .m_numVal - не проверяется, т.к. это double
                 // .m_iProp - не проверяется, т.к. это Integer
                 // .m_iPart - не проверяется, т.к. это Integer
-                var a1 = withBlock.nMultiValClass;
-                var a2 = withBlock.nUnitClass;
-                var a3 = withBlock.nUnit;
-                var a4 = withBlock.nValFormat();
+                var a1 = nMultiValClass;
+                var a2 = nUnitClass;
+                var a3 = nUnit;
+                var a4 = nValFormat();
                 // A custom unit must be non-empty text that does not parse as a number.
-                if (withBlock.nUnitClass == UNIT_CLASS.CUSTOM &
-                    (withBlock.strCustomUnit.Length < 1 || IsNumeric(withBlock.strCustomUnit)))
+                if (nUnitClass == UNIT_CLASS.CUSTOM &
+                    (strCustomUnit.Length < 1 || IsNumeric(strCustomUnit)))
                 {
                     Log(new InvalidCustomUnitException(strCustomUnit), TraceEventType.Error);
                     Result = false;
                 }
 
-                if (withBlock.strName.Length < 1)
+                if (strName.Length < 1)
                 {
                     Log(new EmptyCharNameException(iProp, nLangID));
                     Result = false;
                 }
 
-                if (withBlock.bIsConst)
+                if (bIsConst)
                 {
                     // For constants, only text properties require a stored string value. Numeric
                     // constants are not checked here.
-                    if (withBlock.nUnitClass == UNIT_CLASS.TEXT & withBlock.m_strVal.Length < 1)
+                    if (nUnitClass == UNIT_CLASS.TEXT & m_strVal.Length < 1)
                     {
                         Log(new EmptyCharValueException(strName, iProp));
                         Result = false;
@@ -1335,7 +1329,7 @@ namespace AlleVia.Common.Streams
                 }
                 else
                 {
-                    if (IsNumeric(withBlock.m_strVariable))
+                    if (IsNumeric(m_strVariable))
                     {
                         Log(new InvalidVariableException(strVariable));
                         Result = false;
