@@ -213,8 +213,7 @@ namespace AlleVia.Common.Streams
 		{
 			// Every check runs and logs, even after one fails, so a single call reports all
 			// problems at once.
-			bool bRet = false;
-			bRet = true;
+			bool bRet = true;
 			if (this.SH == null)
 			{
 				Log(new NullReferenceException("SH"), System.Diagnostics.TraceEventType.Error);
@@ -799,8 +798,7 @@ namespace AlleVia.Common.Streams
 		/// <returns></returns>
 		public bool Check()
 		{
-			bool bRet = false;
-			bRet = true;
+			bool bRet = true;
 			// Zero counts as "not set" and is allowed; any other value must lie in 1..10, so 11 or
 			// -1 is logged.
 			if ((nPriority > MAX_PRIORITY | nPriority < MIN_PRIORITY) & nPriority != 0)
@@ -956,8 +954,7 @@ namespace AlleVia.Common.Streams
 		/// <returns></returns>
 		public bool Check()
 		{
-			bool bRet = false;
-			bRet = true;
+			bool bRet = true;
 			// An empty path is an error, and so is one longer than 255 characters; both cases are
 			// logged.
 			if (this.strCatPath.Length < 1)

@@ -128,8 +128,7 @@ namespace AlleVia.Common.Streams
 		}
 		public bool Check()
 		{
-			bool b = false;
-			b = true;
+			bool b = true;
 			// check part version
 			if (PartVersion == null)
 			{
