@@ -836,7 +836,7 @@ namespace AlleVia.Common.Streams
         /// <param name="iProp">Код характеристики</param>
         public MULTI_VAL_CLASS nMultiValClass(int iProp)
         {
-            return (MULTI_VAL_CLASS)(short)this.rowType(iProp).nMultiValClass;
+            return (MULTI_VAL_CLASS)this.rowType(iProp).nMultiValClass;
         }
         /// <summary>
         /// Установка множественности значений характеристики
@@ -987,7 +987,7 @@ namespace AlleVia.Common.Streams
         /// <param name="iPart">Код варианта</param>
         public VAL_FORMAT nValFormat(int iProp, int iPart)
         {
-            return (VAL_FORMAT)(short)pds.Part.FindByiPropiPart(iProp, iPart).nValFormat;
+            return (VAL_FORMAT)pds.Part.FindByiPropiPart(iProp, iPart).nValFormat;
         }
         /// <summary>
         /// Установка формата значения характеристики
@@ -1147,7 +1147,7 @@ namespace AlleVia.Common.Streams
             {
                 if (iVal == 0)
                     return nValFormat(iProp, iPart);
-                return (VAL_FORMAT)(short)this.pds.Val.FindByiPropiPartiVal(iProp, iPart, iVal).nValFormat;
+                return (VAL_FORMAT)this.pds.Val.FindByiPropiPartiVal(iProp, iPart, iVal).nValFormat;
             }
             catch (Exception ex)
             {

@@ -724,7 +724,7 @@ namespace AlleVia.Common.Streams
                 // never overlap within a part.
                 p.idProp = nProps + iProp;
                 p.idVariant = iPart;
-                p.nClass = 400;
+                p.nClass = (short)PROP_CLASS.CUSTOM;
                 p.nFileID = -1;
                 p.strName = osm.getStr();
                 p.strValue = osm.getStr();
