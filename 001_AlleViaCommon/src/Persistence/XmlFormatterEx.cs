@@ -537,7 +537,6 @@ namespace AlleVia.Common.Persistence
 					WriteStartElement(nodeName, actualType);
 					if (mode == SerializeMode.KeyedList)
 					{
-						TupleFactory tpcach = new TupleFactory();
 						foreach (DictionaryEntry kvp in iDict)
 						{
 							SaveObject(null, kvp.Key);
