@@ -42,7 +42,7 @@ namespace InstallDBCommon
 
         // Commands and Query constansts
         public const string SQL_SERVER_CATALOG_TABLE_NAME = "TABLE_NAME";
-        public const string SQLLITE_CATALOG_TABLE_NAME = "name";
+        public const string SQLITE_CATALOG_TABLE_NAME = "name";
         public const string SELECT_ALL_FROM_TABLE = "SELECT * FROM {0}";
         /// <summary>
         /// {1} is a whole optional clause, such as a WHERE on id_norm, and may be empty.
