@@ -440,7 +440,7 @@ Partial Class frmCategory
             ' languages first, then any supported language not already in it, so no language is
             ' written twice.
             If .LH.strCatPath.ToUpper <> strCatPath.ToUpper Then
-                'Angehängte Sprachen ermitteln (DD#76)
+                'Angehängte Sprachen ermitteln
                 Dim oLangs As New ArrayList()
                 For Each langID As Language In .si.Langs
                     oLangs.Add(langID)

@@ -214,7 +214,7 @@ Module modMain
                     WorkingFolder = FileServer.BuildPath(SMAPFolder, strWizWorkingFShort)
                 End If
 
-                ' SMC-189 Check whether SQL 2017 Express is installed and select this instance as default
+                ' Check whether SQL 2017 Express is installed and select this instance as default
                 DBServer = DB.Administrative.GetPrefferedLocalSqlInstance()
                 ' This is the only case where silent setup reports failure. Every other error is
                 ' swallowed and True is returned.
@@ -451,9 +451,8 @@ Module modMain
             lRet = lRet + TW_GEN_FOLDER_ERROR
         End If
 
-        'SMC-207: IXT12 Manage Connection
+        'IXT12 Manage Connection
         If _TargetPlatform = Settings.eTargetPlatform.MngIntegration Then
-            ' 23.10.2018 - SMC-207
             If Not String.IsNullOrEmpty(_GenFolderMng) Then
                 If FileServer.IsURL(_GenFolderMng) Then
                     Dim bError As Boolean = False
@@ -531,9 +530,8 @@ Module modMain
             lRet = lRet + TW_WORK_FOLDER_ERROR
         End If
 
-        'SMC-207: IXT12 Manage Connection
+        'IXT12 Manage Connection
         If _TargetPlatform = Settings.eTargetPlatform.MngIntegration Then
-            ' 23.10.2019 - SMC-207
             If Not String.IsNullOrEmpty(_WorkingFolderMng) Then
                 If FileServer.IsURL(_WorkingFolderMng) Then
                     Dim bError As Boolean = False
@@ -737,7 +735,6 @@ Module modMain
                     End If
 
                 Case Settings.eTargetPlatform.MngIntegration
-                    ' 10.2018 Ticket SMC-207
                     col.Add(_GenFolderMng, _GenFolderMng)
                     col.Add(_WorkingFolderMng, _WorkingFolderMng)
             End Select
@@ -857,7 +854,7 @@ Module modMain
             Settings.DBServerUser = DBServerUser
             Settings.IsLocalDBServer = True
         Else
-            ' SMC-101 always use the Name of the new default DB
+            ' Always use the Name of the new default DB
             If Settings.VerzionSAC < 400 Then
                 DBName = wizDefaultDatabaseName()
                 Settings.DBName = DBName
@@ -961,7 +958,7 @@ Module modMain
 
                 If Not DBCreator.IsDBExist(DBServer, "xse220_", DBName, DBServerUser, DBServerPwd) Then
 
-                    ' SMC-195: DB Migration from xse219 or before
+                    ' DB Migration from xse219 or before
                     Dim dbPrefix As String = Nothing
                     ' Prefixes are checked newest first, so the newest existing database is the
                     ' one migrated.
@@ -1176,7 +1173,6 @@ Module modMain
         End Set
     End Property
 
-    'SMC-207
     Private _WorkingFolderMng As String
     Friend Property WorkingFolderManaged() As String
         Get
