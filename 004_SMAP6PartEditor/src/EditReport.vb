@@ -172,6 +172,7 @@ Public Class EditReport
                 ss = si.ss
             Case STREAM_TYPE.MULTISTREAM
                 If nVariant >= si.ms.nPartCount Then nVariant = 0
+                Me.nVariant = nVariant
                 ' A variant index beyond the part count falls back to variant 0. For example, with
                 ' nPartCount 3 a requested variant 5 reads variant 0.
                 ss = si.ms(nVariant)
@@ -182,6 +183,7 @@ Public Class EditReport
         End Select
 
 
+        If Not bc Is Nothing Then bc.Dispose()
         bc = New BCStream
         Try
             bc.Read(strFile, False)
@@ -193,6 +195,7 @@ Public Class EditReport
         End Try
 
 
+        If Not pip Is Nothing Then pip.Dispose()
         pip = New PipingStream
         Try
             pip.Read(strFile, False)
@@ -1054,6 +1057,7 @@ Public Class EditReport
 
     Public Sub SetMode(ByVal nem As EDIT_MODE, ByVal pt As PART_TYPE) Implements I_EditControl.SetMode
         em = nem
+        ptype = pt
 
         For Each ec As I_EditControl In colEditControls
             ec.SetMode(em, ptype)
@@ -1158,6 +1162,16 @@ Public Class EditReport
         If Not cats Is Nothing Then
             cats.Dispose()
             cats = Nothing
+        End If
+
+        If Not bc Is Nothing Then
+            bc.Dispose()
+            bc = Nothing
+        End If
+
+        If Not pip Is Nothing Then
+            pip.Dispose()
+            pip = Nothing
         End If
 
     End Sub
