@@ -82,20 +82,21 @@ Public Class EditVisNavControl
 
     Protected Overridable Sub OnAddNode()
         Try
-            Dim dlg As New frmAssignVNC(DataSource)
-            dlg.ParentVNC = CurrentLevelVNC
-            If (dlg.ShowDialog(Me) = DialogResult.OK) Then
-                Dim OK As Document.VisNavSet.VisualNodeRow = DataSource.AddUserNode(dlg.VNC)
-                Rebind()
-                SelectedVisualNode = OK
-                ' This starts a rename of the new node right away, and OnBeforeLabelEdit still
-                ' decides whether it is allowed.
-                lvLevel.EditLabel()
+            Using dlg As New frmAssignVNC(DataSource)
+                dlg.ParentVNC = CurrentLevelVNC
+                If (dlg.ShowDialog(Me) = DialogResult.OK) Then
+                    Dim OK As Document.VisNavSet.VisualNodeRow = DataSource.AddUserNode(dlg.VNC)
+                    Rebind()
+                    SelectedVisualNode = OK
+                    ' This starts a rename of the new node right away, and OnBeforeLabelEdit still
+                    ' decides whether it is allowed.
+                    lvLevel.EditLabel()
 
-                ' Only nodes added in this session go in this list, and only those can be deleted.
-                ' The Contains check keeps each VNC in it once.
-                If Not arrAddedNodes.Contains(dlg.VNC) Then arrAddedNodes.Add(dlg.VNC)
-            End If
+                    ' Only nodes added in this session go in this list, and only those can be deleted.
+                    ' The Contains check keeps each VNC in it once.
+                    If Not arrAddedNodes.Contains(dlg.VNC) Then arrAddedNodes.Add(dlg.VNC)
+                End If
+            End Using
         Catch ex As Exception
             SharedLogBase.Log(ex)
         End Try
