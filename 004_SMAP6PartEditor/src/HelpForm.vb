@@ -18,6 +18,7 @@ Public Class HelpForm
     Public Sub LoadPicture(partType As String, defaultResourceName As String, desc As String)
 
         Dim sFullName As String = FileServer.BuildPath(Settings.StandardFolder, "Annotations", "T" & partType & ".png")
+        Dim oldImage As Image = pbox.Image
         If FileServer.FileExists(sFullName) Then
             pbox.Image = Image.FromFile(sFullName)
             pbox.BackColor = Color.White
@@ -36,6 +37,10 @@ Public Class HelpForm
                 ' image does not change the picture box size.
                 pbox_SizeChanged(Me, New EventArgs)
             End If
+        End If
+
+        If oldImage IsNot Nothing AndAlso oldImage IsNot pbox.Image Then
+            oldImage.Dispose()
         End If
 
         If Len(partType) = 0 Then
