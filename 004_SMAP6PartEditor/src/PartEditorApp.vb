@@ -26,10 +26,11 @@ Public Class PartEditorApp
     ''' </summary>
     Public Shared lic As LicenseClient
     ''' <summary>
-    ''' Shared, and replaced by each constructor, so Dispose on an older instance unregisters
-    ''' the newest listener.
+    ''' Shared, and replaced by each constructor. Each instance keeps its own listener in
+    ''' m_logTrace, and Dispose unregisters that one.
     ''' </summary>
     Public Shared logTrace As LogTrace
+    Private m_logTrace As LogTrace
 
 
     ' Current EditMode
@@ -67,7 +68,8 @@ Public Class PartEditorApp
 
         LogMan.strApp = "PartEditor v" & System.Windows.Forms.Application.ProductVersion
         PartEditorApp.lic = lic
-        Singleton(Of LangTrace).Instance.RegisterListener(logTrace)
+        m_logTrace = logTrace
+        Singleton(Of LangTrace).Instance.RegisterListener(m_logTrace)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -79,7 +81,7 @@ Public Class PartEditorApp
             Catch
             End Try
             frm = Nothing
-            Singleton(Of LangTrace).Instance.UnregisterListener(logTrace)
+            Singleton(Of LangTrace).Instance.UnregisterListener(m_logTrace)
         End If
     End Sub
 
@@ -280,7 +282,7 @@ Public Class PartEditorApp
                         Dim bShowUnregistered As Boolean = False
                         If m_lastCat.ReadSmapInfo(doc.FilePath, bShowUnregistered, False, True, True) = True Then
                             ' if version increased by import, reset the local version number
-                            If doc.GUIDVer.Version.CompareTo(m_lastCat(-2).GUIDVer.Version) > 0 Then DBDoc.SetDocVersion(doc.ID, New SmapVersion(0))
+                            If doc.GUIDVer.Version.CompareTo(m_lastCat(-2).GUIDVer.Version) < 0 Then DBDoc.SetDocVersion(doc.ID, New SmapVersion(0))
                             ' Carries the existing document ID over to entry -2 and notifies
                             ' the category, so Synchronize works with the existing document
                             ' ID.
