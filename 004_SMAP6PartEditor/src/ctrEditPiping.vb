@@ -22,6 +22,8 @@ Public Class ctrEditPiping
     Try
       htPartTypes = StdCodeHelper.GetPartTypesByCatalog(CATALOG_ID.PLANT, True, Singleton(Of LRS).Instance.Language)
     Catch ex As Exception
+      Base.SharedLogBase.Log(ex)
+      htPartTypes = New OrderedDictionary()
     End Try
     Dim de As DictionaryEntry
     For Each de In htPartTypes
@@ -265,7 +267,9 @@ Public Class ctrEditPiping
             nCSPrevSel = -1
           End If
         End With
+        Dim nKeepPrev As Integer = nCSPrevSel
         LoadData()
+        If nKeepPrev < 0 Then nCSPrevSel = -1
         ' After a pair is added or removed, the last CS is selected.
         cmbCS.SelectedIndex = cmbCS.Items.Count - 1
         UpdateView()
