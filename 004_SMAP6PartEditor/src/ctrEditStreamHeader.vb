@@ -128,8 +128,8 @@ Public Class ctrEditStreamHeader
         txtPreviewCode.ReadOnly = (em < EDIT_MODE.EDIT_ALL)
         ' Importing a preview also needs a non-empty code. TextChanged keeps this in step.
         btnPreviewCode.Enabled = (em >= EDIT_MODE.EDIT_ALL) And (txtPreviewCode.TextLength > 0)
-        frmCat.SetMode(em, er.ptype)
-        frmVisNavCat.SetMode(em, er.ptype)
+        frmCat.SetMode(em, If(er Is Nothing, pt, er.ptype))
+        frmVisNavCat.SetMode(em, If(er Is Nothing, pt, er.ptype))
         ' The parameter em shadows the field. The handlers and Validate see the new mode only
         ' after this line.
         Me.em = em
