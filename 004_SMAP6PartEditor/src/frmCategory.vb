@@ -83,7 +83,7 @@ Partial Class frmCategory
         Try
             tvwCat.Visible = True
             ' Returns False if showing the dialog fails.
-            Return Me.ShowDialog(Me.Parent) = DialogResult.OK
+            Return Me.ShowDialog(m_parent) = DialogResult.OK
         Catch ex As Exception
             Base.SharedLogBase.Log(ex)
         End Try
@@ -407,10 +407,14 @@ Partial Class frmCategory
         With er.ss
             Dim strCatPath As String
             Try
-                ' The stream's language is tried first, then the default language.
+                ' The stream's language is tried first, then the default language, then the loaded language.
                 strCatPath = colCatPath.Item(.nLangID.ToString)
             Catch ex As Exception
-                strCatPath = colCatPath.Item(Settings.DefaultLanguage.ToString)
+                Try
+                    strCatPath = colCatPath.Item(Settings.DefaultLanguage.ToString)
+                Catch ex2 As Exception
+                    strCatPath = colCatPath.Item(er.cats.LoadedLang.ToString)
+                End Try
             End Try
             ' A changed path or version reloads characteristics. A database category in this mode
             ' takes them from the database. Otherwise an empty property set is seeded from the
