@@ -40,7 +40,7 @@ Friend Class frmMain
         Try
             cmbLanguage.SelectedItem = Core.LangToString(Core.DbLanguage)
         Catch ex As Exception
-            cmbLanguage.SelectedItem = 0
+            If cmbLanguage.Items.Count > 0 Then cmbLanguage.SelectedIndex = 0
         End Try
         ' These two pages stay in the designer but are taken off before the form is shown, so they
         ' never appear.
@@ -359,7 +359,8 @@ Friend Class frmMain
                 Case 9
                     xSelectVisNav()
             End Select
-        Catch
+        Catch ex As Exception
+            SharedLogBase.Log(ex)
         End Try
     End Sub
 
