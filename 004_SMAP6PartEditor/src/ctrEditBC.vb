@@ -223,7 +223,7 @@ Public Class ctrEditBC
                 If cmbBCType.SelectedIndex >= 0 Then
                     ' The question is asked only if a class was chosen. On No the box is checked
                     ' again. That re-entry finds er.bc set and changes nothing.
-                    If MsgBox(Singleton(Of LRS).Instance("peConfirmRemoveBCStream", "#<peConfirmRemoveBCStream>"), MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.YesNo, LogMan.strApp) <> MsgBoxResult.Yes Then
+                    If MsgBox(Singleton(Of LRS).Instance("peConfirmRemoveBCStream", "#<peConfirmRemoveBCStream>"), MsgBoxStyle.Question Or MsgBoxStyle.YesNo, LogMan.strApp) <> MsgBoxResult.Yes Then
                         chkBC.Checked = True
                         Exit Sub
                     End If

@@ -54,7 +54,7 @@ Public Class frmVisNav
         Try
             ' Returns True only for OK. Both buttons hide the form, which ends the modal loop. On
             ' an exception it logs and returns False.
-            Return Me.ShowDialog(Me.Parent) = Windows.Forms.DialogResult.OK
+            Return Me.ShowDialog(m_parent) = Windows.Forms.DialogResult.OK
         Catch ex As Exception
             SharedLogBase.Log(ex)
         End Try
@@ -136,7 +136,7 @@ Public Class frmVisNav
         If repVisNav.UserNodeExists(VNC) Then
             ' OK accepts reuse of an existing user node. Cancel returns False, so the header stays
             ' unchanged.
-            If MsgBox(AlleVia.Common.Singleton(Of AlleVia.Common.LRS).Instance("peUserNodeAlreadyExist", "#<peUserNodeAlreadyExist>"), MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, Base.LogMan.strApp) = MsgBoxResult.Ok Then
+            If MsgBox(AlleVia.Common.Singleton(Of AlleVia.Common.LRS).Instance("peUserNodeAlreadyExist", "#<peUserNodeAlreadyExist>"), MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, Base.LogMan.strApp) = MsgBoxResult.Ok Then
                 Return True
             Else
                 Return False
@@ -150,6 +150,7 @@ Public Class frmVisNav
         With er.ss
             ' Only a changed code is checked and confirmed. An unchanged code goes straight to the
             ' image step.
+            Dim strOldVNC As String = .SH.strVisNavCat
             If .SH.strVisNavCat <> VNC Then
                 If Not CheckEnd(txtVisNavCatEnd.Text) Then Return
                 ' The header takes the new code before ChangeImage, so the thumbnail is stored
@@ -163,6 +164,8 @@ Public Class frmVisNav
                 Me.DialogResult = Windows.Forms.DialogResult.OK
                 Me.Hide()
                 er.OnHeaderChanged()
+            Else
+                .SH.strVisNavCat = strOldVNC
             End If
         End With
     End Sub
@@ -215,6 +218,7 @@ Public Class frmVisNav
 
     Private Sub LoadImage()
         ' A missing file shows the template image instead.
+        DisposeImage()
         If Base.FileServer.FileExists(txtEndImage.Text) Then
             pbxEndCat.Image = Base.FileServer.ReadBitmap(txtEndImage.Text)
         Else
