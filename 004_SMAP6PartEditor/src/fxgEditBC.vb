@@ -158,8 +158,8 @@ Public Class fxgEditBC
                         pi.strUnit = CStr(Rows(e.Row)("strUnit"))
                         bSet = True
                     Case "strValue"
-                        bValChecked = True
                         pi.setDisplayValue(CStr(Rows(e.Row)("strValue")))
+                        bValChecked = True
                 End Select
             Catch ex As Exception
                 SMAP6.Base.SharedLogBase.Log(ex)
