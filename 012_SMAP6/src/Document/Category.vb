@@ -49,11 +49,11 @@ Partial Public Class Category
         Set(ByVal Value As Language)
             ' If neither the requested nor the default language has texts, Branch, Specification
             ' and Lang stay unchanged.
-            If HasLang(Value) Then
+            If m_LangStr IsNot Nothing AndAlso HasLang(Value) Then
                 Branch = LangStr.Item("BRANCH@" & CInt(Value))
                 Specification = LangStr.Item("SPEC@" & CInt(Value))
                 m_lang = Value
-            ElseIf HasLang(Base.Settings.DefaultLanguage) Then
+            ElseIf m_LangStr IsNot Nothing AndAlso HasLang(Base.Settings.DefaultLanguage) Then
                 Branch = LangStr.Item("BRANCH@" & CInt(Base.Settings.DefaultLanguage))
                 Specification = LangStr.Item("SPEC@" & CInt(Base.Settings.DefaultLanguage))
                 m_lang = Base.Settings.DefaultLanguage
@@ -217,123 +217,126 @@ Partial Public Class Category
 
     Public Function ReadSmapInfo(Path As String, ByRef Abort As Boolean, Optional IgnoreProps As Boolean = False, Optional ReadSinglePar As Boolean = True, Optional CheckStandardFolder As Boolean = True) As Boolean
         Dim tSIdoc = New AlleVia.Common.Streams.SMAPInfo
-
-        ' Makes getNew attach the version check to every document created from here on.
-        m_ReadingSIfromFile = True
-        Init()
-
-        'read smap info
-        Dim FilePath = Base.FileServer.DownloadForRead(Path)
         Try
-            Dim SMPname As String = Base.FileServer.GetDataPath(FilePath)
-            Dim Ext As String = Base.FileServer.GetExtensionName(SMPname)
-            If Not (Base.Cad.CadServer.CADMan.IsExtensionSupported(Ext) Or LCase(Ext) = "smp") Then Throw New FileDocument.NCFCannotResolveException(SMPname)
-            tSIdoc.Read(SMPname, False, False, False)
-            GUIDS.DataGuide.dg.AssignGUIDs(tSIdoc, New Base.EmptyLogMan(False), False)
-        Catch ex As FileDocument.NCFCannotResolveException
-            Throw New FileDocument.NCFCannotResolveException
-        Catch ex As AlleVia.Common.Streams.StreamNotFoundException
-            Throw New NoSmapStreamException(Path, ex.ToString)
-        Catch ex As AlleVia.Common.MultiLangException
-            Throw ex
-        Catch ex As Exception
-            Throw New NoSmapStreamException(Path, ex.ToString)
-        End Try
 
+            ' Makes getNew attach the version check to every document created from here on.
+            m_ReadingSIfromFile = True
+            Init()
 
-        If Base.DB.Administrative.DBInfo.HasUGSdb Then
+            'read smap info
+            Dim FilePath = Base.FileServer.DownloadForRead(Path)
             Try
-                ' A piping or BC stream that fails to read is treated as absent. The Has flag is
-                ' set only after Read returns.
-                xPIp = New AlleVia.Common.Streams.PipingStream
-                xPIp.Read(FilePath, False)
-                HasPIP = True
-                xPIPCSdef = UGSDBWriter.ReadPipStreamDEF(xPIp)
-            Catch
-                xPIp = Nothing
+                Dim SMPname As String = Base.FileServer.GetDataPath(FilePath)
+                Dim Ext As String = Base.FileServer.GetExtensionName(SMPname)
+                If Not (Base.Cad.CadServer.CADMan.IsExtensionSupported(Ext) Or LCase(Ext) = "smp") Then Throw New FileDocument.NCFCannotResolveException(SMPname)
+                tSIdoc.Read(SMPname, False, False, False)
+                GUIDS.DataGuide.dg.AssignGUIDs(tSIdoc, New Base.EmptyLogMan(False), False)
+            Catch ex As FileDocument.NCFCannotResolveException
+                Throw New FileDocument.NCFCannotResolveException
+            Catch ex As AlleVia.Common.Streams.StreamNotFoundException
+                Throw New NoSmapStreamException(Path, ex.ToString)
+            Catch ex As AlleVia.Common.MultiLangException
+                Throw ex
+            Catch ex As Exception
+                Throw New NoSmapStreamException(Path, ex.ToString)
             End Try
-            Try
-                xBC = New AlleVia.Common.Streams.BCStream
-                xBC.Read(FilePath, False)
-                HasBC = True
-            Catch
-                xBC = Nothing
-            End Try
-        End If
 
-        ' Raised after the raw stream is read but before the category fields are filled from it.
-        RaiseEvent SIReadComplete(Abort)
-        If Abort Then Return False
 
-        If Not ReadCategoryFromSI(tSIdoc) Then Return False
-
-        RaiseEvent DocBeginLoad(Abort)
-        If Abort Then Return False
-
-        'save multipart, single part
-        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
-            ' A multi-part file is only accepted from inside the standard folder, unless
-            ' CheckStandardFolder is off.
-            If CheckStandardFolder AndAlso Not Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.StandardFolder), StringComparison.InvariantCultureIgnoreCase) Then Abort = True
-            If Not Abort Then ProcessMP(tSIdoc, Path)
-        Else
-            ' ReadSinglePar skips every path check for a single part.
-            If ReadSinglePar Then
-                Abort = False
-            Else
-                Select Case Base.Settings.TargetPlatform
-                    Case Base.Settings.eTargetPlatform.vPDM_Toplant
-                        If Not (Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) _
-                                Or Path.StartsWith(Base.Settings.GenFolder, StringComparison.InvariantCultureIgnoreCase) _
-                                Or Path.StartsWith(Base.Settings.WorkingFolder, StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
-                    Case Base.Settings.eTargetPlatform.TeamBox
-                        If Not Base.FileServer.IsURL(Path) Then Abort = True
-                        If Not (Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) _
-                                Or Path.StartsWith(Base.Settings.GenFolder, StringComparison.InvariantCultureIgnoreCase) _
-                                Or Path.StartsWith(Base.Settings.WorkingFolder, StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
-                    ' These platforms compare local paths, and only the generated and working
-                    ' folders qualify, not the standard folder.
-                    Case Base.Settings.eTargetPlatform.Standalone, Base.Settings.eTargetPlatform.EDS_Vault
-                        If Not (Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.GenFolder), StringComparison.InvariantCultureIgnoreCase) _
-                                Or Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.WorkingFolder), StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
-                End Select
+            If Base.DB.Administrative.DBInfo.HasUGSdb Then
+                Try
+                    ' A piping or BC stream that fails to read is treated as absent. The Has flag is
+                    ' set only after Read returns.
+                    xPIp = New AlleVia.Common.Streams.PipingStream
+                    xPIp.Read(FilePath, False)
+                    xPIPCSdef = UGSDBWriter.ReadPipStreamDEF(xPIp)
+                    HasPIP = True
+                Catch
+                    xPIp = Nothing
+                End Try
+                Try
+                    xBC = New AlleVia.Common.Streams.BCStream
+                    xBC.Read(FilePath, False)
+                    HasBC = True
+                Catch
+                    xBC = Nothing
+                End Try
             End If
-            If Not Abort Then ProcessSP(tSIdoc, Path)
-        End If
-        ' Raised only when a path check refused the file, before the properties are read.
-        If Abort Then RaiseEvent CancelNextAbortReg()
 
-        ' Whatever PropsBeginLoad handlers put into Abort is discarded; the value decided by the
-        ' path checks above is restored.
-        Dim tmpAbort = Abort
-        RaiseEvent PropsBeginLoad(Abort)
-        Abort = tmpAbort
-        If Abort Then Return False
-        'setup std properties for each doc
-        If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
-            ' Multi-part: the file's standard properties become category properties and are copied
-            ' to every variant.
-            propdoc = New StdDocument(Path)
-            If Not propdoc.File_ReadProps(True, True) Then Throw New FileDocument.CannotReadPropertiesException
-            readStdCustProps()
-        ElseIf Me(-2) Is Nothing Then
-            propdoc = New StdDocument(Path)
-            If Not propdoc.File_ReadProps(True, True) Then Throw New FileDocument.CannotReadPropertiesException
-        Else
-            If Not DirectCast(Me(-2), StdDocument).File_ReadProps(True, True) AndAlso Not IgnoreProps Then Throw New FileDocument.CannotReadPropertiesException
-        End If
+            ' Raised after the raw stream is read but before the category fields are filled from it.
+            RaiseEvent SIReadComplete(Abort)
+            If Abort Then Return False
 
-        ' LoadSmapPropDef must run before ReadRestProps, because it fills smapID, the map from
-        ' stream property id to new property id.
-        LoadSmapPropDef(tSIdoc)
-        Try : ReadRestProps(tSIdoc)
-        Catch ex As System.Exception
-            Throw New BadStreamPropertiesException
+            If Not ReadCategoryFromSI(tSIdoc) Then Return False
+
+            RaiseEvent DocBeginLoad(Abort)
+            If Abort Then Return False
+
+            'save multipart, single part
+            If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
+                ' A multi-part file is only accepted from inside the standard folder, unless
+                ' CheckStandardFolder is off.
+                If CheckStandardFolder AndAlso Not Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.StandardFolder), StringComparison.InvariantCultureIgnoreCase) Then Abort = True
+                If Not Abort Then ProcessMP(tSIdoc, Path)
+            Else
+                ' ReadSinglePar skips every path check for a single part.
+                If ReadSinglePar Then
+                    Abort = False
+                Else
+                    Select Case Base.Settings.TargetPlatform
+                        Case Base.Settings.eTargetPlatform.vPDM_Toplant
+                            If Not (Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) _
+                                    Or Path.StartsWith(Base.Settings.GenFolder, StringComparison.InvariantCultureIgnoreCase) _
+                                    Or Path.StartsWith(Base.Settings.WorkingFolder, StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
+                        Case Base.Settings.eTargetPlatform.TeamBox
+                            If Not Base.FileServer.IsURL(Path) Then Abort = True
+                            If Not (Path.StartsWith(Base.Settings.StandardFolder, StringComparison.InvariantCultureIgnoreCase) _
+                                    Or Path.StartsWith(Base.Settings.GenFolder, StringComparison.InvariantCultureIgnoreCase) _
+                                    Or Path.StartsWith(Base.Settings.WorkingFolder, StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
+                        ' These platforms compare local paths, and only the generated and working
+                        ' folders qualify, not the standard folder.
+                        Case Base.Settings.eTargetPlatform.Standalone, Base.Settings.eTargetPlatform.EDS_Vault
+                            If Not (Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.GenFolder), StringComparison.InvariantCultureIgnoreCase) _
+                                    Or Base.FileServer.GetLocalPath(Path).StartsWith(Base.FileServer.GetLocalPath(Base.Settings.WorkingFolder), StringComparison.InvariantCultureIgnoreCase)) Then Abort = True
+                    End Select
+                End If
+                If Not Abort Then ProcessSP(tSIdoc, Path)
+            End If
+            ' Raised only when a path check refused the file, before the properties are read.
+            If Abort Then RaiseEvent CancelNextAbortReg()
+
+            ' Whatever PropsBeginLoad handlers put into Abort is discarded; the value decided by the
+            ' path checks above is restored.
+            Dim tmpAbort = Abort
+            RaiseEvent PropsBeginLoad(Abort)
+            Abort = tmpAbort
+            If Abort Then Return False
+            'setup std properties for each doc
+            If tSIdoc.stream.nStreamType = AlleVia.Common.Streams.STREAM_TYPE.MULTISTREAM Then
+                ' Multi-part: the file's standard properties become category properties and are copied
+                ' to every variant.
+                propdoc = New StdDocument(Path)
+                If Not propdoc.File_ReadProps(True, True) Then Throw New FileDocument.CannotReadPropertiesException
+                readStdCustProps()
+            ElseIf Me(-2) Is Nothing Then
+                propdoc = New StdDocument(Path)
+                If Not propdoc.File_ReadProps(True, True) Then Throw New FileDocument.CannotReadPropertiesException
+            Else
+                If Not DirectCast(Me(-2), StdDocument).File_ReadProps(True, True) AndAlso Not IgnoreProps Then Throw New FileDocument.CannotReadPropertiesException
+            End If
+
+            ' LoadSmapPropDef must run before ReadRestProps, because it fills smapID, the map from
+            ' stream property id to new property id.
+            LoadSmapPropDef(tSIdoc)
+            Try : ReadRestProps(tSIdoc)
+            Catch ex As System.Exception
+                Throw New BadStreamPropertiesException
+            End Try
+
+            propdoc = Nothing : smapID = Nothing
+            Return True
+        Finally
+            Try : tSIdoc.Dispose() : Catch : End Try
         End Try
-
-        propdoc = Nothing : smapID = Nothing
-        Try : tSIdoc.Dispose() : Catch : End Try
-        Return True
     End Function
 
     Private Sub readStdCustProps()
@@ -684,6 +687,7 @@ Partial Public Class Category
         Dim Path As String
         For Each val As Base.I_Value In Defaults
             If Not Base.DB.DBCat.AddCatDefault(val, ID) Then
+                Path = ""
                 For Each entry As DictionaryEntry In Me
                     If DirectCast(entry.Value, Base.I_SMAPDocument).ID = val.ID_Doc Then
                         Path = (DirectCast(entry.Value, Base.I_SMAPDocument).PartName)
