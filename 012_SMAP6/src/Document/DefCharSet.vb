@@ -13,14 +13,16 @@ Public Class DefCharSet
     ''' throw.
     ''' </summary>
     Private Shared Sub Read()
-        m_merk = New MerkLng
-        FileServer.ReadXML(m_merk, FileServer.BuildPath(Application.StartupPath, "merklng.xml"), XmlReadMode.Auto)
-        m_shortcuts = New Hashtable
-        For Each r As MerkLng.prpRow In m_merk.prp
+        Dim m As New MerkLng
+        FileServer.ReadXML(m, FileServer.BuildPath(Application.StartupPath, "merklng.xml"), XmlReadMode.Auto)
+        Dim sc As New Hashtable
+        For Each r As MerkLng.prpRow In m.prp
             If Len(r.shortcut) > 0 AndAlso r.shortcut <> "#" Then
-                m_shortcuts.Add(r.shortcut, r.aGUID)
+                sc.Add(r.shortcut, r.aGUID)
             End If
         Next
+        m_shortcuts = sc
+        m_merk = m
     End Sub
     Public Shared ReadOnly Property merk() As MerkLng
         Get
@@ -66,6 +68,7 @@ Public Class DefCharSet
     Public Shared Function GetProp(ByVal g As String) As I_SMAPProperty
         Dim p As New SMAPPropDef
         Dim row As MerkLng.prpRow
+        If m_merk Is Nothing Then Read()
         Try
             ' A GUID with no match makes index (0) throw, and the catch turns that into Nothing.
             ' Single quotes are doubled to keep the filter expression valid.
