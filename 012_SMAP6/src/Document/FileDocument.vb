@@ -323,6 +323,8 @@ Public Class FileDocument
                     ' Substring(4) drops the first four characters, so this relies on LNKPrefix
                     ' being exactly four characters long.
                     r = DATPrefix & r.Substring(4) & "." & DisplayExtension()
+                Else
+                    r = m_Row.LinkFN
                 End If
                 CADMan.im_Copy_file(DisplayPath(), BuildPath(GetParentFolderName(newPath), r))
             End If
@@ -502,6 +504,7 @@ Public Class FileDocument
             If Not m_CadActDoc Then
                 If m_LinksLoadedAll And Not bForceRead Then Return
                 Links.Clear()
+                InterPLinks.Clear()
                 Dim coll As I_DocArray = GetNewDPArray()
                 ' The root is added first, so links pointing back to it resolve to this same
                 ' instance.
@@ -556,8 +559,11 @@ Public Class FileDocument
         ' Pass createRM False when the RM application is already running; otherwise it is started
         ' and stopped around this single save.
         If createRM Then CADMan.rvmStartRMApp()
-        CADMan.rvmSaveMainLinks(Me)
-        If createRM Then CADMan.rvmStopRMApp()
+        Try
+            CADMan.rvmSaveMainLinks(Me)
+        Finally
+            If createRM Then CADMan.rvmStopRMApp()
+        End Try
 
     End Sub
 
