@@ -11,6 +11,9 @@ Namespace Document
         ''' Disposing drops this pager's temporary tables; the loaded documents in Data are kept.
         ''' </summary>
         Public Sub Dispose() Implements IDisposable.Dispose
+            If Not m_Filter Is Nothing Then
+                RemoveHandler m_Filter.AfterUpdate, AddressOf onFilterChanged
+            End If
             deleteTempTbls()
             _is_disposed = True
         End Sub
@@ -432,6 +435,8 @@ Namespace Document
             If _TempTableSort <> "" And _TempTableSort <> _TempTableFilter Then
                 Base.DB.Administrative.DropTempTable(_TempTableSort)
             End If
+            _TempTableFilter = ""
+            _TempTableSort = ""
 
         End Sub
 
