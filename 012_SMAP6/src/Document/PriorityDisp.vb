@@ -2,6 +2,7 @@ Imports Microsoft.VisualBasic.Strings
 Namespace Document
 Public Class PriorityDisp
     Private Shared prs As Base.dsPrior
+    Private Shared handlerAdded As Boolean
     ''' <summary>
     ''' Drops the cached list and reads it again from the database.
     ''' </summary>
@@ -19,7 +20,10 @@ Public Class PriorityDisp
     ''' </summary>
     Private Shared Sub init()
         prs = Base.DB.Administrative.ReadPriority()
-        AddHandler Base.DB.Administrative.NewDBInfo, AddressOf init
+        If Not handlerAdded Then
+            AddHandler Base.DB.Administrative.NewDBInfo, AddressOf init
+            handlerAdded = True
+        End If
     End Sub
     ''' <summary>
     ''' Looks up the text in the database language. A missing id or language gives "" instead of an
