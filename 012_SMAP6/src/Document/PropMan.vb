@@ -307,11 +307,12 @@ Namespace Document
         ''' raises no event.
         ''' </summary>
         Public Sub NewStd(ByVal fid As AlleVia.Common.Streams.FILE_ID, ByVal val As String)
-            If Me.Has(fid) Then
-                Me(fid).StrVal = val
-                RaiseEvent PropValChange(fid)
+            Dim id As Integer = FileIDToProp(fid).ID
+            If Me.Has(id) Then
+                Me(id).StrVal = val
+                RaiseEvent PropValChange(id)
             Else
-                Dim prval As I_Value = New ValueDef(val, fid)
+                Dim prval As I_Value = New ValueDef(val, id)
                 prval.ID_Doc = 0 'document will be bound here
 
                 Me.Add(prval)
