@@ -223,11 +223,12 @@ Public Class PropsDictEvents
         ' When no database is in use, the dictionary stays empty and DataChange is not raised.
         If DBCache.UseDB Then
             Try
-                ' Load errors are swallowed. DataChange is still raised, even if the dictionary is
-                ' empty or only partly filled.
+                ' On a load error the dictionary is emptied and the error is passed on; DataChange
+                ' is then not raised.
                 DB.DBProp.ReadAllProperties(Me)
             Catch ex As Exception
-
+                MyBase.Clear()
+                Throw
             End Try
             onDataChanged()
         End If
