@@ -176,7 +176,6 @@ Public Class QueryReport
             ' ID.
             SynchronizeProps()
             LoadFromDB()
-        Catch ex As Exception
         Finally
             ' Raised in Finally so viewers get EndLoadData even when reading fails; a missing file
             ' returns before BeginLoadData, so neither event is raised.
@@ -191,11 +190,7 @@ Public Class QueryReport
     End Sub 'SaveToFile
 
     Public Sub SaveToFile(ByVal filePath As String)
-        Try
-            ' Write errors are swallowed; the caller gets no sign of failure.
-            FileServer.WriteXML(Me, filePath, System.Data.XmlWriteMode.IgnoreSchema)
-        Catch ex As Exception
-        End Try
+        FileServer.WriteXML(Me, filePath, System.Data.XmlWriteMode.IgnoreSchema)
     End Sub 'SaveToFile
 #End Region 'Query definition file
 
