@@ -129,7 +129,7 @@ Namespace Document
                     Case PROP_CLASS.SMAPINT
                         Dim nV As New SmapInterval(Value)
 
-                        If nV.LBound = Double.NaN Or nV.UBound = Double.NaN Then
+                        If Double.IsNaN(nV.LBound) Or Double.IsNaN(nV.UBound) Then
                             Throw New InvalidCastException("cannot parse interval='" & Value & "'")
                         End If
 
@@ -288,6 +288,7 @@ Namespace Document
 
                 newValue = MyBase.vd(prop.ID)
                 newValue.NumVal = Value.NumVal
+                newValue.NumVal(1) = Value.NumVal(1)
                 newValue.StrVal = Value.StrVal
                 newValue.ValFormat = Value.ValFormat
             End Set
