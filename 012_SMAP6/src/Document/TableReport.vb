@@ -139,6 +139,8 @@ Public Class TableReport
 
         End Try
 
+        propStorage = Nothing
+
     End Sub
 #Region "Events"
     Public Overridable Property DataSource() As Base.I_Reportable Implements Base.I_Report.DataSource
