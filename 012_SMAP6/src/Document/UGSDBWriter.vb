@@ -54,6 +54,7 @@ Public Class UGSDBWriter
             ' This is reset for each set, so a set without an RT row is written with "#". The
             ' other values are not reset and carry over from the previous set.
             strVal = "#"
+            id_condition = arrID(ics)
             For ivar = 0 To xpip.pps.Var.DefaultView.Count - 1
                 With xpip.pps.Var.DefaultView(ivar)
                     ddat = xpip.pps.Attr.FindBystrAttr(.Item("strAttr"))
