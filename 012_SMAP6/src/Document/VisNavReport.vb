@@ -207,7 +207,9 @@ Public Class VisNavReport
             End If
             mDS = CType(Value, CatDict)
             Rebind()
-            AddHandler mDS.DataChange, AddressOf Rebind
+            If Not mDS Is Nothing Then
+                AddHandler mDS.DataChange, AddressOf Rebind
+            End If
         End Set
     End Property
 
