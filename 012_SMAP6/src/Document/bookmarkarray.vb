@@ -115,9 +115,9 @@ Public Class BookmarkArray
                      ' where the moved file now lives. Hidden documents keep their old path.
                      row.FilePath = db_doc.FilePath
                   End If
-                  db_doc.Dispose(): db_doc = Nothing
                   c = Nothing
                End If
+               db_doc.Dispose(): db_doc = Nothing
             End If
          End If
       Next
