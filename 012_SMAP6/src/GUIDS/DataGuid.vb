@@ -68,6 +68,7 @@ Public Class DataGuide
                     If gdbc IsNot Nothing Then gdbc.Dispose()
                     gdbc = Nothing
                 Case Base.GUID_DB.MsSQL
+                    If gdbc IsNot Nothing Then gdbc.Dispose()
                     gdbc = New MSSQLGuidDBClient(Settings.DBServer, Settings.GUIDDBName, Settings.DBServerUser, Settings.DBServerPwd)
 
                 Case Else
