@@ -10,6 +10,7 @@ Public Class DebugDisplay
 
     Public Shared Sub InitForm()
         F.Show()
+        bInit = True
     End Sub
 
     Public Shared Sub dd_NEW(ByVal typ As ClassType)
