@@ -719,9 +719,9 @@ Public Class frmMain
             End Try
 
             For Each oEntry As DictionaryEntry In oDB.Categories
-                ' Prefix match on the relative path. oCat keeps the last match across iterations,
-                ' and testing it again can only set flags that are already True.
-                If InStr(CStr(oEntry.Key), sCat) = 1 Or sCat = "" Then
+                ' The category itself or one below it matches. oCat keeps the last match across
+                ' iterations, and testing it again can only set flags that are already True.
+                If CStr(oEntry.Key) = sCat Or InStr(CStr(oEntry.Key), sCat & "\") = 1 Or sCat = "" Then
                     oCat = CType(oEntry.Value, SmartInstallerDB.Category)
                 End If
                 If oCat IsNot Nothing Then
@@ -1110,6 +1110,7 @@ Public Class frmMain
 
             If oDB.AddDocuments.Count > 0 Then
                 Dim colGood As New Collection
+                Dim colNames As New List(Of String)
                 Dim sDir As String = ""
 
                 'Improved with DB path selection
@@ -1120,6 +1121,7 @@ Public Class frmMain
                 End If
                 For Each mpr As Multipar In oDB.AddDocuments
                     Dim sPartName As String = ""
+                    colNames.Add(mpr.Name)
                     ' A bare file name is resolved against the delivery database's folder. A name
                     ' that already contains a folder is used as given. Files that do not exist are
                     ' left out of registration without a message.
@@ -1143,6 +1145,11 @@ Public Class frmMain
                 End If
 
                 Windows.Forms.Application.DoEvents()
+                Dim iName As Integer = 0
+                For Each mpr As Multipar In oDB.AddDocuments
+                    mpr.Name = colNames(iName)
+                    iName += 1
+                Next
             End If
 
             For Each oDoc As SmartInstallerDB.Document In oDB.RemoveDocuments
@@ -1273,6 +1280,7 @@ Public Class frmMain
     Private FindIndex As Integer = 0
     Private FindCatDocs As List(Of String)
     Private FindCatVer As String
+    Private FindSkipped As Integer = 0
 #Region "Find functionality"
 
     ''' <summary>
@@ -1339,8 +1347,14 @@ Public Class frmMain
 
         Dim res = FindSelectDoc(FindCatDocs.ToArray)
         If Not res Is Nothing Then
+            FindSkipped = 0
             FindCatDocs.Remove(res)
         Else
+            FindSkipped += 1
+            If FindSkipped >= FindCats.Count Then
+                FindSkipped = 0
+                Return
+            End If
             e.skipGroup = True
             FindNext(sender, e)
         End If
