@@ -232,7 +232,7 @@ Public Class frmMain
             If _platform <> TEAMCENTER_10 _
                 OrElse (i <> ePropID.User_def1 _
                         AndAlso i <> ePropID.User_def2) Then
-                prop = DirectCast(Cache.StdProperties, PropsDict)(CInt(pNames.Item(i)))
+                prop = DirectCast(Cache.StdProperties, PropsDict)(i)
                 cmbProperty.Items.Add(New PropertyComboItem(i, prop.Name, eWritePartNameIn.INCAB))
             End If
         Next
@@ -273,6 +273,7 @@ Public Class frmMain
     Private Function CheckAdminRights() As Boolean
         Try
             Dim oKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
+            If oKey IsNot Nothing Then oKey.Close()
         Catch e As Exception
             MsgBox(modLange.strAdminOnly(), MsgBoxStyle.Exclamation, LogMan.strApp)
             Return False
@@ -898,6 +899,7 @@ Public Class frmMain
             Settings.DBServerUser = DbFrm.DbSelect1.UserPending
             Settings.DBServerPwd = DbFrm.DbSelect1.PwdPending
         End If
+        DbFrm.Dispose()
         ' Setting the text clears bBuildDatabase through TextChanged, so later folder edits no
         ' longer replace the chosen database.
         If Settings.DBServer <> "" AndAlso Settings.DBName <> "" Then txtDatabase.Text = Settings.DBServer + " [" + Settings.DBName + "]"
