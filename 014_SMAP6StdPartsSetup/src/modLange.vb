@@ -105,7 +105,7 @@ Module modLange
         Return Singleton(Of LRS).Instance("strWizInsightXTIsNotSupported", "#<strWizInsightXTIsNotSupported>")
     End Function
     Public Function strWizInsightIsNotSupported() As String
-        Return Singleton(Of LRS).Instance("strWizInsightIsNotSupported", "#<strWizInsightXTIsNotSupported>")
+        Return Singleton(Of LRS).Instance("strWizInsightIsNotSupported", "#<strWizInsightIsNotSupported>")
     End Function
     Public Function strWizWelcome1() As String
         Const Default_Text = "This wizard allows you to set locations of Standard Parts folders, " &
