@@ -892,19 +892,19 @@ Module modMain
 
         _TargetPlatform = Settings.TargetPlatform
 
-        ' The name uses "-V" and the default version. Example:
-        ' StandardFolder\<strWiz3DStandardParts>-V17.00.
+        ' The name uses "_V" and the default version. Example:
+        ' StandardFolder\<strWiz3DStandardParts>_V17.00.
         If Not FileServer.IsURL(_SMAPFolder) Then
             _StandardPartsVersioningSubFolder = _
                 FileServer.BuildPath(_StandardFolder, _
-                    strWiz3DStandardParts & "-V" & _VersionOfStandardParts)
+                    strWiz3DStandardParts & "_V" & _VersionOfStandardParts)
             _ParentPartsSubfolder = _
                 FileServer.BuildPath(_StandardPartsVersioningSubFolder, _
                     strWizParentParts)
         Else
             _StandardPartsVersioningSubFolder = _
                 FileServer.BuildPath(_StandardFolder, _
-                    strWiz3DStandardPartsShort & "-V" & _VersionOfStandardParts)
+                    strWiz3DStandardPartsShort & "_V" & _VersionOfStandardParts)
             _ParentPartsSubfolder = _
                 FileServer.BuildPath(_StandardPartsVersioningSubFolder, _
                     strWizParentPartsShort)
