@@ -351,8 +351,8 @@ Public Class SmartInstallerDB
                     End If
 
 
-                    ' DocVersion holds the integer version. When it is missing, unreadable or 0,
-                    ' the dotted Version text is converted instead.
+                    ' DocVersion holds the integer version. When it is unreadable or 0, its text is
+                    ' converted as a dotted version instead; an empty one stays 0.
                     Dim docVersion As Integer
                     docVersion = 0
                     Try
@@ -360,8 +360,8 @@ Public Class SmartInstallerDB
                     Catch ex As Exception
 
                     End Try
-                    If docVersion = 0 Then
-                        docVersion = New SmapVersion(CStr(row("Version"))).ToInteger
+                    If docVersion = 0 AndAlso row("DocVersion").ToString.Length > 0 Then
+                        docVersion = New SmapVersion(CStr(row("DocVersion"))).ToInteger
                     End If
 
                     doc.VersionInstalled = docVersion
@@ -397,8 +397,8 @@ Public Class SmartInstallerDB
                         Catch ex2 As Exception
                         End Try
 
-                        If docVersionMem = 0 Then
-                            docVersionMem = New SmapVersion(CStr(row("Version"))).ToInteger
+                        If docVersionMem = 0 AndAlso row("DocVersion").ToString.Length > 0 Then
+                            docVersionMem = New SmapVersion(CStr(row("DocVersion"))).ToInteger
                         End If
 
                         'ovde smo, single pat ima vise dokumenata, proveravamo GUID-ove i prekopiramo sa pravo putanjom u ht tabelu.
@@ -781,9 +781,7 @@ Public Class SmartInstallerDB
 
         _DeliveryDBPath = DeliveryDB
         _OldDBPath = OldDB
-        ' In Access mode ConnectDB creates no installed connection; it opens whatever
-        ' _ConnInstalled already holds. That shared connection must therefore be set before this
-        ' constructor runs.
+        ' In Access mode ConnectDB opens the installed database at OldDB through OleDb.
         Active_DB = ActiveDB.Access
         NewInit()
 
@@ -1034,6 +1032,8 @@ Public Class SmartInstallerDB
 
             _ConnInstalled = New SqlClient.SqlConnection(sConn)
 
+        Else
+            _ConnInstalled = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & _OldDBPath)
         End If
 
         _ConnInstalled.Open()
@@ -1253,12 +1253,13 @@ Public Class SmartInstallerDB
         Return ResultTable
     End Function
     ''' <summary>
-    ''' aGuid is the primary key of the result table, so a category GUID may appear in only one
-    ''' Delivery row. Rows.Add throws on a repeat.
+    ''' aGuid is the primary key of the result table, so a category GUID that several delivery
+    ''' DBs hold gets one row, from the first of them.
     ''' </summary>
     Private Sub InsertDelivery2Result(ByVal tblResult As DataTable, ByVal ds As DataSet)
 
         For Each drDel As DataRow In ds.Tables("Delivery").Rows
+            If tblResult.Rows.Contains(drDel.Item("CatGuid")) Then Continue For
             Dim newRow As DataRow = tblResult.NewRow()
             newRow.Item("aGuid") = drDel.Item("CatGuid")
             newRow.Item("Branch") = drDel.Item("CatBranch")
@@ -1307,6 +1308,7 @@ Public Class SmartInstallerDB
         Dim i As Integer
         Dim Count As Integer
         If ds.Tables.Contains("Invalid") Then
+            InvalidCats = New Hashtable()
             For i = 0 To _ConnDelivery.Count - 1
                 Dim strSql As String = ""
                 Dim idCat As Integer
@@ -1316,7 +1318,6 @@ Public Class SmartInstallerDB
                 Dim cmd As New SqlCommand
                 Dim da As New SqlDataAdapter
                 Dim drRes As DataRow
-                InvalidCats = New Hashtable()
                 For Each drInv As DataRow In ds.Tables("Invalid").Rows
                     aGuid = drInv(0)
                     drRes = tblResult.Rows.Find(aGuid)
@@ -1361,7 +1362,7 @@ Public Class SmartInstallerDB
                         ' invalid only if it has documents and every one of them carries change
                         ' 100: 5 of 5 is dropped, 4 of 5 stays.
                         If CountAll > 0 AndAlso CountAll = CountInvalid Then
-                            InvalidCats.Add(aGuid, aGuid)
+                            InvalidCats(aGuid) = aGuid
                         End If
                      End If
                 Next
@@ -1447,9 +1448,9 @@ Public Class SmartInstallerDB
                 ' converted with SmapVersion.ToInteger, so both sides compare as integers.
                 Dim iVersion As Integer = 0
                 'prv slucaj vremeni PRIV
-                If InStr(CStr(drOld("DocVersion")), ".") > 0 Then
+                If InStr(drOld("DocVersion").ToString, ".") > 0 Then
                     iVersion = New SmapVersion(CStr(drOld("DocVersion"))).ToInteger
-                Else
+                ElseIf drOld("DocVersion").ToString.Length > 0 Then
                     iVersion = drOld("DocVersion")
                 End If
 
@@ -1552,12 +1553,12 @@ Public Class SmartInstallerDB
                 doc.CategoryGUID = row("CatGuid")
                 Try
                     ' Here VersionInstalled carries the delivered version from Documents.version.
-                    ' When it is missing or 0, the Version text is converted instead.
+                    ' When it is unreadable or 0, its text is converted as a dotted version instead.
                     doc.VersionInstalled = row("DocVersion")
                 Catch ex As Exception
                 End Try
                 If doc.VersionInstalled = 0 Then
-                    Dim sver As New SmapVersion(CStr(row("Version")))
+                    Dim sver As New SmapVersion(CStr(row("DocVersion")))
                     doc.VersionInstalled = sver.ToInteger
                 End If
                 Try

@@ -61,14 +61,7 @@ Friend Class Delivery
         MdfPath = IO.Path.Combine(Settings.StandardFolder, "Delivery.mdf")
         Using conn As New SqlConnection("Data Source=" & server & ";Initial Catalog=master;User ID=sa;Password=smap")
             conn.Open()
-            Exec(conn, "CREATE DATABASE [" & MdfPath & "] ON (NAME = Delivery, FILENAME = '" & MdfPath & "')")
-            conn.ChangeDatabase(MdfPath)
-            For Each def As String In {"DBconfig (Version INT)", "Categories (id_cat INT, branch NVARCHAR(255), aGUID NVARCHAR(40), scatalog INT)",
-                                       "Documents (id_doc INT, id_cat INT, aGUID NVARCHAR(40), version INT, id_file INT, id_part INT)",
-                                       "PartNames (id_part INT, partname NVARCHAR(255))", "Filenames (id_file INT, filename NVARCHAR(260))",
-                                       "Changes (id_doc INT, id_change INT, Version INT)", "ChangeList (ID_change INT, Description NVARCHAR(1000), Priority INT)"}
-                Exec(conn, "CREATE TABLE dbo." & def)
-            Next
+            NewDatabase(conn, MdfPath)
             Exec(conn, "INSERT INTO DBconfig (Version) VALUES (@p0)", V2.ToInteger)
             Exec(conn, "INSERT INTO Categories (id_cat, branch, aGUID, scatalog) VALUES (1, 'Fasteners\Bolts', @p0, 1), (2, 'Pins', @p1, 1)", BoltsGuid, PinsGuid)
             Exec(conn, "INSERT INTO Filenames (id_file, filename) VALUES (1, 'bolts.par'), (2, 'pins.par')")
@@ -84,7 +77,19 @@ Friend Class Delivery
         End Using
     End Sub
 
-    Private Shared Sub Exec(ByVal conn As SqlConnection, ByVal sql As String, ParamArray values As Object())
+    ''' <summary>An empty delivery database (.mdf) at path; conn is left on it.</summary>
+    Public Shared Sub NewDatabase(ByVal conn As SqlConnection, ByVal path As String)
+        Exec(conn, "CREATE DATABASE [" & path & "] ON (NAME = Delivery, FILENAME = '" & path & "')")
+        conn.ChangeDatabase(path)
+        For Each def As String In {"DBconfig (Version INT)", "Categories (id_cat INT, branch NVARCHAR(255), aGUID NVARCHAR(40), scatalog INT)",
+                                   "Documents (id_doc INT, id_cat INT, aGUID NVARCHAR(40), version INT, id_file INT, id_part INT)",
+                                   "PartNames (id_part INT, partname NVARCHAR(255))", "Filenames (id_file INT, filename NVARCHAR(260))",
+                                   "Changes (id_doc INT, id_change INT, Version INT)", "ChangeList (ID_change INT, Description NVARCHAR(1000), Priority INT)"}
+            Exec(conn, "CREATE TABLE dbo." & def)
+        Next
+    End Sub
+
+    Public Shared Sub Exec(ByVal conn As SqlConnection, ByVal sql As String, ParamArray values As Object())
         Using cmd As New SqlCommand(sql, conn)
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))

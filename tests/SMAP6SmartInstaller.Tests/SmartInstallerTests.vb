@@ -51,6 +51,48 @@ Public Class SmartInstallerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SmartInstallerDB_TakesInstalledPartsWithAZeroOrNoVersion()
+        Using conn As SqlClient.SqlConnection = SMAP6.Base.DB.Administrative.Get_Connection()
+            Delivery.Exec(conn, "UPDATE Documents SET version = 0 WHERE aguid = @p0", Delivery.GuidOf("Bolt M8"))
+            Delivery.Exec(conn, "UPDATE Documents SET version = NULL WHERE aguid = @p0", Delivery.GuidOf("Old Bolt"))
+        End Using
+        Dim oDB As SmartInstallerDB = NewDB()
+        Try
+            Dim bolts As SmartInstallerDB.Category = oDB.Categories("Fasteners\Bolts")
+            bolts.LoadDocs(False)
+            Assert.Equal(0, CType(bolts.Documents(Delivery.GuidOf("Bolt M8")), SmartInstallerDB.Document).VersionInstalled)
+            Assert.True(CType(bolts.Documents(Delivery.GuidOf("Old Bolt")), SmartInstallerDB.Document).Installed)
+        Finally
+            oDB.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A category whose every part is withdrawn is left out, whichever delivery holds it, and a
+    ''' category that two deliveries hold is listed once.
+    ''' </summary>
+    <Fact>
+    Public Sub SmartInstallerDB_JoinsSeveralDeliveries()
+        Dim empty As String = IO.Path.Combine(m_Delivery.Folder, "Empty.mdf")
+        Using conn As New SqlClient.SqlConnection("Data Source=" & SMAP6.Base.Settings.DBServer & ";Initial Catalog=" & m_Delivery.MdfPath & ";User ID=sa;Password=smap")
+            conn.Open()
+            Delivery.Exec(conn, "INSERT INTO Categories (id_cat, branch, aGUID, scatalog) VALUES (3, 'Withdrawn', '{6A1F0C2E-0000-4000-8000-000000000003}', 1)")
+            Delivery.Exec(conn, "INSERT INTO Documents (id_doc, id_cat, aGUID, version, id_file, id_part) VALUES (5, 3, @p0, 1, 0, 5)", Delivery.GuidOf("Gone"))
+            Delivery.Exec(conn, "INSERT INTO Changes (id_doc, id_change, Version) VALUES (5, 100, 1)")
+            Delivery.NewDatabase(conn, empty)
+            Delivery.Exec(conn, "INSERT INTO DBconfig (Version) VALUES (@p0)", Delivery.V2.ToInteger)
+        End Using
+        For Each deliveries As String() In {({m_Delivery.MdfPath, m_Delivery.MdfPath}), ({m_Delivery.MdfPath, empty})}
+            Dim oDB As New SmartInstallerDB(deliveries.ToList, SMAP6.Base.Settings.DBServer, "xse220_" & SMAP6.Base.Settings.DBName, "sa", "smap")
+            Try
+                Assert.Equal({"Fasteners\Bolts", "Pins"}, oDB.Categories.Keys.Cast(Of String).OrderBy(Function(s) s).ToArray)
+            Finally
+                oDB.Dispose()
+            End Try
+        Next
+    End Sub
+
     ''' <summary>The dialog as the calling tool shows it, on the test's databases.</summary>
     Private Function NewForm() As frmMain
         Dim frm As New frmMain(False, "")
