@@ -2250,10 +2250,9 @@ Public Class PFCOM
     Function SelectFromAppDB(ByVal SQL As String) As <MarshalAs(UnmanagedType.SafeArray, SafeArraySubType:=VarEnum.VT_VARIANT)> Object(,)
 
         If Not SQL.ToLower.StartsWith("select") Then Return Nothing
-        If SQL.ToLower.Contains(" update ") OrElse
-            SQL.ToLower.Contains(" insert ") OrElse
-            SQL.ToLower.Contains(" create ") OrElse
-            SQL.ToLower.Contains(" delete ") OrElse
+        ' Only a query: a statement that writes or runs code is refused, whatever separates its
+        ' words.
+        If System.Text.RegularExpressions.Regex.IsMatch(SQL, "\b(update|insert|create|delete|drop|alter|truncate|merge|into|exec|execute|grant|revoke|deny|backup|restore|dbcc|shutdown|kill)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) OrElse
             SQL.ToLower.Contains("alanguage") OrElse
             SQL.ToLower.Contains("catdefault") OrElse
             SQL.ToLower.Contains("categories") OrElse

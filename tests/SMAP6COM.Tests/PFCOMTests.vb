@@ -117,6 +117,7 @@ Public Class PFCOMTests
         Assert.Equal(1, res.GetLength(0))
         Assert.True(CInt(res(0, 0)) > 0)
         Assert.Null(pf.SelectFromAppDB("DELETE FROM DBconfig"))
+        Assert.Null(pf.SelectFromAppDB("SELECT version FROM DBconfig" & vbLf & "DELETE FROM DBconfig"))
         Assert.Null(pf.SelectFromAppDB("SELECT * FROM Documents"))
         Assert.Equal(1, pf.SelectFromAppDB("SELECT version FROM DBconfig").GetLength(0))
     End Sub
