@@ -33,5 +33,15 @@ namespace AlleViaCommon.Tests
                 Directory.Delete(Path.GetDirectoryName(Path.GetDirectoryName(sm.SettingFilePath)), true);
             }
         }
+
+        [Fact]
+        public void SettingsManager_SecondInitializeThrowsAndKeepsUnsavedValues()
+        {
+            SettingsManagerOptions options = new SettingsManagerOptions { Company = "AlleViaTest" + Guid.NewGuid().ToString("N"), Product = "Common", Application = "Tests" };
+            SettingsManager sm = (SettingsManager)new SettingsManagerFactory().CreateLocal(options);
+            sm["LastFolder"] = @"C:\Parts";
+            Assert.Throws<InvalidOperationException>(() => sm.InitializeSettings());
+            Assert.Equal(@"C:\Parts", sm["LastFolder"]);
+        }
     }
 }

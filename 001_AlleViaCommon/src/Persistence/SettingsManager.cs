@@ -104,8 +104,8 @@ namespace AlleVia.Common.Persistence
         }
 
         /// <summary>
-        /// Throws if called twice. On any failure it clears properties, values and providers before
-        /// rethrowing, so a later call can start again from scratch.
+        /// Throws if called twice, leaving the loaded settings as they are. On any other failure it
+        /// clears properties, values and providers before rethrowing, so a later call can start again from scratch.
         /// </summary>
         public void InitializeSettings()
         {
@@ -131,10 +131,9 @@ namespace AlleVia.Common.Persistence
                 }
             };
 
+            if (_initialized) throw new InvalidOperationException("Settings manager is already initialized.");
             try
             {
-                if (_initialized) throw new InvalidOperationException("Settings manager is already initialized.");
-
                 if (_type.HasFlag(SettingsManagerType.Application)) initializeProvider(_settingsProvider);
                 if (_type.HasFlag(SettingsManagerType.Global)) initializeProvider(_globalSettingsProvider);
 
