@@ -246,7 +246,7 @@ namespace AlleVia.Common.Persistence
             else if (t == typeof(char))
                 xw.Write((char)val);
             else if (t == typeof(DateTime))
-                xw.Write(((DateTime)val).ToFileTime());
+                xw.Write(((DateTime)val).ToUniversalTime().Ticks - DateTime.FromFileTimeUtc(0).Ticks); // file time, negative before 1601
         }
 
         /// <summary>
@@ -405,7 +405,7 @@ namespace AlleVia.Common.Persistence
             else if (t == typeof(char))
                 return xr.ReadChar();
             else if (t == typeof(DateTime))
-                return DateTime.FromFileTime(xr.ReadInt64());
+                return new DateTime(xr.ReadInt64() + DateTime.FromFileTimeUtc(0).Ticks, DateTimeKind.Utc).ToLocalTime();
             else
                 return null;
         }
