@@ -117,17 +117,16 @@ namespace AlleVia.Common.Streams
 			return strPath;
 		}
 		/// <summary>
-		/// Returns false as soon as any invalid string is found and true when none is, which is the
-		/// reverse of what the name says.
+		/// Returns true as soon as any invalid string is found and false when none is.
 		/// </summary>
 		public static bool PathNeedRepair(string strPath)
 		{
 			for (int i = 0; i <= strInvalid.Length - 1; i++)
 			{
 				if (strPath.Contains(strInvalid[i]))
-					return false;
+					return true;
 			}
-			return true;
+			return false;
 		}
 		public string strPartName
 		{

@@ -116,5 +116,12 @@ namespace AlleViaCommonStreams.Tests
 			si.ss.LD(Language.English).strPartFolder = "";
 			Assert.Equal(Path.Combine("Bolts", "bolt_v2.001.par"), si.ss.LD(Language.English).strPartPath(true));
 		}
+
+		[Fact]
+		public void PathNeedRepairOnlyWithInvalidString()
+		{
+			Assert.True(LangData.PathNeedRepair("Bolts\\\u00efecrou.par"));
+			Assert.False(LangData.PathNeedRepair("Bolts\\bolt.par"));
+		}
 	}
 }
