@@ -152,11 +152,11 @@ namespace AlleVia.Common.Streams {
 				}
                 foreach (DataRow dr in pps.CS.Select("iCS >= " + value))
                 {
-                    dr.Delete();
+                    dr.Table.Rows.Remove(dr);
                 }
                 foreach (DataRow dr in pps.Var.Select("iCS >= " + value))
                 {
-                    dr.Delete();
+                    dr.Table.Rows.Remove(dr);
                 }
             }
 		}

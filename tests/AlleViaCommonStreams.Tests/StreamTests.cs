@@ -121,6 +121,11 @@ namespace AlleViaCommonStreams.Tests
 				PipingStream one = rd.Separate(1);
 				Assert.True(one.IsSingle);
 				Assert.Equal(0.0508, one.GetItem(0, "CD", 0).numVal(), 10);
+
+				rd.nCSCount = 1;
+				Assert.Equal(1, rd.nCSCount);
+				Assert.Equal(2, rd.nPartCount);
+				Assert.Single(rd.PropItemArray(1).Where(p => p != null));
 			}
 		}
 	}
