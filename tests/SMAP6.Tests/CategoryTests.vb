@@ -166,6 +166,42 @@ Public Class CategoryTests
     End Sub
 
     <Fact>
+    Public Sub PartNameFollowsTheLanguage()
+        Dim cat As Category = Import()
+        Dim d As New StdDocument(CType(cat.Cast(Of DictionaryEntry).First.Value, StdDocument).ID)
+        Dim name As String = d.PartName
+        d.Lang = Core.DbLanguage 'before any name is added the row's name stays
+        Assert.Equal(name, d.PartName)
+        Dim other As Language = If(Core.DbLanguage = Language.German, Language.French, Language.German)
+        d.AddLang(name, Core.DbLanguage)
+        d.AddLang("Sechskantmutter", other)
+        d.Lang = other
+        Assert.Equal("Sechskantmutter", d.PartName)
+        d.Lang = Core.DbLanguage
+        Assert.Equal(name, d.PartName)
+    End Sub
+
+    <Fact>
+    Public Sub ReadsReferencesThatRunInACircle()
+        Dim ids As Integer() = Import().Cast(Of DictionaryEntry).Select(Function(e) CType(e.Value, StdDocument).ID).ToArray
+        DBDoc.AddLink(ids(0), ids(1))
+        DBDoc.AddLink(ids(1), ids(0))
+        Dim d As New StdDocument(ids(0))
+        Assert.True(d.DB_ReadAllReferences())
+        Assert.Equal(ids(1), CType(d.References, DBLinkArray).Cast(Of DBDocument).Single.ID)
+    End Sub
+
+    <Fact>
+    Public Sub ListsTheFamilyWithTheColumnsAsked()
+        Dim cat As Category = Import()
+        cat.UseViewIndex = True
+        Dim T As New DataTable
+        cat.Fill(T, New PropertyIDList, New DocAttribList From {DOCATTRIB.DOCC_PARTNAME, DOCATTRIB.DOCC_FILEPATH}, True, False, True, -1)
+        Assert.Equal({0, 1}, T.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("view_index"))).ToArray)
+        Assert.Equal({"Hexagon nut M10", "Hexagon nut M12"}, T.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DOC_" & DOCATTRIB.DOCC_PARTNAME.ToString))).OrderBy(Function(s) s).ToArray)
+    End Sub
+
+    <Fact>
     Public Sub CategoryReportListsTheCategory()
         Dim cat As Category = Import()
         Dim cats As New CatDict

@@ -44,12 +44,12 @@ Namespace Document
             Set
                 ' An unknown language falls back to Settings.DefaultLanguage. If that is unknown
                 ' too, neither PartName nor m_lang changes.
-                If HasLang(Value) Then
+                If m_LangStr IsNot Nothing AndAlso HasLang(Value) Then
                     PartName = LangStr(("PARTNAME@" & CStr(Value)))
                     m_lang = Value
                     Return
                 End If
-                If HasLang(Settings.DefaultLanguage) Then
+                If m_LangStr IsNot Nothing AndAlso HasLang(Settings.DefaultLanguage) Then
                     PartName = LangStr(("PARTNAME@" & CStr(Settings.DefaultLanguage)))
                     m_lang = Settings.DefaultLanguage
                 End If
@@ -61,7 +61,7 @@ Namespace Document
         ''' name is always overwritten.
         ''' </summary>
         Public Sub AddLang(aPartname As String, id_lang As AlleVia.Common.Language)
-            If Not HasLang(id_lang) Then
+            If Not LangStr.ContainsKey("PARTNAME@" & CStr(id_lang)) Then
                 LangStr.Add(("PARTNAME@" & CStr(id_lang)), aPartname)
             End If
             If id_lang = Core.DbLanguage Then
@@ -471,10 +471,14 @@ Namespace Document
             End Get
         End Property
         Function DB_ReadAllReferences(Optional bForceRead As Boolean = False) As Boolean Implements I_SMAPDocument.DB_ReadAllReferences
-            If DB_ReadMainReferences(bForceRead:=bForceRead) = -1 Then Return False
+            ' As with links, one array is shared through the whole walk, so a document met again
+            ' is the same instance, and one whose references are loaded is not expanded again.
+            Dim DA As I_SMAPDocArray = GetNewArray()
+            DA.Add(Me)
+            If DB_ReadMainReferences(DA, bForceRead) = -1 Then Return False
             For Each d As DBDocument In DirectCast(References, DBLinkArray)
                 ' Calls the protected overload on the child with the child itself as W.
-                d.DB_ReadAllReferences(d, bForceRead)
+                If Not d.DB_ReferencesLoaded Then d.DB_ReadAllReferences(d, DA, bForceRead)
                 '1810 Zde asi Protected.... Ted vypada ze ne
             Next
             Return True
@@ -482,7 +486,7 @@ Namespace Document
         Function DB_ReadAllReferences(DA As I_SMAPDocArray, Optional bForceRead As Boolean = False) As Boolean Implements I_SMAPDocument.DB_ReadAllReferences
             If DB_ReadMainReferences(DA, bForceRead) = -1 Then Return False
             For Each d As DBDocument In DirectCast(References, DBLinkArray)
-                d.DB_ReadAllReferences(d, DA, bForceRead)
+                If Not d.DB_ReferencesLoaded Then d.DB_ReadAllReferences(d, DA, bForceRead)
             Next
             Return True
         End Function
@@ -497,7 +501,7 @@ Namespace Document
         Protected Function DB_ReadAllReferences(W As DBDocument, DA As I_SMAPDocArray, Optional bForceRead As Boolean = False) As Boolean
             If W.DB_ReadMainReferences(DA, bForceRead) = -1 Then Return False
             For Each d As DBDocument In DirectCast(W.References, DBLinkArray)
-                d.DB_ReadAllReferences(d, DA, bForceRead)
+                If Not d.DB_ReferencesLoaded Then d.DB_ReadAllReferences(d, DA, bForceRead)
             Next
             Return True
         End Function

@@ -267,7 +267,7 @@ Namespace Document
                         r = T.NewRow
                         r("visible") = True
                         r("id_doc") = doc.ID
-                        If mUseViewIndex Then r("view_index") = T.Rows.IndexOf(r)
+                        If mUseViewIndex Then r("view_index") = T.Rows.Count
                         If DAfilter.Count > 0 Then
                             For Each i As DOCATTRIB In DAfilter
                                 colN = "DOC_" & i.ToString
@@ -387,10 +387,11 @@ Namespace Document
                         End If
                     Next
                     ' Fixed columns are id_doc, visible, optional view_index and the forced part
-                    ' name. The part name column is dropped only when another column follows them.
-                    ' Without view_index and with no other columns, Count is 3 and it stays.
+                    ' name. The forced part name column is dropped only when another column follows
+                    ' them. Without view_index and with no other columns, Count is 3 and it stays;
+                    ' a part name the caller asked for stays too.
                     Dim Colindex As Integer = IIf(mUseViewIndex, 4, 3)
-                    If T.Columns.Count > Colindex Then T.Columns.Remove("DOC_" & DOCATTRIB.DOCC_PARTNAME.ToString)
+                    If T.Columns.Count > Colindex AndAlso Not Dfilter.Contains(DOCATTRIB.DOCC_PARTNAME) Then T.Columns.Remove("DOC_" & DOCATTRIB.DOCC_PARTNAME.ToString)
                 End If
 
                 ' AcceptChanges leaves the filled rows in the Unchanged state.

@@ -615,7 +615,7 @@ Namespace Document
 						Dim mustQuit As Boolean = False
 						' A private CAD instance is created and quit afterwards when no client or
 						' the global client was passed. ManagedMode is off for the generation and
-						' then restored.
+						' then restored, also when generation fails.
 						If cm Is Nothing OrElse cm Is Base.Cad.CadServer.CADMan Then
 							cm = New Base.Cad.CADClient()
 							cm.CAD_Create_Object(False)
@@ -631,9 +631,12 @@ Namespace Document
 							End If
 						Catch ex As Exception
 						End Try
-						GenerateInCAD(sif, pm, idVariant, strMother, strFinal, cm, bShowEdit)
-						cm.ManagedMode = oldUnmanaged
-						If mustQuit Then cm.Quit()
+						Try
+							GenerateInCAD(sif, pm, idVariant, strMother, strFinal, cm, bShowEdit)
+						Finally
+							cm.ManagedMode = oldUnmanaged
+							If mustQuit Then cm.Quit()
+						End Try
 				End Select
 				' Every file-system branch must leave strFinal on disk, or generation fails here.
 				If Not FileServer.FileExists(strFinal) Then
