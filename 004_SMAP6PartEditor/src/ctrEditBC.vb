@@ -79,7 +79,7 @@ Public Class ctrEditBC
             ' Selects the combo entries that match the stored code. Any code that does not fit the
             ' class layout, or that fails to resolve, leaves the combos empty.
             Select Case BCStream.AllClasses(cmbBCType.SelectedIndex)
-                Case BCStream.BC_CLASS.SCREW
+                Case BCStream.BC_CLASS.SCREW, BCStream.BC_CLASS.BOLT
                     Dim s As String() = er.PartType.Split(".")
                     If s.Length = 4 AndAlso s(0) = "11" Then
                         Try

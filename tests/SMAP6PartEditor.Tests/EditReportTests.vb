@@ -239,6 +239,24 @@ Public Class EditReportTests
     End Sub
 
     <Fact>
+    Public Sub BCPanelShowsTheStoredCodeOfABolt()
+        Dim rep As EditReport = Report(part)
+        rep.bc = New BCStream
+        rep.LoadBC(BCStream.BC_CLASS.BOLT)
+        CType(rep.colBCItems(CStr(BCStream.BC_ATTR.B_HWF)), BCStream.BCItem).setDisplayValue("13")
+        rep.PartType = "11.2.1.2"
+        rep.Write(part)
+        rep = Report(part)
+        Using ctl As New ctrEditBC With {.Report = rep}
+            CType(ctl, I_EditControl).LoadData() 'as the report hands a panel its part
+            ctl.SetMode(EDIT_MODE.EDIT_ALL, PART_TYPE.ANY)
+            Assert.Equal({"A.2", "B.1", "C.2"}.Select(Function(c) StdCodeHelper.GetNodeText(c, False)),
+                         {"cmbPT1", "cmbPT2", "cmbPT3"}.Select(Function(n) ctl.Controls.Find(n, True)(0).Text))
+        End Using
+        Assert.Equal("11.2.1.2", rep.PartType)
+    End Sub
+
+    <Fact>
     Public Sub PipingItemsRoundTrip()
         Dim rep As EditReport = Report(part)
         rep.CreatePiping(2, UNIT.MM_UNIT)
