@@ -83,6 +83,7 @@ Public Class EditReportTests
         Dim t As New Timer With {.Interval = 200}
         Dim ticks As Integer = 0
         AddHandler t.Tick, Sub()
+                               If app.Form Is Nothing Then t.Stop() : Return 'the editor is disposed
                                If ticks = 0 AndAlso Not app.Form.Visible Then Return
                                ticks += 1
                                If ticks = 1 Then
