@@ -105,7 +105,8 @@ namespace AlleVia.Common.Persistence
 
         /// <summary>
         /// Throws if called twice, leaving the loaded settings as they are. On any other failure it
-        /// clears properties, values and providers before rethrowing, so a later call can start again from scratch.
+        /// clears properties, values and providers before rethrowing, so a later call can start
+        /// again from scratch.
         /// </summary>
         public void InitializeSettings()
         {
